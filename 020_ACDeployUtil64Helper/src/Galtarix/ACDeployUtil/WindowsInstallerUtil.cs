@@ -1,0 +1,143 @@
+namespace Galtarix.ACDeployUtil
+{
+    using System;
+    using System.Text;
+    using Microsoft.Win32;
+
+    /// <summary>
+    /// Rewrites installer records under HKLM that still point to an old server folder so they point
+    /// to the new one; it needs write access to HKLM and opens each key writable.
+    /// </summary>
+    public class WindowsInstallerUtil
+    {
+        /// <summary>
+        /// This method is used to update Key Capture server path registries from the value in
+        /// HKEY_LOCAL_MACHINE/SOFTWARE/Microsoft/Windows/Installer/Folders and HKEY_LOCAL_MACHINE/SOFTWARE/Microsoft/Window/Installer/UserData,
+        /// when the user changes server path using Galtarix Import Conenctor Server Path Updater utility.
+        /// </summary>
+        /// <param name="prevServerPath">Previous Galtarix Import Connector installed folder</param>
+        /// <param name="serverPath">New Galtarix Import Connector server folder</param>
+        public static void UpdateKCWindowsInstallerRegistry(string prevServerPath, string serverPath, bool userSpecifiedPreviousPath, string errorMsg)
+        {
+            // Set from count once both scans finish; it is true only when nothing was rewritten.
+            bool invalid = true;
+            int count = 0;
+
+            /** HKEY_LOCAL_MACHINE/SOFTWARE/Microsoft/Windows/Installer/Folders */
+            RegistryKey subkey = Registry.LocalMachine.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Installer\\Folders", true);
+
+            if (subkey != null)
+            {
+                // The value names here are folder paths themselves, so the match is made on the
+                // name and not the data.
+                string[] subkeyNames = subkey.GetValueNames();
+                // Names are taken as an array first, so adding and deleting values in the loop
+                // does not disturb the iteration.
+                foreach (string subkeyName in subkeyNames)
+                {
+                    // Get the value type
+                    RegistryValueKind valueKind = subkey.GetValueKind(subkeyName);
+
+                    // Matching ignores case, so "c:\old" also matches "C:\Old".
+                    int index = subkeyName.IndexOf(prevServerPath, StringComparison.CurrentCultureIgnoreCase);
+                    if (index >= 0)
+                    {
+                        // New Key Capture server folder name
+                        count++;
+                        StringBuilder newSubkeyName = new StringBuilder(serverPath);
+                        // Keeps what follows the first prevServerPath.Length characters; with
+                        // "C:\Old" (6 chars) and "D:\New", "C:\Old\bin\" becomes "D:\New\bin\".
+                        newSubkeyName.Append(subkeyName.Substring(prevServerPath.Length));
+                        string newKeyName = newSubkeyName.ToString();
+
+                        // A registry value cannot be renamed, so the data is written under the new
+                        // name and the old name is then removed.
+                        object value = subkey.GetValue(subkeyName);
+
+                        // Set new value
+                        subkey.SetValue(newKeyName, value, valueKind);
+
+                        // Delete old value
+                        subkey.DeleteValue(subkeyName);
+                    }
+                }
+                subkey.Close();
+            }
+
+            /** HKEY_LOCAL_MACHINE/SOFTWARE/Microsoft/Window/Installer/UserData */
+            RegistryKey subkey2 = Registry.LocalMachine.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Installer\\UserData", true);
+
+            if (subkey2 != null)
+            {
+                // Each subkey here is one user's store; only its Components subkey is scanned.
+                string[] subkeyNames2 = subkey2.GetSubKeyNames();
+
+                foreach (string subkeyName in subkeyNames2)
+                {
+                    RegistryKey subkey3 = subkey2.OpenSubKey(subkeyName + "\\Components", true);
+
+                    if (subkey3 != null)
+                    {
+                        string[] subkeyNames3 = subkey3.GetSubKeyNames();
+                        foreach (string subkeyName3 in subkeyNames3)
+                        {
+                            // Each component key holds values whose data is an installed path.
+                            RegistryKey subkey4 = subkey3.OpenSubKey(subkeyName3, true);
+
+                            if (subkey4 != null)
+                            {
+                                string[] valueNames = subkey4.GetValueNames();
+
+                                foreach (string valueName in valueNames)
+                                {
+                                    // Get the value
+                                    string value = subkey4.GetValue(valueName).ToString();
+                                    // Empty data cannot hold the old path, so it is skipped.
+                                    if (!string.IsNullOrEmpty(value))
+                                    {
+                                        // Get the value type
+                                        RegistryValueKind valueKind = subkey4.GetValueKind(valueName);
+
+                                        // Check if the value contains the previous server path 
+                                        int index = value.IndexOf(prevServerPath, StringComparison.CurrentCultureIgnoreCase);
+                                        if (index >= 0)
+                                        {
+                                            // Calculate the new key capture server path
+                                            count++;
+                                            StringBuilder newServerRegValue = new StringBuilder(serverPath);
+                                            // Same prefix swap as for the folder names, but the
+                                            // value name stays and only its data changes.
+                                            newServerRegValue.Append(value.Substring(prevServerPath.Length));
+                                            string newValue = newServerRegValue.ToString();
+
+                                            // Set new value
+                                            subkey4.SetValue(valueName, newValue, valueKind);
+                                        }
+                                    }
+                                }
+                                subkey4.Close();
+                            }
+                        }
+                        subkey3.Close();
+                    }
+                }
+                subkey2.Close();
+            }
+
+            // A count of zero means no record referred to the old path.
+            invalid = count <= 0;
+
+            if(invalid)
+            {
+                // The message is printed only when the caller gave the previous path explicitly;
+                // otherwise finding nothing stays silent.
+                if(userSpecifiedPreviousPath)
+                {
+                    // errorMsg is used as a format string, and {0} receives prevServerPath.
+                    Console.Error.WriteLine(errorMsg, prevServerPath);
+                    Console.Error.WriteLine("");
+                }
+            }
+        }
+    }
+}

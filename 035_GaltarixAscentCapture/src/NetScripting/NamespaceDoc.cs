@@ -1,0 +1,9 @@
+namespace Galtarix.AscentCapture.NetScripting
+{
+    /// <summary>
+    /// Has no members; it exists only as a type in the namespace.
+    /// </summary>
+    class NamespaceDoc
+    {
+    }
+}

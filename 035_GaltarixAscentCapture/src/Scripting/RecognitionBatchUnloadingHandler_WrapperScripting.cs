@@ -1,0 +1,8 @@
+namespace Galtarix.AscentCapture.Scripting
+{
+    /// <summary>
+    /// DESCRIPTION: This class is the delegate for the BatchUnloading event
+    /// </summary>
+
+    public delegate void RecognitionBatchUnloadingHandler(object sender);
+}

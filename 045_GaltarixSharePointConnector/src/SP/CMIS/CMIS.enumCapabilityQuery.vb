@@ -1,0 +1,24 @@
+Namespace SP.CMIS
+    
+    '''<remarks/>
+    <System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://docs.oasis-open.org/ns/cmis/core/200908/"),  _
+     System.SerializableAttribute(),  _
+     System.CodeDom.Compiler.GeneratedCodeAttribute("System.Xml", "4.0.30319.1")>  _
+    Public Enum enumCapabilityQuery
+        
+        '''<remarks/>
+        none
+        
+        '''<remarks/>
+        metadataonly
+        
+        '''<remarks/>
+        fulltextonly
+        
+        '''<remarks/>
+        bothseparate
+        
+        '''<remarks/>
+        bothcombined
+    End Enum
+End Namespace

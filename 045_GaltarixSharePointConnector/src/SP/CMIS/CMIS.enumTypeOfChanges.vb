@@ -1,0 +1,21 @@
+Namespace SP.CMIS
+    
+    '''<remarks/>
+    <System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://docs.oasis-open.org/ns/cmis/core/200908/"),  _
+     System.SerializableAttribute(),  _
+     System.CodeDom.Compiler.GeneratedCodeAttribute("System.Xml", "4.0.30319.1")>  _
+    Public Enum enumTypeOfChanges
+        
+        '''<remarks/>
+        created
+        
+        '''<remarks/>
+        updated
+        
+        '''<remarks/>
+        deleted
+        
+        '''<remarks/>
+        security
+    End Enum
+End Namespace
