@@ -1,0 +1,8 @@
+using Galtarix.IObroVia;
+using Xunit;
+
+public class IObroViaTests
+{
+    [Fact]
+    public void Placeholder() { }
+}
