@@ -95,7 +95,7 @@ Friend Class Utility
 
         ' Open the key.
         If bCurrentUserKey Then
-            Dim strKey As String = String.Format("{0}\{1}", cm_strACHKCU, strSubKey)
+            Dim strKey As String = String.Format("{0}\{1}", cm_strACHKCU, strSubKey).TrimEnd("\"c)
             rkSubKey = Registry.CurrentUser.OpenSubKey(strKey, bWriteable)
 
             ' Be Sure.
@@ -103,7 +103,7 @@ Friend Class Utility
                 rkSubKey = Registry.CurrentUser.CreateSubKey(strKey)
             End If
         Else
-            Dim strKey As String = String.Format("{0}\{1}", cm_strACHKLM, strSubKey)
+            Dim strKey As String = String.Format("{0}\{1}", cm_strACHKLM, strSubKey).TrimEnd("\"c)
             rkSubKey = Registry.LocalMachine.OpenSubKey(strKey, bWriteable)
 
             ' Be Sure.
