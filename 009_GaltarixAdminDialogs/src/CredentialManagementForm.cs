@@ -21,7 +21,7 @@ namespace Galtarix.AdminDialogs
         /// decodes with the same value it was encoded with.
         /// </summary>
         const string cm_strActivate = "<activation-code>";
-        const string cm_strInit = "<encoding-key>";
+        const string cm_strInit = "SECRET_INIT_PLACEHOLDER";
         /// <summary>
         /// This placeholder fills both password cells of every row. UpdateDataGridRowToCache treats
         /// a password cell still equal to it as "unchanged" and keeps the stored password, so a

@@ -98,7 +98,7 @@ Module Globals_Renamed
 
 
 #Region "Encryption and Description"
-    Private cm_strInit As String = "ENCRYPTION_KEY_PLACEHOLDER"
+    Private cm_strInit As String = "SECRET_INIT_PLACEHOLDER"
     Private cm_strHexDigit As String = "0123456789ABCDEF"
     ' Encrypt or decrypt string
     Public Function EncryptDecrypt(ByVal strSrouce As String, ByVal bIsEncrypt As Boolean) As String
