@@ -1,0 +1,14 @@
+using Galtarix.Installation;
+using Xunit;
+
+public class InstallationTests
+{
+    [Fact]
+    public void AppLauncherReturnsTheExitCodeWithAndWithoutTheProgressDialog()
+    {
+        using (var launcher = new AppLauncher())
+            Assert.Equal(0, launcher.Execute("/bin/true", "", true, false));
+        using (var launcher = new AppLauncher())
+            Assert.Equal(3, launcher.Execute("/bin/sh", "-c \"exit 3\"", true, true));
+    }
+}
