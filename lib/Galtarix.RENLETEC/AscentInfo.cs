@@ -13,7 +13,6 @@ namespace Galtarix.RENLETEC.Configuration
 	{
 		string ServerPath { get; }
 		string LocalPath { get; }
-		string ExePath { get; }
 		string CultureInfoName { get; }
 		string[] AvailableLanguages();
 		object GetRegistrySetting(string strSetting, object oDefaultValue, bool bCurrentUserKey);
@@ -78,11 +77,6 @@ namespace Galtarix.RENLETEC.Configuration
 			get { return InstanceID > 1 ? StationIDRaw + "-" + InstanceID : StationIDRaw; }
 		}
 
-		public static string CultureInfoName
-		{
-			get { return GetCultureInfoName(); }
-		}
-
 		public static object GetRegistrySetting(string strSetting, object oDefaultValue = null, bool bCurrentUserKey = false)
 		{
 			return GetSubKeyValue(null, strSetting, oDefaultValue, bCurrentUserKey);
@@ -123,7 +117,7 @@ namespace Galtarix.RENLETEC.Configuration
 		/// The language entries listed under the Languages subkey of the HKLM key, each an XML
 		/// element such as &lt;Language id="de"/&gt;.
 		/// </summary>
-		public static string[] AvailableLanguages()
+		string[] IAscentInfo.AvailableLanguages()
 		{
 			using (RegistryKey rkSubKey = OpenAscentSubKey(cm_strLanguagesKey, false, false))
 			{
@@ -213,9 +207,7 @@ namespace Galtarix.RENLETEC.Configuration
 
 		string IAscentInfo.ServerPath { get { return ServerPath; } }
 		string IAscentInfo.LocalPath { get { return LocalPath; } }
-		string IAscentInfo.ExePath { get { return ExePath; } }
-		string IAscentInfo.CultureInfoName { get { return CultureInfoName; } }
-		string[] IAscentInfo.AvailableLanguages() { return AvailableLanguages(); }
+		string IAscentInfo.CultureInfoName { get { return GetCultureInfoName(); } }
 		object IAscentInfo.GetRegistrySetting(string strSetting, object oDefaultValue, bool bCurrentUserKey)
 		{
 			return GetRegistrySetting(strSetting, oDefaultValue, bCurrentUserKey);

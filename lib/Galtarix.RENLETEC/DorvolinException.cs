@@ -46,9 +46,9 @@ namespace Galtarix.RENLETEC.Error
 		public DorvolinException(DorvolinException oException)
 			: base(oException.Message, oException)
 		{
-			m_strModule = oException.Module;
-			m_nError = oException.Error;
-			m_oSource = oException.SourceObject;
+			m_strModule = oException.m_strModule;
+			m_nError = oException.m_nError;
+			m_oSource = oException.m_oSource;
 		}
 
 		protected DorvolinException(SerializationInfo info, StreamingContext context)
@@ -68,16 +68,6 @@ namespace Galtarix.RENLETEC.Error
 		public int Error
 		{
 			get { return m_nError; }
-		}
-
-		public string Module
-		{
-			get { return m_strModule; }
-		}
-
-		public object SourceObject
-		{
-			get { return m_oSource; }
 		}
 	}
 }

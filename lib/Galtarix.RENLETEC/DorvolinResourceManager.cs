@@ -13,7 +13,7 @@ namespace Galtarix.RENLETEC.Error
 	public class DorvolinResourceManager : ResourceManager
 	{
 		/// <summary>The text that stands for {ProductName} in the suite's strings.</summary>
-		public const string ProductName = "Ascent Capture";
+		private const string ProductName = "Ascent Capture";
 		private const string cm_strProductNameToken = "{ProductName}";
 
 		[MethodImpl(MethodImplOptions.NoInlining)]
