@@ -25,7 +25,7 @@ namespace Galtarix.Licensing
 
       public void Dispose ()
       {
-         if (mComObject != null)
+         if (mComObject != null && System.Runtime.InteropServices.Marshal.IsComObject (mComObject))
          {
             // ReleaseComObject only decrements the wrapper's reference count, so the object may
             // stay alive if other references remain. The field is not cleared, so a second Dispose
@@ -75,8 +75,7 @@ namespace Galtarix.Licensing
       protected override bool DoWork ()
       {
          mLicInf.LicConnectionCleanup ();
-         // Returning false tells the base worker the job is finished, so the cleanup runs once
-         // after the delay.
+         // Returning false waits for the next delay.
          return false;
       }
 
@@ -125,7 +124,7 @@ namespace Galtarix.Licensing
       protected override bool DoWork ()
       {
          mLicImp.BackgroundFlush ();
-         // False ends the worker after a single flush.
+         // False waits for the next delay.
          return false;
       }
 

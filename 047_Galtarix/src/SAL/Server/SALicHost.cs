@@ -8,7 +8,7 @@ namespace Galtarix.SAL.Server
 	/// <summary>
 	/// Tracks the feature licenses used by a single host.
 	/// </summary>
-	internal class SALicHost
+	internal partial class SALicHost
 	{
         private CLicInterfaceImpClass m_oImp;
 		private Hashtable m_oUsedFeatureHash = new Hashtable(53);

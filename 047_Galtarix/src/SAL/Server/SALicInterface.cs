@@ -14,6 +14,7 @@ using Galtarix.Shared.RunTime;
 using System.Collections.Generic;
 using System.ServiceModel;
 using System.Linq;
+using LicHost = Galtarix.SAL.Server.SALicHost;
 
 namespace Galtarix.SAL.Server
 {
@@ -47,7 +48,7 @@ namespace Galtarix.SAL.Server
             try
             {
                 m_oActivator = new ManifestActivateLicInterfaceImp();
-                m_oImp = (CLicInterfaceImp)Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid(LicenseConstants.SALICIMPLLIB_GUID)));
+                m_oImp = (CLicInterfaceImp)Activator.CreateInstance(typeof(CLicInterfaceImpClass));
             }
             catch (Exception ex)
             {
@@ -95,7 +96,7 @@ namespace Galtarix.SAL.Server
             {
                 m_oImp.Dispose();
                 // The assert expects this to be the only reference held to the COM object.
-                int refCount = Marshal.ReleaseComObject(m_oImp);
+                int refCount = Marshal.IsComObject(m_oImp) ? Marshal.ReleaseComObject(m_oImp) : 0;
                 Debug.Assert(refCount == 0);
                 m_oImp = null;
                 m_oActivator.Dispose();
