@@ -77,65 +77,13 @@ namespace Galtarix.Licensing
       {
          try
          {
-            if (mIsDead)
+            try
             {
-               throw new ObjectDisposedException (ToString ());
+               RunOperation (eOperation, oArgArray, ref oReturn, ref oRefArgArray);
             }
-            lock (mHeldLicenses)
+            catch (Exception oException)
             {
-               switch (eOperation)
-               {
-                  case LicOperationEnum.disconnect:
-                     Dispose ();
-                     break;
-                  case LicOperationEnum.request_feature_license:
-                     {
-                        int nLicenseID = (int)oArgArray[0];
-                        int nChallenge = (int)oRefArgArray[0];
-                        LicHost.RequestFeatureLicense (nLicenseID, ref nChallenge);
-                        int nCount;
-                        mHeldLicenses.TryGetValue (nLicenseID, out nCount);
-                        mHeldLicenses[nLicenseID] = nCount + 1;
-                        oRefArgArray[0] = nChallenge;
-                        break;
-                     }
-                  case LicOperationEnum.release_feature_license:
-                     {
-                        int nLicenseID = (int)oArgArray[0];
-                        int nCount;
-                        if (mHeldLicenses.TryGetValue (nLicenseID, out nCount))
-                        {
-                           LicHost.ReleaseFeatureLicense (nLicenseID);
-                           if (nCount > 1)
-                              mHeldLicenses[nLicenseID] = nCount - 1;
-                           else
-                              mHeldLicenses.Remove (nLicenseID);
-                        }
-                        break;
-                     }
-                  case LicOperationEnum.request_clustered_feature_licenses:
-                     {
-                        int nLicenseID = (int)oArgArray[0];
-                        int nCount = (int)oArgArray[1];
-                        int nChallenge = (int)oRefArgArray[0];
-                        LicHost.RequestClusteredFeatureLicenses (nLicenseID, nCount, ref nChallenge);
-                        oRefArgArray[0] = nChallenge;
-                        break;
-                     }
-                  case LicOperationEnum.license_info:
-                     {
-                        int nLicenseID = (int)oArgArray[0];
-                        int nNotExists = 0;
-                        mLicImp.CheckFeatureLicense (nLicenseID, ref nNotExists);
-                        oReturn = SALicObjectSerializer.SerializeObject (
-                           new SALicenseInfo (nLicenseID, mLicImp.GetSystemLicenseName (nLicenseID)));
-                        break;
-                     }
-                  case LicOperationEnum.diagnostic_report:
-                     break;
-                  default:
-                     throw new NotSupportedException (eOperation.ToString ());
-               }
+               SALicInterface.ThrowLicSrvException (this, oException, mLicImp);
             }
             mTimeOfLastSuccessfulCall = DateTime.Now;
             return null;
@@ -143,6 +91,70 @@ namespace Galtarix.Licensing
          catch (Exception oException)
          {
             return SALicObjectSerializer.SerializeObject (oException);
+         }
+      }
+
+      private void RunOperation (LicOperationEnum eOperation, object[] oArgArray, ref object oReturn, ref object[] oRefArgArray)
+      {
+         if (mIsDead)
+         {
+            throw new ObjectDisposedException (ToString ());
+         }
+         lock (mHeldLicenses)
+         {
+            switch (eOperation)
+            {
+               case LicOperationEnum.disconnect:
+                  Dispose ();
+                  break;
+               case LicOperationEnum.request_feature_license:
+                  {
+                     int nLicenseID = (int)oArgArray[0];
+                     int nChallenge = (int)oRefArgArray[0];
+                     LicHost.RequestFeatureLicense (nLicenseID, ref nChallenge);
+                     int nCount;
+                     mHeldLicenses.TryGetValue (nLicenseID, out nCount);
+                     mHeldLicenses[nLicenseID] = nCount + 1;
+                     oRefArgArray[0] = nChallenge;
+                     break;
+                  }
+               case LicOperationEnum.release_feature_license:
+                  {
+                     int nLicenseID = (int)oArgArray[0];
+                     int nCount;
+                     if (mHeldLicenses.TryGetValue (nLicenseID, out nCount))
+                     {
+                        LicHost.ReleaseFeatureLicense (nLicenseID);
+                        if (nCount > 1)
+                           mHeldLicenses[nLicenseID] = nCount - 1;
+                        else
+                           mHeldLicenses.Remove (nLicenseID);
+                     }
+                     break;
+                  }
+               case LicOperationEnum.request_clustered_feature_licenses:
+                  {
+                     int nLicenseID = (int)oArgArray[0];
+                     int nCount = (int)oArgArray[1];
+                     int nChallenge = (int)oRefArgArray[0];
+                     LicHost.RequestClusteredFeatureLicenses (nLicenseID, nCount, ref nChallenge);
+                     oRefArgArray[0] = nChallenge;
+                     break;
+                  }
+               case LicOperationEnum.license_info:
+                  {
+                     int nLicenseID = (int)oArgArray[0];
+                     int nNotExists = 0;
+                     mLicImp.CheckFeatureLicense (nLicenseID, ref nNotExists);
+                     oReturn = SALicObjectSerializer.SerializeObject (
+                        new SALicenseInfo (nLicenseID, mLicImp.GetSystemLicenseName (nLicenseID)));
+                     break;
+                  }
+               case LicOperationEnum.diagnostic_report:
+                  break;
+               default:
+                  throw new NotSupportedException (eOperation.ToString ());
+            }
          }
       }
 
