@@ -11,7 +11,7 @@ namespace Galtarix.AscentCapture.NetScripting
 	/// <summary>
 	/// Default .Net managed validation field script.
 	/// </summary>
-	public class FieldScript
+	public partial class FieldScript
 	{
 		/// <summary>
 		/// sql types for field values.
@@ -729,9 +729,8 @@ namespace Galtarix.AscentCapture.NetScripting
 			}
 			else
 			{
-				// The default result is discarded here and the args' DisplayValue stays as passed
-				// in.
-				DefaultFieldFormatting();
+				// With no handler the default formatting becomes the args' DisplayValue.
+				oFormatFieldEventArgs.DisplayValue = DefaultFieldFormatting();
 			}
 		}
 

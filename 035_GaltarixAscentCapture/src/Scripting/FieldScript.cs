@@ -498,15 +498,14 @@ namespace Galtarix.AscentCapture.Scripting
         [Obfuscation(Exclude = true)]
         private void RaiseFieldFormattingEvent(FormatFieldEventArgs oFormatFieldEventArgs)
         {
-            // With no subscribers, the default formatting runs, but its result is discarded and
-            // DisplayValue is left as passed in.
+            // With no subscribers, the default formatting becomes the args' DisplayValue.
             if (FieldFormattingEvent != null)
             {
                 FieldFormattingEvent(this, oFormatFieldEventArgs);
             }
             else
             {
-                DefaultFieldFormatting();
+                oFormatFieldEventArgs.DisplayValue = DefaultFieldFormatting();
             }
         }
 

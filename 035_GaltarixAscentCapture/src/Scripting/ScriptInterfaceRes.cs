@@ -70,7 +70,7 @@ namespace Galtarix.AscentCapture.Scripting
         }
         
         /// <summary>
-        ///   Looks up a localized string similar to Invalid length
+        ///   Looks up a localized string similar to Invalid length, maximum {0}
         /// </summary>
         internal static string IDS_Invalid_Length {
             get {
