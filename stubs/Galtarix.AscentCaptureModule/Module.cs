@@ -1,7 +1,5 @@
 // Stand-in for the capture module's older object model wrappers: the batch, document, folder and
 // field objects that the runtime host hands to scripts of the older scripting set. In memory only.
-using System.Collections.Generic;
-
 namespace Galtarix.AscentCaptureModule
 {
     /// <summary>An index field: a named value with its column's SQL type code, precision, scale and length.</summary>
@@ -45,11 +43,9 @@ namespace Galtarix.AscentCaptureModule
 
     public class Document
     {
-        public List<IndexField> IndexFieldList { get; } = new List<IndexField>();
     }
 
     public class Folder
     {
-        public List<IndexField> IndexFieldList { get; } = new List<IndexField>();
     }
 }

@@ -1,7 +1,5 @@
 // Stand-in for the capture module's .NET automation API: the batch, document and folder objects
 // that the runtime host hands to scripts. In memory only; members are added as callers need them.
-using System.Collections.Generic;
-
 namespace Galtarix.Capture.CaptureModule.InteropServices
 {
     public interface IBatch
@@ -25,15 +23,13 @@ namespace Galtarix.Capture.CaptureModule.InteropServices
         public string Name { get; }
     }
 
-    /// <summary>A document of a batch with its index fields.</summary>
+    /// <summary>A document of a batch.</summary>
     public class Document : IDocument
     {
-        public List<IndexField> IndexFieldList { get; } = new List<IndexField>();
     }
 
-    /// <summary>A folder of a batch with its index fields.</summary>
+    /// <summary>A folder of a batch.</summary>
     public class Folder : IFolder
     {
-        public List<IndexField> IndexFieldList { get; } = new List<IndexField>();
     }
 }
