@@ -16,7 +16,7 @@ namespace Galtarix.Capture.ReportingCom
         /// </summary>
         public static string Format(string id)
         {
-            return new Guid(id).ToString("B");
+            return new Guid(id).ToString("B").ToUpperInvariant();
         }
 
         /// <summary>

@@ -29,9 +29,7 @@ namespace Galtarix.Capture.ReportingCom
         /// <returns>The Document that was added.</returns>
         public Interfaces.IDocument AddDocument(string id)
         {
-            // Unlike Document.Id and page ids, this id is passed on without CaptureObjectId
-            // normalisation.
-            var document = Galtarix.Reporting.Integration.Reporting.CreateDocument(id);
+            var document = Galtarix.Reporting.Integration.Reporting.CreateDocument(CaptureObjectId.Format(id));
             Implementation.Add(document);
             return new Document(document);
         }

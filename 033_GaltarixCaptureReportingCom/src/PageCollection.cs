@@ -20,7 +20,7 @@ public class PageCollection : Interfaces.IPageCollection {
   /// Each call creates a new reporting page and returns a fresh COM wrapper around it.
   /// </summary>
   public Interfaces.IPage AddPage(string id) {
-    var ret = Kr.Integration.Reporting.CreatePage(id);
+    var ret = Kr.Integration.Reporting.CreatePage(CaptureObjectId.Format(id));
     Implementation.Add(ret);
     return new Page(ret);
   }

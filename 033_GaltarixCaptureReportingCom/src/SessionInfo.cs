@@ -64,7 +64,8 @@ public class SessionInfo : Interfaces.ISessionInfo {
     }
 
     // set the flag to indicate if it is interactive or not
-    IsInteractive = System.Environment.UserInteractive;
+    // (Mono always answers false; a session with a display counts as interactive there)
+    IsInteractive = System.Environment.UserInteractive || !string.IsNullOrEmpty(System.Environment.GetEnvironmentVariable("DISPLAY"));
   }
 
   /// <summary>

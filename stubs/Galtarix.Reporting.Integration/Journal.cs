@@ -46,7 +46,7 @@ namespace Galtarix.Reporting.Integration
                 var time = DateTime.Now.ToString("s");
                 foreach (var e in entries)
                 {
-                    e.AddFirst(new XAttribute("Time", time));
+                    e.SetAttributeValue("Time", time);
                     doc.Root.Add(e);
                 }
                 doc.Save(path);

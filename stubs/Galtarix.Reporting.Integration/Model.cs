@@ -110,9 +110,9 @@ namespace Galtarix.Reporting.Integration
         public string ClassDescription { get; set; }
         public string Description { get; set; }
 
-        public XElement ToXml() => new XElement("BatchInfo", new XAttribute("Priority", Priority),
+        public XElement ToXml() => new XElement("BatchInfo",
             Journal.Attributes("Id", Id, "Name", Name, "Class", Class, "ClassDescription", ClassDescription,
-                "Description", Description));
+                "Description", Description), new XAttribute("Priority", Priority));
     }
 
     class BatchField : IBatchField
