@@ -33,7 +33,6 @@ public class ReportingComTests
         Assert.Equal("Main", info.SiteName);
 
         File.WriteAllText(Path.Combine(site, "Config", "ACConfig.xml"), "<ACConfig><Reporting Enable=\"0\"/></ACConfig>");
-        File.SetLastWriteTime(Path.Combine(site, "Config", "ACConfig.xml"), DateTime.Now.AddMinutes(1));
         info = Info("index.exe");
         Assert.False(info.ReportingEnabled);
         Assert.Equal(-1, info.SiteId);
