@@ -1,0 +1,168 @@
+' Stand-in for the capture engine's database library (Galtarix.IKdoLib): the database object.
+' Open() opens the SQLite file <ServerPath>/AdminDB/ACSystem.db (ServerPath from the product's
+' registry key); when the file is missing it is made from every db/*.sql file beside this
+' assembly, in name order. Stored procedures and named queries are rows of table KdoProcedure.
+Imports Microsoft.Win32
+Imports Mono.Data.Sqlite
+
+Namespace Galtarix.IKdoLib
+
+    Public Interface IKdoDatabase
+        Property ActivatePassword As String
+        ReadOnly Property IsOpen As Boolean
+        ReadOnly Property IsInTransaction As Boolean
+        Sub Open()
+        Sub Close()
+        Sub BeginTransaction()
+        Sub CommitTransaction()
+        Sub RollbackTransaction()
+        Function GetNewCommand(ByVal strCommand As String, ByVal eType As CommandType) As KdoCommand
+        Function OpenRecordset(ByVal strSQL As String) As KdoRecordset
+        Function OpenTableForInsert(ByVal strTable As String) As KdoRecordset
+        Function GetSemaphore(ByVal eType As SemaphoreType, ByVal strName As String) As IKdoSemaphore
+    End Interface
+
+    Public Interface KdoDatabase
+        Inherits IKdoDatabase
+    End Interface
+
+    Public Class KdoDatabaseClass
+        Implements KdoDatabase
+
+        Private Const cm_strProductKey As String = "Software\Galtarix Image Products\Ascent Capture\3.0"
+        Private m_strActivatePassword As String
+        Private m_oConnection As SqliteConnection
+        Private m_oTransaction As SqliteTransaction
+
+        ''' <summary>The caller's activation password, taken as given.</summary>
+        Public Property ActivatePassword As String Implements IKdoDatabase.ActivatePassword
+            Get
+                Return m_strActivatePassword
+            End Get
+            Set(ByVal value As String)
+                m_strActivatePassword = value
+            End Set
+        End Property
+
+        Public ReadOnly Property IsOpen As Boolean Implements IKdoDatabase.IsOpen
+            Get
+                Return m_oConnection IsNot Nothing
+            End Get
+        End Property
+
+        Public ReadOnly Property IsInTransaction As Boolean Implements IKdoDatabase.IsInTransaction
+            Get
+                Return m_oTransaction IsNot Nothing
+            End Get
+        End Property
+
+        ''' <summary>The database file of the site the registry points at.</summary>
+        Public Shared Function DatabaseFile() As String
+            Dim strServerPath As String = Nothing
+            Using oKey As RegistryKey = Registry.LocalMachine.OpenSubKey(cm_strProductKey)
+                If oKey IsNot Nothing Then strServerPath = CStr(oKey.GetValue("ServerPath"))
+            End Using
+            If String.IsNullOrEmpty(strServerPath) Then
+                Throw New InvalidOperationException("ServerPath is not set under HKLM\" & cm_strProductKey)
+            End If
+            Return Path.Combine(Path.Combine(strServerPath, "AdminDB"), "ACSystem.db")
+        End Function
+
+        Public Sub Open() Implements IKdoDatabase.Open
+            If m_oConnection IsNot Nothing Then Return
+            Dim strFile As String = DatabaseFile()
+            If Not File.Exists(strFile) Then CreateDatabase(strFile)
+            m_oConnection = Connect(strFile)
+        End Sub
+
+        Private Shared Function Connect(ByVal strFile As String) As SqliteConnection
+            Dim oConnection As New SqliteConnection("Data Source=" & strFile & ";Version=3;Default Timeout=30")
+            oConnection.Open()
+            Return oConnection
+        End Function
+
+        ''' <summary>Runs db/*.sql in name order into a new file, then moves it in place.</summary>
+        Private Shared Sub CreateDatabase(ByVal strFile As String)
+            Dim strDbFolder As String = Path.Combine(Path.GetDirectoryName(GetType(KdoDatabaseClass).Assembly.Location), "db")
+            Directory.CreateDirectory(Path.GetDirectoryName(strFile))
+            Dim strNew As String = strFile & "." & Guid.NewGuid().ToString("N")
+            Using oConnection As SqliteConnection = Connect(strNew)
+                Dim astrFiles As String() = Directory.GetFiles(strDbFolder, "*.sql")
+                Array.Sort(astrFiles, StringComparer.Ordinal)
+                For Each strSqlFile As String In astrFiles
+                    Using oCommand As New SqliteCommand(File.ReadAllText(strSqlFile), oConnection)
+                        oCommand.ExecuteNonQuery()
+                    End Using
+                Next
+            End Using
+            Try
+                File.Move(strNew, strFile)
+            Catch ex As IOException
+                ' Another process made it first.
+                File.Delete(strNew)
+            End Try
+        End Sub
+
+        Public Sub Close() Implements IKdoDatabase.Close
+            If m_oTransaction IsNot Nothing Then RollbackTransaction()
+            If m_oConnection IsNot Nothing Then
+                m_oConnection.Dispose()
+                m_oConnection = Nothing
+            End If
+        End Sub
+
+        Public Sub BeginTransaction() Implements IKdoDatabase.BeginTransaction
+            m_oTransaction = Connection.BeginTransaction()
+        End Sub
+
+        Public Sub CommitTransaction() Implements IKdoDatabase.CommitTransaction
+            m_oTransaction.Commit()
+            m_oTransaction = Nothing
+        End Sub
+
+        Public Sub RollbackTransaction() Implements IKdoDatabase.RollbackTransaction
+            m_oTransaction.Rollback()
+            m_oTransaction = Nothing
+        End Sub
+
+        Public Function GetNewCommand(ByVal strCommand As String, ByVal eType As CommandType) As KdoCommand Implements IKdoDatabase.GetNewCommand
+            Return New KdoCommandClass(Me, strCommand, eType)
+        End Function
+
+        Public Function OpenRecordset(ByVal strSQL As String) As KdoRecordset Implements IKdoDatabase.OpenRecordset
+            Return New KdoRecordsetClass(Me, NewSqlCommand(strSQL), Nothing)
+        End Function
+
+        ''' <summary>An empty recordset of the table's columns, for AddNew and Update.</summary>
+        Public Function OpenTableForInsert(ByVal strTable As String) As KdoRecordset Implements IKdoDatabase.OpenTableForInsert
+            Return New KdoRecordsetClass(Me, NewSqlCommand("SELECT * FROM [" & strTable & "] WHERE 0"), strTable)
+        End Function
+
+        Public Function GetSemaphore(ByVal eType As SemaphoreType, ByVal strName As String) As IKdoSemaphore Implements IKdoDatabase.GetSemaphore
+            Return New KdoSemaphoreClass(Me, strName)
+        End Function
+
+        Friend ReadOnly Property Connection As SqliteConnection
+            Get
+                If m_oConnection Is Nothing Then Throw New InvalidOperationException("The database is not open.")
+                Return m_oConnection
+            End Get
+        End Property
+
+        ''' <summary>A command on this connection, in the open transaction if there is one.</summary>
+        Friend Function NewSqlCommand(ByVal strSQL As String) As SqliteCommand
+            Dim oCommand As New SqliteCommand(strSQL, Connection)
+            oCommand.Transaction = m_oTransaction
+            Return oCommand
+        End Function
+
+        ''' <summary>The SQL text that the database holds under a procedure or query name, else Nothing.</summary>
+        Friend Function ProcedureText(ByVal strName As String) As String
+            Using oCommand As SqliteCommand = NewSqlCommand("SELECT Body FROM KdoProcedure WHERE Name = @Name")
+                oCommand.Parameters.AddWithValue("@Name", strName)
+                Return TryCast(oCommand.ExecuteScalar(), String)
+            End Using
+        End Function
+    End Class
+
+End Namespace
