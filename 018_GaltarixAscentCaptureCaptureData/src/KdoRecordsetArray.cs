@@ -65,7 +65,8 @@ namespace Galtarix.AscentCapture.CaptureDataObjectsCom
 		public void Dispose()
 		{
 			foreach (IKdoRecordset item in _list)
-				Marshal.ReleaseComObject(item);
+				if (Marshal.IsComObject(item))
+					Marshal.ReleaseComObject(item);
 			m_bIsDisposed = true;
 		}
 
