@@ -121,14 +121,11 @@ namespace Galtarix.ACIS.IDTranslation
                 // If everything worked, commits
                 oDatabase.CommitTransaction();
 
-                // Save in cache
-                if (!m_AcisBCIdMaps.IsSameBatchDefGuid(strBatchDefGuid))
-                {
-                    // The caller's collection is stored as it is, so later changes to it by the
-                    // caller also show in the cache.
-                    m_AcisBCIdMaps.AcisMapInfoCollection = oAcisMapInfoCollection;
-                    m_AcisBCIdMaps.BatchDefGuid = strBatchDefGuid;
-                }
+                // Save in cache, also over a cached look-up of the same GUID.
+                // The caller's collection is stored as it is, so later changes to it by the
+                // caller also show in the cache.
+                m_AcisBCIdMaps.AcisMapInfoCollection = oAcisMapInfoCollection;
+                m_AcisBCIdMaps.BatchDefGuid = strBatchDefGuid;
             }
             catch (Exception oEx)
             {
@@ -323,7 +320,8 @@ namespace Galtarix.ACIS.IDTranslation
                 }
                 // Releases the runtime callable wrapper now rather than waiting for garbage
                 // collection.
-                Marshal.ReleaseComObject(oDatabase);
+                if (Marshal.IsComObject(oDatabase))
+                    Marshal.ReleaseComObject(oDatabase);
                 oDatabase = null;
             }
         }
@@ -335,7 +333,8 @@ namespace Galtarix.ACIS.IDTranslation
                 // Unlike the database close, a failure here is not caught, so it escapes the
                 // finally block and replaces any exception being thrown.
                 oRecordset.Close();
-                Marshal.ReleaseComObject(oRecordset);
+                if (Marshal.IsComObject(oRecordset))
+                    Marshal.ReleaseComObject(oRecordset);
                 oRecordset = null;
             }
         }

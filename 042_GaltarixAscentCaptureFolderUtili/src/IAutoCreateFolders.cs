@@ -2,7 +2,7 @@ using System;
 using System.Data.SqlClient;
 using Galtarix.IKdoLib;
 using System.Runtime.InteropServices;
-using SystemX.Log;
+using Galtarix.RENLETEC.Log;
 using Galtarix.CaptureDataObjects;
 
 namespace Galtarix.AscentCapture.FolderUtility {

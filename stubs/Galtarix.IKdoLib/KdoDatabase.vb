@@ -1,7 +1,7 @@
 ' Stand-in for the capture engine's database library (Galtarix.IKdoLib): the database object.
 ' Open() opens the SQLite file <ServerPath>/AdminDB/ACSystem.db (ServerPath from the product's
-' registry key); when the file is missing it is made from every db/*.sql file beside this
-' assembly, in name order. Stored procedures and named queries are rows of table KdoProcedure.
+' registry key), made from the db/*.sql files beside this assembly, in name order. Stored
+' procedures and named queries are rows of table KdoProcedure.
 Imports Microsoft.Win32
 Imports Mono.Data.Sqlite
 
@@ -71,35 +71,38 @@ Namespace Galtarix.IKdoLib
         Public Sub Open() Implements IKdoDatabase.Open
             If m_oConnection IsNot Nothing Then Return
             Dim strFile As String = DatabaseFile()
-            If Not File.Exists(strFile) Then CreateDatabase(strFile)
-            m_oConnection = Connect(strFile)
+            Directory.CreateDirectory(Path.GetDirectoryName(strFile))
+            m_oConnection = New SqliteConnection("Data Source=" & strFile & ";Version=3;Default Timeout=30")
+            m_oConnection.Open()
+            ApplyDbFiles()
         End Sub
 
-        Private Shared Function Connect(ByVal strFile As String) As SqliteConnection
-            Dim oConnection As New SqliteConnection("Data Source=" & strFile & ";Version=3;Default Timeout=30")
-            oConnection.Open()
-            Return oConnection
-        End Function
-
-        ''' <summary>Runs db/*.sql in name order into a new file, then moves it in place.</summary>
-        Private Shared Sub CreateDatabase(ByVal strFile As String)
+        ''' <summary>
+        ''' Runs each db/*.sql file beside this assembly that the database has not run yet, in name
+        ''' order, and records it in table KdoDbFile; a new database gets them all.
+        ''' </summary>
+        Private Sub ApplyDbFiles()
             Dim strDbFolder As String = Path.Combine(Path.GetDirectoryName(GetType(KdoDatabaseClass).Assembly.Location), "db")
-            Directory.CreateDirectory(Path.GetDirectoryName(strFile))
-            Dim strNew As String = strFile & "." & Guid.NewGuid().ToString("N")
-            Using oConnection As SqliteConnection = Connect(strNew)
-                Dim astrFiles As String() = Directory.GetFiles(strDbFolder, "*.sql")
-                Array.Sort(astrFiles, StringComparer.Ordinal)
+            Dim astrFiles As String() = Directory.GetFiles(strDbFolder, "*.sql")
+            Array.Sort(astrFiles, StringComparer.Ordinal)
+            BeginTransaction()
+            Try
+                Using oCommand As SqliteCommand = NewSqlCommand("CREATE TABLE IF NOT EXISTS KdoDbFile (Name TEXT PRIMARY KEY)")
+                    oCommand.ExecuteNonQuery()
+                End Using
                 For Each strSqlFile As String In astrFiles
-                    Using oCommand As New SqliteCommand(File.ReadAllText(strSqlFile), oConnection)
+                    Using oCommand As SqliteCommand = NewSqlCommand("INSERT OR IGNORE INTO KdoDbFile (Name) VALUES (@Name)")
+                        oCommand.Parameters.AddWithValue("@Name", Path.GetFileName(strSqlFile))
+                        If oCommand.ExecuteNonQuery() = 0 Then Continue For
+                    End Using
+                    Using oCommand As SqliteCommand = NewSqlCommand(File.ReadAllText(strSqlFile))
                         oCommand.ExecuteNonQuery()
                     End Using
                 Next
-            End Using
-            Try
-                File.Move(strNew, strFile)
-            Catch ex As IOException
-                ' Another process made it first.
-                File.Delete(strNew)
+                CommitTransaction()
+            Catch
+                Close()
+                Throw
             End Try
         End Sub
 
