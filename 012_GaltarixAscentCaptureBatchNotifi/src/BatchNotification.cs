@@ -958,7 +958,7 @@ namespace Galtarix.AscentCapture.BatchNotification
 				{
 					if (strKey.CompareTo("silent") == 0 || strKey.CompareTo("s") == 0)
 					{
-						strService = "/s ";
+						strService += "/s ";
 					}
 					else if (strKey.CompareTo("server") == 0)
 					{

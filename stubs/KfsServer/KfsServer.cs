@@ -1,7 +1,7 @@
 // Stand-in for the KFS notification web service (NotificationService, SOAP operation
 // sendNotification) that part 012 sends batch notifications to. It listens on 127.0.0.1,
 // records each notification it receives and answers with an empty sendNotificationResponse.
-// Run alone: ./run.sh KfsServer <port> [path] prints each notification as it arrives.
+// Run alone: ./run.sh KfsServer <port> [path] prints each notification as it arrives (Ctrl-C ends).
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -60,7 +60,6 @@ namespace KfsServer
                 context.Response.ContentLength64 = answer.Length;
                 context.Response.OutputStream.Write(answer, 0, answer.Length);
                 context.Response.Close();
-                foreach (string n in notifications) Console.WriteLine("KFS received: " + n);
                 m_arrived.Release();
             }
         }
@@ -95,10 +94,15 @@ namespace KfsServer
 
         static void Main(string[] args)
         {
-            using (new KfsServer(int.Parse(args[0]), args.Length > 1 ? args[1] : "/KFS/axis2/services/NotificationService"))
+            using (var server = new KfsServer(int.Parse(args[0]), args.Length > 1 ? args[1] : "/KFS/axis2/services/NotificationService"))
             {
-                Console.WriteLine("KFS notification service listening; Enter ends.");
-                Console.ReadLine();
+                Console.WriteLine("KFS notification service listening");
+                for (int seen = 0; ; )
+                {
+                    server.WaitForRequest(-1);
+                    List<string> received = server.Received;
+                    for (; seen < received.Count; seen++) Console.WriteLine("KFS received: " + received[seen]);
+                }
             }
         }
     }
