@@ -1,0 +1,159 @@
+using System;
+using System.Diagnostics;
+using System.IO;
+using System.Linq;
+using System.Net;
+using System.Net.Sockets;
+using System.Threading;
+using CaptureHost;
+using Galtarix.AscentCapture.BatchNotification;
+using Galtarix.RENLETEC.Configuration;
+using Microsoft.Win32;
+using Xunit;
+
+public class BatchNotificationTests
+{
+    static int FreePort()
+    {
+        var oListener = new TcpListener(IPAddress.Loopback, 0);
+        oListener.Start();
+        int nPort = ((IPEndPoint)oListener.LocalEndpoint).Port;
+        oListener.Stop();
+        return nPort;
+    }
+
+    /// <summary>Starts ./run.sh CaptureHost with its own site and registry (one "machine" each).</summary>
+    static Process Host(string strArgs)
+    {
+        var oInfo = new ProcessStartInfo("sh", Path.Combine(TestSite.RepoRoot, "run.sh") + " CaptureHost " + strArgs)
+        { UseShellExecute = false, RedirectStandardOutput = true };
+        oInfo.EnvironmentVariables["RUN_DIR"] = Path.Combine(Path.GetTempPath(), "bns-" + Guid.NewGuid().ToString("N"));
+        return Process.Start(oInfo);
+    }
+
+    // 012a: a workstation host registers with the server host; a Batch Available event raised from
+    // a third station reaches the server, which fans it out to the workstation's process event.
+    [Fact]
+    public void ServerFansBatchAvailableOutToRegisteredWorkstation()
+    {
+        string strPort = FreePort().ToString();
+        string strWorkstation = Dns.GetHostAddresses(Dns.GetHostName()).First(a => a.AddressFamily == AddressFamily.InterNetwork).ToString();
+        Process oServer = Host("bns-service " + strPort + " --server-role --bind 127.0.0.2 --seconds 12");
+        Process oStation = Host("bns-service " + strPort + " --server 127.0.0.2 --bind " + strWorkstation + " --pid 4242 --seconds 9");
+        for (int i = 0; i < 3; i++)
+        {
+            Thread.Sleep(2000);
+            Process oRaise = Host("bns-raise " + strPort + " 4242 127.0.0.2");
+            oRaise.WaitForExit();
+        }
+        string strStation = oStation.StandardOutput.ReadToEnd();
+        oServer.WaitForExit();
+        Assert.Contains("BatchAvailable 4242", strStation);
+    }
+
+    /// <summary>This test process as the server host: the service installed, Init and Start, its channel open.</summary>
+    static readonly Lazy<string> s_strLocalServerPort = new Lazy<string>(() =>
+    {
+        TestSite.Create();
+        string strPort = FreePort().ToString();
+        Program.InstallService(null, false);
+        Program.SetServiceHostSettings(strPort, true);
+        Program.StartService(Program.BatchNotificationKey, null, new ServiceUtil());
+        return strPort;
+    });
+
+    // 012b: a capture module's BatchNotifier gets BatchAvailable after it raises the event for its process.
+    [Fact]
+    public void BatchNotifierRaisesAndReceivesBatchAvailable()
+    {
+        Assert.NotNull(s_strLocalServerPort.Value);
+        using (var oNotifier = new BatchNotifier())
+        {
+            var oArrived = new ManualResetEvent(false);
+            oNotifier.BatchAvailableEventHandler += () => oArrived.Set();
+            oNotifier.EnableBatchNotificationEvents(5151, 60000);
+            oNotifier.RaiseBatchAvailableEvent(5151);
+            Assert.True(oArrived.WaitOne(10000));
+            oNotifier.DisableBatchNotificationEvents();
+        }
+    }
+
+    const string KfsPath = "/KFS/axis2/services/NotificationService";
+    static readonly string FailureLog = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "Galtarix", "Front Office Server", "notify.txt");
+    static string SampleNotification { get { return File.ReadAllText(Path.Combine(TestSite.RepoRoot, "stubs", "KfsServer", "SampleNotification.xml")); } }
+
+    /// <summary>A site whose ACConfig points KFS notifications at this machine; the notifier reads it once.</summary>
+    static readonly Lazy<int> s_nKfsPort = new Lazy<int>(() =>
+    {
+        string strSite = TestSite.Create();
+        int nPort = FreePort();
+        File.WriteAllText(Path.Combine(strSite, "Config", "ACConfig.xml"),
+            "<ACConfig><KFSNotification><KFSService Host=\"127.0.0.1\" Protocol=\"http\" Port=\"" + nPort + "\" Path=\"" + KfsPath + "\" />" +
+            "<RetryCount>1</RetryCount></KFSNotification></ACConfig>");
+        Assert.NotNull(KFSNotifier.Instance);
+        return nPort;
+    });
+
+    // 012c: the notification for the reason, with the macros expanded, reaches the KFS service named in ACConfig.
+    [Fact]
+    public void KfsNotificationCarriesExpandedMacros()
+    {
+        int nPort = s_nKfsPort.Value;
+        File.Delete(FailureLog);
+        using (var oServer = new KfsServer.KfsServer(nPort, KfsPath))
+        {
+            var oNotifier = new BatchNotifier();
+            oNotifier.KFSSetNotificationXML(SampleNotification);
+            string[] aKeys, aValues;
+            oNotifier.KFSGetMacros(out aKeys, out aValues);
+            Assert.Equal(new[] { "Batch", "Batch" }, aKeys);
+            Assert.Equal(new[] { "{Batch Name}", "{Batch Name}" }, aValues);
+            oNotifier.KFSSetMacroValues(aKeys, aValues, new[] { "B42", "B42" });
+            oNotifier.KFSBatchNotify("BatchReady");
+            oNotifier.KFSShutdown();
+            Assert.Equal(new[] { "1 BatchReady: Batch=B42; Queue=Validation" }, oServer.Received);
+        }
+    }
+
+    // After RetryCount failed sends, notifications are dropped until the back-off period has passed.
+    [Fact]
+    public void KfsSendFailureBacksOffLaterNotifications()
+    {
+        int nPort = s_nKfsPort.Value;
+        File.Delete(FailureLog);
+        var oNotifier = new BatchNotifier();
+        oNotifier.KFSSetNotificationXML(SampleNotification);
+        oNotifier.KFSBatchNotify("BatchReady");
+        oNotifier.KFSShutdown();
+        Assert.True(File.Exists(FailureLog));
+        using (var oServer = new KfsServer.KfsServer(nPort, KfsPath))
+        {
+            oNotifier.KFSBatchNotify("BatchReady");
+            oNotifier.KFSShutdown();
+            Assert.Empty(oServer.Received);
+        }
+        File.Delete(FailureLog);
+    }
+
+    // 012d: the installer registers the service (disabled) and the server name, runs InstSvc; uninstall undoes both.
+    [Fact]
+    public void InstallerWritesServiceKeysAndRunsInstSvc()
+    {
+        string strSite = TestSite.Create();
+        Program.InstallService("srv01", false);
+        using (RegistryKey oKey = Registry.LocalMachine.OpenSubKey(Program.ServiceRootKey + "\\" + Program.BatchNotificationKey))
+        {
+            Assert.Equal(0, oKey.GetValue("Enabled"));
+            Assert.Equal("BatchNotification.dll", oKey.GetValue("Assembly Name"));
+        }
+        Assert.Equal("srv01", AscentInfo.GetRegistrySetting("ServerName", ""));
+        Program.InstallService(null, true);
+        Assert.Null(AscentInfo.GetRegistrySetting("ServerName", null));
+        string[] aCalls = File.ReadAllLines(Path.Combine(strSite, "Local", "InstSvc.log"));
+        Assert.Equal(2, aCalls.Length);
+        Assert.StartsWith(@"InstSvc /k BatchNotification\Batch Notification Service ", aCalls[0]);
+        Assert.Contains("/s", aCalls[0]);
+        Assert.Contains("/n", aCalls[0]);
+        Assert.EndsWith("/s /d", aCalls[1]);
+    }
+}
