@@ -66,7 +66,8 @@ public class BatchNotificationTests
     [Fact]
     public void BatchNotifierRaisesAndReceivesBatchAvailable()
     {
-        Assert.NotNull(s_strLocalServerPort.Value);
+        Program.SetServiceHostSettings(s_strLocalServerPort.Value, true);
+        TestSite.Create();
         using (var oNotifier = new BatchNotifier())
         {
             var oArrived = new ManualResetEvent(false);
@@ -76,6 +77,23 @@ public class BatchNotificationTests
             Assert.True(oArrived.WaitOne(10000));
             oNotifier.DisableBatchNotificationEvents();
         }
+    }
+
+    // A raise that cannot reach the server is logged, not thrown at the capture module; with
+    // DisableBatchNotification set in ACConfig the notifier does not call the server at all.
+    [Fact]
+    public void RaiseIsLoggedWhenServerUnreachableAndSkippedWhenDisabled()
+    {
+        Assert.NotNull(s_strLocalServerPort.Value);
+        string strSite = TestSite.Create();
+        Program.SetServiceHostSettings(FreePort().ToString(), false);
+        new BatchNotifier().RaiseBatchAvailableEvent(1);
+        string strLog = Path.Combine(strSite, "Logs", "ERR_" + DateTime.Now.ToString("yyMM") + ".TXT");
+        Assert.Contains("could not be raised", File.ReadAllText(strLog));
+        File.Delete(strLog);
+        File.WriteAllText(Path.Combine(strSite, "Config", "ACConfig.xml"), "<ACConfig><DisableBatchNotification>1</DisableBatchNotification></ACConfig>");
+        new BatchNotifier().RaiseBatchAvailableEvent(1);
+        Assert.False(File.Exists(strLog));
     }
 
     const string KfsPath = "/KFS/axis2/services/NotificationService";
