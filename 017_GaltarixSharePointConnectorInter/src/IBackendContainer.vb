@@ -15,5 +15,6 @@ Public Interface IBackendContainer
         Library = 16
         Folder = 256
         DocumentSet = 4096
+        FieldCollection = 65536
     End Enum
 End Interface

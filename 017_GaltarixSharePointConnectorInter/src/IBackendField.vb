@@ -43,5 +43,21 @@ Public Interface IBackendField
         MultiChoice
         LookupMulti
         Counter
+        ' Other names of the members above, as the connector and its callers use them.
+        Choice = SingleChoice
+        StringEnum = SingleChoice
+        MetadataSingleChoice = SingleChoice
+        ChoiceMulti = MultiChoice
+        MultiValueChoice = MultiChoice
+        MultiLookup = LookupMulti
+        MetadataTaxonomy = Taxonomy
+        MetadataTerm = Taxonomy
+        Managed = Taxonomy
+        MultiTaxonomy = TaxonomyMulti
+        KeywordsTaxonomy = TaxonomyMulti
+        MetadataTermMulti = TaxonomyMulti
+        typeDateTime = DateTime
+        BooleanYesNo = Bool
+        BooleanCheck = Bool
     End Enum
 End Interface

@@ -41,5 +41,15 @@ Public Interface IExternalField
     ''' Called when information about a field should be displayed inside a dialog
     ''' </summary>
     Function ShowProperties() As Boolean
+
+    ''' <summary>
+    ''' Whether the field's values can be offered in a dropdown.
+    ''' </summary>
+    ReadOnly Property SupportsDropdown()
+
+    ''' <summary>
+    ''' Whether values outside the field's own set are allowed.
+    ''' </summary>
+    ReadOnly Property AllowsFillIn() As Boolean
 End Interface
 End Namespace

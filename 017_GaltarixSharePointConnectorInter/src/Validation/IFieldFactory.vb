@@ -32,5 +32,10 @@ Public Interface IFieldFactory
     ''' <param name="oFieldCol">Collection of substitutable fields (see
     ''' explanation of parameters for SubstitutableValues()</param>
     Function DoSubstitution(ByRef oDataCol As Hashtable, ByRef oFieldCol As Generic.Dictionary(Of Integer, IExternalField)) As Boolean
+
+    ''' <summary>
+    ''' Called to create the field of the named column of a library without a dialog.
+    ''' </summary>
+    Function Create(ByVal siteUrl As String, ByVal library As String, ByVal columnName As String) As IExternalField
 End Interface
 End Namespace
