@@ -14,9 +14,9 @@ namespace Galtarix.AscentCapture.AdminDataSubstitution
 
         public void Dispose()
         {
-            // Null is skipped so disposing is harmless; ReleaseComObject only decrements the
-            // runtime wrapper's reference count.
-            if (comObject != null) Marshal.ReleaseComObject(comObject);
+            // Null and plain .NET objects are skipped so disposing is harmless; ReleaseComObject
+            // only decrements the runtime wrapper's reference count.
+            if (comObject != null && Marshal.IsComObject(comObject)) Marshal.ReleaseComObject(comObject);
         }
     }
 }

@@ -21,7 +21,7 @@ using Microsoft.Win32;
 
 namespace Galtarix.AscentCapture.AdminDataSubstitution
 {
-    public class PathSubstitutions
+    public partial class PathSubstitutions
     {
 
         internal class SubstitutionField
@@ -868,6 +868,7 @@ namespace Galtarix.AscentCapture.AdminDataSubstitution
                     KdoRecordset oKdoRecordset = oKdoCommand.OpenRecordset();
                     using (KcRecordset kdoRs = new KcRecordset(ref oKdoRecordset))
                     {
+                        oKdoRecordset.Table = "BatchDef";
                         this.SubstituteValues(oKdoRecordset, new SubstitutionField[] { new SubstitutionField("ImageDir") });
 
                         oKdoRecordset.Close();
@@ -1367,8 +1368,7 @@ namespace Galtarix.AscentCapture.AdminDataSubstitution
         }
 
         /// <summary>
-        /// Sets the Value of the external field data row for this field definition. The recordset's
-        /// Update is never called here.
+        /// Sets and updates the Value of the external field data row for this field definition.
         /// </summary>
         private void UpdateExternalField(IKdoDatabase oKdoDatabase, Int32 nFieldDefId, String strExternalFileToXml)
         {
@@ -1388,6 +1388,7 @@ namespace Galtarix.AscentCapture.AdminDataSubstitution
                     while (!oKdoRecordset.EOF)
                     {
                         oKdoRecordset.set_FieldValue("Value", strExternalFileToXml);
+                        oKdoRecordset.Update();
                         oKdoRecordset.MoveNext();
                     }
                     oKdoRecordset.Close();

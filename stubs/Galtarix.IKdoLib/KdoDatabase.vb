@@ -20,6 +20,7 @@ Namespace Galtarix.IKdoLib
         Function OpenRecordset(ByVal strSQL As String) As KdoRecordset
         Function OpenTableForInsert(ByVal strTable As String) As KdoRecordset
         Function GetSemaphore(ByVal eType As SemaphoreType, ByVal strName As String) As IKdoSemaphore
+        Function FormatCommandValue(ByVal strTable As String, ByVal strColumn As String, ByVal vValue As Object, ByVal oCommand As KdoCommand) As String
     End Interface
 
     Public Interface KdoDatabase
@@ -165,6 +166,16 @@ Namespace Galtarix.IKdoLib
                 oCommand.Parameters.AddWithValue("@Name", strName)
                 Return TryCast(oCommand.ExecuteScalar(), String)
             End Using
+        End Function
+
+        ''' <summary>
+        ''' The value of a column for the text of oCommand: it becomes a parameter of the command, and
+        ''' the text takes the parameter's name.
+        ''' </summary>
+        Public Function FormatCommandValue(ByVal strTable As String, ByVal strColumn As String, ByVal vValue As Object, ByVal oCommand As KdoCommand) As String Implements IKdoDatabase.FormatCommandValue
+            Dim strName As String = "v" & Guid.NewGuid().ToString("N")
+            oCommand.AddParameter(strName, vValue, 0)
+            Return "@" & strName
         End Function
     End Class
 
