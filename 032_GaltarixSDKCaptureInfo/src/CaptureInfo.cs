@@ -1,7 +1,7 @@
 namespace Galtarix.SDK.CaptureInfo
 {
     using Galtarix.AbsDB;
-    using Galtarix.RENLETEC.Interop;
+    using ComDisposer = Galtarix.AscentCapture.AdminDataSubstitution.ComDisposer;
     using Microsoft.VisualBasic;
     using Microsoft.VisualBasic.CompilerServices;
     using System.Threading;
