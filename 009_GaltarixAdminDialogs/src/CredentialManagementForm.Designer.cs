@@ -4,7 +4,7 @@ using System.Windows.Forms;
 
 using Galtarix.AbsDB;
 using Galtarix.RENLETEC.Configuration;
-using Galtarix.RENLETEC.Interop;
+using ComDisposer = Galtarix.AscentCapture.AdminDataSubstitution.ComDisposer;
 using Galtarix.TAPCommon.TAPEncryption;
 using Galtarix.IKdoLib;
 using Galtarix.ReleaseLib;
@@ -27,7 +27,7 @@ namespace Galtarix.AdminDialogs
             {
                 components.Dispose();
             }
-            if (m_oDatabase != null)
+            if (m_oDatabase != null && System.Runtime.InteropServices.Marshal.IsComObject(m_oDatabase))
             {
                 System.Runtime.InteropServices.Marshal.ReleaseComObject(m_oDatabase);
                 m_oDatabase = null;

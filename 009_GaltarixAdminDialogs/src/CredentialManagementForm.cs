@@ -4,7 +4,7 @@ using System.Windows.Forms;
 
 using Galtarix.AbsDB;
 using Galtarix.RENLETEC.Configuration;
-using Galtarix.RENLETEC.Interop;
+using ComDisposer = Galtarix.AscentCapture.AdminDataSubstitution.ComDisposer;
 using Galtarix.TAPCommon.TAPEncryption;
 using Galtarix.IKdoLib;
 using Galtarix.ReleaseLib;
