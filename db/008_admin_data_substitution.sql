@@ -45,6 +45,7 @@ INSERT INTO ReleaseSetup (RelSetupID, BatchDefID, DocDefID, RelScriptID, Name, U
    '', '', '', '');
 INSERT INTO ReleaseLink (RelSetupID, Source, SourceType, Destination) VALUES
   (1, '\\OLDSRV\Archive', 1, 'Archive Path'),
+  (2, 'Amount', 0, 'AMOUNT'),
   (3, '\\OLDSRV', 1, 'Default Storage Folder#1#1'),
   (3, 'Letters', 1, 'Default Storage Folder#2#1');
 INSERT INTO CustomProperty (RelSetupID, Name, Value, PathSubstitution) VALUES

@@ -658,12 +658,10 @@ namespace Galtarix.AdminDialogs
         }
 
         /// <summary>
-        /// Replaces m_oExportCredentialsCol with the history rows of one batch class. When called
-        /// inside a loop, only the last batch class read is kept.
+        /// Adds the history rows of one batch class to m_oExportCredentialsCol.
         /// </summary>
         private void LoadExportCredentials(string strBatchClassName)
         {
-            m_oExportCredentialsCol.Clear();
             KdoCommand oKdoCmd = (KdoCommand)m_oDatabase.GetNewCommand("#", CommandType.ctQuery);
             using (new ComDisposer(oKdoCmd))
             {
@@ -707,6 +705,7 @@ namespace Galtarix.AdminDialogs
 
             m_oDicReleaseData.Clear();
             m_oOldBCNames.Clear();
+            m_oExportCredentialsCol.Clear();
 
             try
             {
