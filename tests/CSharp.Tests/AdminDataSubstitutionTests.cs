@@ -1,0 +1,139 @@
+using System;
+using System.IO;
+using System.Linq;
+using System.Windows.Forms;
+using Galtarix.AscentCapture.AdminDataSubstitution;
+using Galtarix.AscentCapture.AdminDataSubstitutionCom;
+using Galtarix.IKdoLib;
+using Galtarix.RENLETEC.Error;
+using Xunit;
+
+// The site's database holds batch classes 1 (Invoices) and 2 (Letters); its ACConfig the rules
+// \\OLDSRV\Images\Invoices -> \\NEWSRV\Images\Invoices, regex ^\\\\OLDSRV\\(.*)$ -> \\NEWSRV\$1, DSN=OldDb -> DSN=NewDb.
+public class AdminDataSubstitutionTests
+{
+    internal static IKdoDatabase OpenSiteDatabase()
+    {
+        IKdoDatabase db = new KdoDatabaseClass();
+        db.Open();
+        return db;
+    }
+
+    internal static string Value(IKdoDatabase db, string sql, object id)
+    {
+        KdoCommand command = db.GetNewCommand(sql, CommandType.kdoCmdSQLText);
+        command.AddParameter("id", id, 0);
+        IKdoRecordset rs = command.OpenRecordset();
+        return rs.EOF ? null : rs.get_FieldValueString(0);
+    }
+
+    /// <summary>Runs steps once a form of type T is shown (from the modal loop of whoever shows it).</summary>
+    internal static void WhenShown<T>(Action<T> steps) where T : Form
+    {
+        var timer = new Timer { Interval = 100 };
+        timer.Tick += (s, e) =>
+        {
+            var form = Application.OpenForms.OfType<T>().FirstOrDefault(f => f.Visible);
+            if (form == null) return;
+            timer.Dispose();
+            steps(form);
+        };
+        timer.Start();
+    }
+
+    // 008a: image folder, release directories (also one built from default-storage links), connect
+    // string, custom property and text-constant link are rewritten by exact and regex rules.
+    [Fact]
+    public void DoSubstitutionsRewritesTheBatchClassValues()
+    {
+        TestSite.Create();
+        var db = OpenSiteDatabase();
+        var substitutions = new Galtarix.AscentCapture.AdminDataSubstitution.PathSubstitutions();
+        substitutions.DoSubstitutions(db, 1);
+        substitutions.DoSubstitutions(db, 2);
+
+        Assert.Equal(@"\\NEWSRV\Images\Invoices", Value(db, "SELECT ImageDir FROM BatchDef WHERE BatchDefID = @id", 1));
+        Assert.Equal(@"C:\Images\Letters", Value(db, "SELECT ImageDir FROM BatchDef WHERE BatchDefID = @id", 2));
+        Assert.Equal(@"\\NEWSRV\Release", Value(db, "SELECT ReleaseDir FROM ReleaseSetup WHERE RelSetupID = @id", 1));
+        Assert.Equal("DSN=NewDb", Value(db, "SELECT ConnectString FROM ReleaseSetup WHERE RelSetupID = @id", 2));
+        Assert.Equal(@"\\NEWSRV\Index", Value(db, "SELECT Value FROM CustomProperty WHERE Name = @id", "Index Folder"));
+        Assert.Equal(@"\\NEWSRV\Archive", Value(db, "SELECT Source FROM ReleaseLink WHERE Destination = @id", "Archive Path"));
+        Assert.Equal(@"\\NEWSRV\Letters|Default Storage Folder#1#1", Value(db,
+            "SELECT group_concat(Source || '|' || Destination) FROM ReleaseLink WHERE RelSetupID = @id", 3));
+        db.Close();
+    }
+
+    // 008b: the review dialog lists each value with where it is used; a new value typed in becomes
+    // a Replace rule of ACConfig and is applied with the configured ones.
+    [Fact]
+    public void ReviewDialogListsValuesAndSavesNewRules()
+    {
+        var site = TestSite.Create();
+        string[] rows = null;
+        string letters = null;
+        WhenShown<DataSubstitutionForm>(form =>
+        {
+            var grid = (DataGridView)form.Controls.Find("dataGridViewListPaths", true)[0];
+            rows = grid.Rows.Cast<DataGridViewRow>().Select(r => r.Cells[0].Value + " => " + r.Cells[1].Value).ToArray();
+            var d = form.m_oDicDescription["DSN=OldDb"].Single();
+            letters = d.m_strType + "|" + d.m_strBatchClass + "|" + d.m_strConnectorName + "|" + d.m_strProperty;
+            grid.Rows.Cast<DataGridViewRow>().Single(r => (string)r.Cells[0].Value == @"C:\Images\Letters").Cells[1].Value = @"D:\Images\Letters";
+            ((Button)form.Controls.Find("btnSave", true)[0]).PerformClick();
+        });
+        var db = OpenSiteDatabase();
+        new Galtarix.AscentCapture.AdminDataSubstitution.PathSubstitutions().DoSubstitutionsEx(db, new[] { 1, 2 }, 2, true);
+
+        Assert.Contains(@"\\OLDSRV\Letters => \\NEWSRV\Letters", rows);
+        Assert.Contains(@"C:\Images\Letters => ", rows);
+        Assert.Equal("Release Setup|Invoices|Database Export|ConnectString", letters);
+        Assert.Contains(@"<Replace Old=""C:\Images\Letters"" New=""D:\Images\Letters"" />", File.ReadAllText(Path.Combine(site, "Config", "ACConfig.xml")));
+        Assert.Equal(@"D:\Images\Letters", Value(db, "SELECT ImageDir FROM BatchDef WHERE BatchDefID = @id", 2));
+        Assert.Equal(@"\\NEWSRV\Images\Invoices", Value(db, "SELECT ImageDir FROM BatchDef WHERE BatchDefID = @id", 1));
+        db.Close();
+    }
+
+    // 008c through 038: exact rules match in any case before regex rules; XML Connection and
+    // Workgroup attributes equal to a rule's Old value are replaced, others kept.
+    [Fact]
+    public void ComFacePassesSubstitutionXmlSubstitutionAndHasSubstitution()
+    {
+        TestSite.Create();
+        IPathSubstitutions substitutions = new Galtarix.AscentCapture.AdminDataSubstitutionCom.PathSubstitutions();
+        Assert.True(substitutions.HasSubstitution());
+        Assert.Equal(@"\\NEWSRV\Images\Invoices", substitutions.Substitution(@"\\oldsrv\images\INVOICES", "x"));
+        Assert.Equal(@"\\NEWSRV\Scans", substitutions.Substitution(@"\\OLDSRV\Scans", "x"));
+        Assert.Equal("x", substitutions.Substitution("unmatched", "x"));
+        Assert.Equal(@"<Db Connection=""DSN=NewDb"" Workgroup=""w"" Name=""DSN=OldDb"" />",
+            substitutions.XmlSubstitution(@"<Db Connection=""dsn=olddb"" Workgroup=""w"" Name=""DSN=OldDb""/>"));
+    }
+
+    // With no rules in ACConfig nothing is substituted and the database is left alone.
+    [Fact]
+    public void WithoutRulesNothingChanges()
+    {
+        var site = TestSite.Create();
+        File.WriteAllText(Path.Combine(site, "Config", "ACConfig.xml"), "<ACConfig><AdminDataSubstitution><Replace Old=\"DSN=OldDb\" New=\"\"/></AdminDataSubstitution></ACConfig>");
+        var substitutions = new Galtarix.AscentCapture.AdminDataSubstitution.PathSubstitutions();
+        Assert.False(substitutions.HasSubstitution());
+        var db = OpenSiteDatabase();
+        substitutions.DoSubstitutions(db, 1);
+        Assert.Equal("DSN=OldDb", Value(db, "SELECT ConnectString FROM ReleaseSetup WHERE RelSetupID = @id", 2));
+        db.Close();
+    }
+
+    // ValidatePath: a substituted folder that does not exist fails with message 100 and the whole
+    // batch class is rolled back.
+    [Fact]
+    public void ValidatePathRefusesMissingFolderAndRollsBack()
+    {
+        TestSite.Create();
+        var substitutions = new Galtarix.AscentCapture.AdminDataSubstitution.PathSubstitutions();
+        substitutions.ValidatePath = true;
+        var db = OpenSiteDatabase();
+        var error = Assert.Throws<DorvolinException>(() => substitutions.DoSubstitutions(db, 1));
+        Assert.Equal(100, error.Error);
+        Assert.StartsWith("The substituted path is not valid: ", error.Message);
+        Assert.Equal(@"\\OLDSRV\Images\Invoices", Value(db, "SELECT ImageDir FROM BatchDef WHERE BatchDefID = @id", 1));
+        db.Close();
+    }
+}
