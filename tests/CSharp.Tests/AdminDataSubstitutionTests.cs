@@ -19,10 +19,10 @@ public class AdminDataSubstitutionTests
         return db;
     }
 
-    internal static string Value(IKdoDatabase db, string sql, object id)
+    internal static string Value(IKdoDatabase db, string sql, object id = null)
     {
         KdoCommand command = db.GetNewCommand(sql, CommandType.kdoCmdSQLText);
-        command.AddParameter("id", id, 0);
+        if (id != null) command.AddParameter("id", id, 0);
         IKdoRecordset rs = command.OpenRecordset();
         return rs.EOF ? null : rs.get_FieldValueString(0);
     }
