@@ -26,7 +26,8 @@ INSERT INTO BatchClassModule (BatchClassID, Sequence, ModuleID, Name, QueueID, P
   (1, 3, 'index.exe', 'Validation', 3, 13, 1),
   (1, 4, 'release.exe', 'Export', 4, 14, 1);
 INSERT INTO BatchClassWorkflowAgent (BatchClassID, Sequence, ProgID) VALUES (1, 1, 'CaptureHost.SampleWorkflowAgent');
-INSERT INTO Batch (BatchID, Name, BatchClassID, BatchType, Recalled, CreationSiteID, SiteID) VALUES (1, 'Batch 1', 1, 0, 0, 2, 1);
+INSERT INTO BatchClassCustomStorage (BatchClassID, Name, Value) VALUES (1, 'Galtarix.ACWFSample.NET.Confidence', '90');
+INSERT INTO Batch (BatchID, Name, BatchClassID, BatchType, Recalled, CreationSiteID, SiteID) VALUES (1, 'Batch 1', 1, 0, 0, 2, 2);
 
 INSERT INTO KdoProcedure (Name, Body) VALUES ('procWFGetBatch',
   'SELECT b.Name, b.BatchClassID, c.Name AS BatchClassName, b.BatchType, b.Recalled, b.CreationSiteID, b.SiteID FROM Batch b JOIN BatchClass c ON c.BatchClassID = b.BatchClassID WHERE b.BatchID = @BatchID');
