@@ -76,7 +76,7 @@ Imports Galtarix.SDK.CaptureInfo
 				' Each item is released and set to Nothing inside the loop, so once an iteration
 				' completes the Finally block sees Nothing and does not release that item a second
 				' time.
-				System.Runtime.InteropServices.Marshal.ReleaseComObject(oBatchClass)
+				If System.Runtime.InteropServices.Marshal.IsComObject(oBatchClass) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oBatchClass)
 				oBatchClass = Nothing
 				
 			Next oBatchClass
@@ -88,7 +88,7 @@ Imports Galtarix.SDK.CaptureInfo
 			If Not oBatchClass Is Nothing Then
 				' This is reached only when an exception struck between fetching an item and
 				' releasing it, for instance while reading its Name.
-				System.Runtime.InteropServices.Marshal.ReleaseComObject(oBatchClass)
+				If System.Runtime.InteropServices.Marshal.IsComObject(oBatchClass) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oBatchClass)
 				oBatchClass = Nothing
 			End If
 			
@@ -97,7 +97,7 @@ Imports Galtarix.SDK.CaptureInfo
 			If Not oBatchClasses Is Nothing Then
 				' Only the collection is released; m_oApp stays referenced, so later clicks can
 				' fetch the collection again.
-				System.Runtime.InteropServices.Marshal.ReleaseComObject(oBatchClasses)
+				If System.Runtime.InteropServices.Marshal.IsComObject(oBatchClasses) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oBatchClasses)
 				oBatchClasses = Nothing
 			End If
 		End Try
@@ -138,7 +138,7 @@ Imports Galtarix.SDK.CaptureInfo
 				
 				'-- Release the reference to the DocumentClass
 				' object
-				System.Runtime.InteropServices.Marshal.ReleaseComObject(oDocumentClass)
+				If System.Runtime.InteropServices.Marshal.IsComObject(oDocumentClass) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oDocumentClass)
 				' Setting Nothing here keeps the Finally block from releasing the same document
 				' class twice.
 				oDocumentClass = Nothing
@@ -150,14 +150,14 @@ Imports Galtarix.SDK.CaptureInfo
 			'-- Release the reference to the document class 
 			' object and collection
 			If Not oDocumentClass Is Nothing Then
-				System.Runtime.InteropServices.Marshal.ReleaseComObject(oDocumentClass)
+				If System.Runtime.InteropServices.Marshal.IsComObject(oDocumentClass) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oDocumentClass)
 				oDocumentClass = Nothing
 			End If
 			
 			'-- Release the reference to the Capture 
 			' Application object
 			If Not oDocumentClasses Is Nothing Then
-				System.Runtime.InteropServices.Marshal.ReleaseComObject(oDocumentClasses)
+				If System.Runtime.InteropServices.Marshal.IsComObject(oDocumentClasses) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oDocumentClasses)
 				oDocumentClasses = Nothing
 			End If
 			
@@ -199,7 +199,7 @@ Imports Galtarix.SDK.CaptureInfo
 				
 				'-- Release the reference to the FieldType
 				' object
-				System.Runtime.InteropServices.Marshal.ReleaseComObject(oFieldType)
+				If System.Runtime.InteropServices.Marshal.IsComObject(oFieldType) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oFieldType)
 				' Setting Nothing here keeps the Finally block from releasing the same field type
 				' twice.
 				oFieldType = Nothing
@@ -211,14 +211,14 @@ Imports Galtarix.SDK.CaptureInfo
 			'-- Release the reference to the FieldType collection
 			'   and object
 			If Not oFieldType Is Nothing Then
-				System.Runtime.InteropServices.Marshal.ReleaseComObject(oFieldType)
+				If System.Runtime.InteropServices.Marshal.IsComObject(oFieldType) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oFieldType)
 				oFieldType = Nothing
 			End If
 			
 			'-- Release the reference to the Capture Application
 			' object
 			If Not oFieldTypes Is Nothing Then
-				System.Runtime.InteropServices.Marshal.ReleaseComObject(oFieldTypes)
+				If System.Runtime.InteropServices.Marshal.IsComObject(oFieldTypes) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oFieldTypes)
 				oFieldTypes = Nothing
 			End If
 		End Try
@@ -254,7 +254,7 @@ Imports Galtarix.SDK.CaptureInfo
 				
 				'-- Release the reference to the FolderClass
 				' object
-				System.Runtime.InteropServices.Marshal.ReleaseComObject(oFolderClass)
+				If System.Runtime.InteropServices.Marshal.IsComObject(oFolderClass) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oFolderClass)
 				oFolderClass = Nothing
 				
 			Next oFolderClass
@@ -264,14 +264,14 @@ Imports Galtarix.SDK.CaptureInfo
 			'-- Release the reference to the FolderClasses 
 			' collection
 			If Not oFolderClass Is Nothing Then
-				System.Runtime.InteropServices.Marshal.ReleaseComObject(oFolderClass)
+				If System.Runtime.InteropServices.Marshal.IsComObject(oFolderClass) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oFolderClass)
 				oFolderClass = Nothing
 			End If
 			
 			'-- Release the reference to the Capture Application
 			' object
 			If Not oFolderClasses Is Nothing Then
-				System.Runtime.InteropServices.Marshal.ReleaseComObject(oFolderClasses)
+				If System.Runtime.InteropServices.Marshal.IsComObject(oFolderClasses) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oFolderClasses)
 				oFolderClasses = Nothing
 			End If
 		End Try
@@ -307,18 +307,18 @@ Imports Galtarix.SDK.CaptureInfo
 			oUsers = m_oApp.Users
 			For Each oUser In oUsers
 				txtUsers.Text = txtUsers.Text & oUser.Name & vbCrLf
-				System.Runtime.InteropServices.Marshal.ReleaseComObject(oUser)
+				If System.Runtime.InteropServices.Marshal.IsComObject(oUser) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oUser)
 				oUser = Nothing
 			Next oUser
 		Catch ex As Exception
 			HandleException(ex)
 		Finally
 			If Not oUser Is Nothing Then
-				System.Runtime.InteropServices.Marshal.ReleaseComObject(oUser)
+				If System.Runtime.InteropServices.Marshal.IsComObject(oUser) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oUser)
 				oUser = Nothing
 			End If
 			If Not oUsers Is Nothing Then
-				System.Runtime.InteropServices.Marshal.ReleaseComObject(oUsers)
+				If System.Runtime.InteropServices.Marshal.IsComObject(oUsers) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oUsers)
 				oUsers = Nothing
 			End If
 		End Try
@@ -341,18 +341,18 @@ Imports Galtarix.SDK.CaptureInfo
 			oGroups = m_oApp.Groups
 			For Each oGroup In oGroups
 				txtGroups.Text = txtGroups.Text & oGroup.Name & vbCrLf
-				System.Runtime.InteropServices.Marshal.ReleaseComObject(oGroup)
+				If System.Runtime.InteropServices.Marshal.IsComObject(oGroup) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oGroup)
 				oGroup = Nothing
 			Next oGroup
 		Catch ex As Exception
 			HandleException(ex)
 		Finally
 			If Not oGroup Is Nothing Then
-				System.Runtime.InteropServices.Marshal.ReleaseComObject(oGroup)
+				If System.Runtime.InteropServices.Marshal.IsComObject(oGroup) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oGroup)
 				oGroup = Nothing
 			End If
 			If Not oGroups Is Nothing Then
-				System.Runtime.InteropServices.Marshal.ReleaseComObject(oGroups)
+				If System.Runtime.InteropServices.Marshal.IsComObject(oGroups) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oGroups)
 				oGroups = Nothing
 			End If
 		End Try
@@ -374,18 +374,18 @@ Imports Galtarix.SDK.CaptureInfo
 				' "North (" followed by its GUID and ")".
 				txtRemoteSites.Text = txtRemoteSites.Text & String.Format("{0} ({1})", oRemoteSite.Name, oRemoteSite.GUID) & vbCrLf
 				
-				System.Runtime.InteropServices.Marshal.ReleaseComObject(oRemoteSite)
+				If System.Runtime.InteropServices.Marshal.IsComObject(oRemoteSite) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oRemoteSite)
 				oRemoteSite = Nothing
 			Next oRemoteSite
 		Catch ex As Exception
 			HandleException(ex)
 		Finally
 			If Not oRemoteSite Is Nothing Then
-				System.Runtime.InteropServices.Marshal.ReleaseComObject(oRemoteSite)
+				If System.Runtime.InteropServices.Marshal.IsComObject(oRemoteSite) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oRemoteSite)
 				oRemoteSite = Nothing
 			End If
 			If Not oRemoteSites Is Nothing Then
-				System.Runtime.InteropServices.Marshal.ReleaseComObject(oRemoteSites)
+				If System.Runtime.InteropServices.Marshal.IsComObject(oRemoteSites) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oRemoteSites)
 				oRemoteSites = Nothing
 			End If
 		End Try
