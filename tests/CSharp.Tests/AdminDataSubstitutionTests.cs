@@ -1,4 +1,6 @@
 using System;
+using System.Collections;
+using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Windows.Forms;
@@ -6,6 +8,8 @@ using Galtarix.AscentCapture.AdminDataSubstitution;
 using Galtarix.AscentCapture.AdminDataSubstitutionCom;
 using Galtarix.IKdoLib;
 using Galtarix.RENLETEC.Error;
+using Galtarix.SharePoint.ConnectorInterface.Validation;
+using Microsoft.Win32;
 using Xunit;
 
 // The site's database holds batch classes 1 (Invoices) and 2 (Letters); its ACConfig the rules
@@ -135,5 +139,63 @@ public class AdminDataSubstitutionTests
         Assert.StartsWith("The substituted path is not valid: ", error.Message);
         Assert.Equal(@"\\OLDSRV\Images\Invoices", Value(db, "SELECT ImageDir FROM BatchDef WHERE BatchDefID = @id", 1));
         db.Close();
+    }
+
+    // A batch class field stored by the registered field plug-in: the plug-in substitutes the values
+    // it offers and the field's stored XML is updated.
+    [Fact]
+    public void ExternalFieldDataIsSubstitutedByThePlugIn()
+    {
+        TestSite.Create();
+        string plugIn = typeof(UrlFieldFactory).Assembly.Location;
+        using (var key = Registry.LocalMachine.CreateSubKey(@"Software\Galtarix Image Products\Validation Plugins\SharePoint"))
+            key.SetValue("Assembly", plugIn);
+        var db = OpenSiteDatabase();
+        foreach (var row in new[] { "INSERT INTO FieldDef (FieldDefID, Name) VALUES (10, @id)|Url", "INSERT INTO UserFldDef (FieldDefID, BatchDefID) VALUES (10, @id)|1",
+            @"INSERT INTO FieldDefCustomStringStorage VALUES (10, 'Galtarix.ExternalField.Data', @id)|<Field Url=""\\OLDSRV\Sites""/>",
+            "INSERT INTO FieldDefCustomStringStorage VALUES (10, 'Galtarix.ExternalField.Assembly', @id)|" + plugIn })
+        {
+            KdoCommand command = db.GetNewCommand(row.Split('|')[0], CommandType.kdoCmdSQLText);
+            command.AddParameter("id", row.Split('|')[1], 0);
+            command.Execute(false);
+        }
+        new Galtarix.AscentCapture.AdminDataSubstitution.PathSubstitutions().DoSubstitutions(db, 1);
+        Assert.Equal(@"<Field Url=""\\NEWSRV\Sites""/>", Value(db, "SELECT Value FROM FieldDefCustomStringStorage WHERE Name = @id", "Galtarix.ExternalField.Data"));
+        db.Close();
+    }
+}
+
+/// <summary>A field plug-in whose fields hold one URL each (the test's stand-in for the SharePoint plug-in).</summary>
+public class UrlFieldFactory : IFieldFactory
+{
+    class UrlField : IExternalField
+    {
+        public string Name => "Url";
+        public bool MultiValue => false;
+        public short Width => 255;
+        public short SqlType => 12;
+        public string TargetUrl { get; set; }
+        public string ToXml() => "<Field Url=\"" + TargetUrl + "\"/>";
+        public bool ShowProperties() => false;
+        public object SupportsDropdown => false;
+        public bool AllowsFillIn => true;
+    }
+
+    public IExternalField ShowCreateDialog() => null;
+    public IExternalField Create(string siteUrl, string library, string columnName) => null;
+    public IExternalField FromXml(string xml) => new UrlField { TargetUrl = System.Xml.Linq.XElement.Parse(xml).Attribute("Url").Value };
+
+    public Hashtable SubstitutableValues(ref Dictionary<int, IExternalField> fields)
+    {
+        var values = new Hashtable();
+        foreach (var field in fields) values["Url " + field.Key] = field.Value.TargetUrl;
+        return values;
+    }
+
+    public bool DoSubstitution(ref Hashtable values, ref Dictionary<int, IExternalField> fields)
+    {
+        foreach (var field in fields.Values)
+            if (values.ContainsKey(field.TargetUrl)) field.TargetUrl = (string)values[field.TargetUrl];
+        return true;
     }
 }
