@@ -4,6 +4,7 @@
 using System;
 using System.IO;
 using System.Linq;
+using System.Reflection;
 using System.Windows.Forms;
 using Galtarix.AscentCapture.AdminDataSubstitution;
 using Galtarix.AscentCapture.AdminDataSubstitutionCom;
@@ -64,9 +65,15 @@ namespace CaptureHost
                     {
                         string strCurrent = Convert.ToString(oRow.Cells[0].Value);
                         Console.WriteLine("row: " + strCurrent + " => " + oRow.Cells[1].Value);
-                        foreach (SubstitutionDescription oDescription in oForm.m_oDicDescription[strCurrent])
-                            Console.WriteLine("    " + oDescription.m_strType + " | " + oDescription.m_strBatchClass + " | " +
-                                oDescription.m_strConnectorName + " | " + oDescription.m_strProperty);
+                        // The user clicks the row's "..." cell: the descriptions dialog lists where the value is used.
+                        WhenDialogShown<SubstitutionDesForm>(oDescriptions =>
+                        {
+                            foreach (DataGridViewRow oDescription in ((DataGridView)oDescriptions.Controls.Find("dataGridViewDescriptions", true)[0]).Rows)
+                                Console.WriteLine("    " + oDescription.Cells[0].Value + ": " + oDescription.Cells[1].Value);
+                            ((Button)oDescriptions.Controls.Find("btnOK", true)[0]).PerformClick();
+                        });
+                        typeof(DataGridView).GetMethod("OnCellClick", BindingFlags.Instance | BindingFlags.NonPublic)
+                            .Invoke(oGrid, new object[] { new DataGridViewCellEventArgs(2, oRow.Index) });
                         foreach (string strSet in aSets.Where(s => s.Substring(0, s.LastIndexOf('=')) == strCurrent))
                             oRow.Cells[1].Value = strSet.Substring(strSet.LastIndexOf('=') + 1);
                     }

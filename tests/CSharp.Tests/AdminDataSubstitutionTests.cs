@@ -3,6 +3,7 @@ using System.Collections;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
+using System.Reflection;
 using System.Windows.Forms;
 using Galtarix.AscentCapture.AdminDataSubstitution;
 using Galtarix.AscentCapture.AdminDataSubstitutionCom;
@@ -79,8 +80,14 @@ public class AdminDataSubstitutionTests
         {
             var grid = (DataGridView)form.Controls.Find("dataGridViewListPaths", true)[0];
             rows = grid.Rows.Cast<DataGridViewRow>().Select(r => r.Cells[0].Value + " => " + r.Cells[1].Value).ToArray();
-            var d = form.m_oDicDescription["DSN=OldDb"].Single();
-            letters = d.m_strType + "|" + d.m_strBatchClass + "|" + d.m_strConnectorName + "|" + d.m_strProperty;
+            WhenShown<SubstitutionDesForm>(des =>
+            {
+                var row = ((DataGridView)des.Controls.Find("dataGridViewDescriptions", true)[0]).Rows[0];
+                letters = row.Cells[0].Value + " = " + row.Cells[1].Value;
+                ((Button)des.Controls.Find("btnOK", true)[0]).PerformClick();
+            });
+            var connect = grid.Rows.Cast<DataGridViewRow>().Single(r => (string)r.Cells[0].Value == "DSN=OldDb").Index;
+            typeof(DataGridView).GetMethod("OnCellClick", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(grid, new object[] { new DataGridViewCellEventArgs(2, connect) });
             grid.Rows.Cast<DataGridViewRow>().Single(r => (string)r.Cells[0].Value == @"C:\Images\Letters").Cells[1].Value = @"D:\Images\Letters";
             ((Button)form.Controls.Find("btnSave", true)[0]).PerformClick();
         });
@@ -89,7 +96,7 @@ public class AdminDataSubstitutionTests
 
         Assert.Contains(@"\\OLDSRV\Letters => \\NEWSRV\Letters", rows);
         Assert.Contains(@"C:\Images\Letters => ", rows);
-        Assert.Equal("Release Setup|Invoices|Database Export|ConnectString", letters);
+        Assert.Equal("ConnectString = Type: Release Setup | Batch Class: Invoices | Document: Invoice | Connector Type: Database Export | Connector Name: Database Export", letters);
         Assert.Contains(@"<Replace Old=""C:\Images\Letters"" New=""D:\Images\Letters"" />", File.ReadAllText(Path.Combine(site, "Config", "ACConfig.xml")));
         Assert.Equal(@"D:\Images\Letters", Value(db, "SELECT ImageDir FROM BatchDef WHERE BatchDefID = @id", 2));
         Assert.Equal(@"\\NEWSRV\Images\Invoices", Value(db, "SELECT ImageDir FROM BatchDef WHERE BatchDefID = @id", 1));
