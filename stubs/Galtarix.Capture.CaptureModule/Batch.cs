@@ -2,12 +2,12 @@
 // that the runtime host hands to scripts. In memory only; members are added as callers need them.
 namespace Galtarix.Capture.CaptureModule.InteropServices
 {
-    public interface IBatch
+    public partial interface IBatch
     {
         string Name { get; }
     }
 
-    public interface IDocument
+    public partial interface IDocument
     {
     }
 
@@ -16,7 +16,7 @@ namespace Galtarix.Capture.CaptureModule.InteropServices
     }
 
     /// <summary>An open batch.</summary>
-    public class Batch : IBatch
+    public partial class Batch : IBatch
     {
         public Batch(string name) { Name = name; }
 
@@ -24,7 +24,7 @@ namespace Galtarix.Capture.CaptureModule.InteropServices
     }
 
     /// <summary>A document of a batch.</summary>
-    public class Document : IDocument
+    public partial class Document : IDocument
     {
     }
 
