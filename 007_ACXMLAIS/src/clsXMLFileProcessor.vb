@@ -86,7 +86,8 @@ Public Class clsXMLFileProcessor
 			Return True
 		End Try
 
-		Dim bSuccess As Boolean = ProcessFile(strWorkFile)
+		' Image paths of the description are relative to the polling folder it was put into.
+		Dim bSuccess As Boolean = ProcessFile(strWorkFile, PollDirectory)
 		Dim strTarget As String
 		If m_bCancel Then
 			' The batches done so far are marked Processed and are skipped next time.
@@ -106,7 +107,7 @@ Public Class clsXMLFileProcessor
 	''' <summary>
 	''' Imports every Batch element not yet Processed. Returns True when all succeeded.
 	''' </summary>
-	Private Function ProcessFile(ByVal strXmlFile As String) As Boolean
+	Private Function ProcessFile(ByVal strXmlFile As String, ByVal strXmlDirectory As String) As Boolean
 		Dim oXml As New XmlDocument
 		Try
 			oXml.Load(strXmlFile)
@@ -132,7 +133,7 @@ Public Class clsXMLFileProcessor
 				Continue For
 			End If
 			Try
-				ImportBatch(oSession, oElement, Path.GetDirectoryName(strXmlFile), bDeleteOnError)
+				ImportBatch(oSession, oElement, strXmlDirectory, bDeleteOnError)
 				oElement.SetAttribute(CL_DorvolinDWRProcessed, "1")
 				oElement.RemoveAttribute(CL_DorvolinDWRErrorCode)
 				oElement.RemoveAttribute(CL_DorvolinDWRErrorMessage)

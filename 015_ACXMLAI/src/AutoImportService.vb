@@ -90,5 +90,13 @@ Friend Class AutoImportService
         m_oAscView.StartTimer()
     End Sub
 
+    ''' <summary>
+    ''' Stopping the service, by the service manager or by the program itself, ends the program.
+    ''' </summary>
+    Protected Overrides Sub OnStop()
+        m_oAscView.StopTimer()
+        Environment.Exit(ExitCode)
+    End Sub
+
 
 End Class

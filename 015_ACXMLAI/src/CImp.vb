@@ -131,7 +131,7 @@ Friend Class CImp
 
     Public ReadOnly Property ServiceName() As String
         Get
-            If (0 = InstanceId) Then
+            If (1 < InstanceId) Then
                 Return String.Format("{0}:{1}", Galtarix.RENLETEC.Error.DorvolinResourceManager.ReplaceProductTokens(ACXMLAI.ResConst.g_strApplicationName), InstanceId)
             Else
                 Return Galtarix.RENLETEC.Error.DorvolinResourceManager.ReplaceProductTokens(ACXMLAI.ResConst.g_strApplicationName)

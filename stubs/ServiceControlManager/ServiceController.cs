@@ -165,9 +165,11 @@ namespace ServiceControlManager
 			string strExe = oMatch.Groups["exe"].Value;
 			string strLock = Path.Combine(Path.GetTempPath(), "service-" + Regex.Replace(ServiceName, "[^A-Za-z0-9]", "_") + ".lock");
 			File.Delete(strLock);
-			ProcessStartInfo oStart = new ProcessStartInfo("mono-service",
-				string.Format("--debug -l:\"{0}\" -d:\"{1}\" -n:\"{2}\" \"{3}\" {4}", strLock, Path.GetDirectoryName(strExe),
-					ServiceName, strExe, oMatch.Groups["args"].Value));
+			// mono-service.exe itself (its shell script takes no arguments for the program), beside mscorlib.
+			string strRunner = Path.Combine(Path.GetDirectoryName(typeof(object).Assembly.Location), "mono-service.exe");
+			ProcessStartInfo oStart = new ProcessStartInfo("mono",
+				string.Format("\"{0}\" -l:\"{1}\" -d:\"{2}\" \"{3}\" {4}", strRunner, strLock, Path.GetDirectoryName(strExe),
+					strExe, oMatch.Groups["args"].Value));
 			oStart.UseShellExecute = false;
 			Process oProcess = Process.Start(oStart);
 			using (RegistryKey oKey = ServiceRegistry.OpenService(ServiceName, true))
