@@ -67,11 +67,10 @@ namespace CaptureHost
             Face.SetQueueItems(QueueKeys, QueueNames);
             Face.SetBatchFieldNameItems(m_oFieldValues.Keys.ToArray());
             Face.SetBatchClassNameItems(classes);
+            // The list is handed over also when profiles are off: until it is, Apply stays off.
             if (store != null)
-            {
                 LoadStore();
-                Face.SetBatchFilterColl(m_oProfiles.Select(p => p.Key).ToArray());
-            }
+            Face.SetBatchFilterColl(m_oProfiles.Select(p => p.Key).ToArray());
             Face.Initialize(xml, true, true);
             if (Face.GetErrorLoadingCriteria())
                 Print("ErrorLoadingCriteria");
