@@ -23,7 +23,7 @@ Public Class ContainerNotFoundException
     ''' Item name and ID are passed on as given, without checks. Empty or Nothing values reach
     ''' the base unchanged.
     ''' </summary>
-    Public Sub New(ByVal strMessage As String, ByVal offendingItemName As String, ByVal offendingItemID As String)
+    Public Sub New(ByVal strMessage As String, ByVal offendingItemName As String, Optional ByVal offendingItemID As String = Nothing)
         MyBase.New(strMessage, offendingItemName, offendingItemID)
     End Sub
 
@@ -32,7 +32,7 @@ Public Class ContainerNotFoundException
     ''' a NullReferenceException instead of building this exception. Use the String overload
     ''' when no Uri is at hand.
     ''' </summary>
-    Public Sub New(ByVal strMessage As String, ByVal offendingItemName As Uri, ByVal offendingItemID As String)
+    Public Sub New(ByVal strMessage As String, ByVal offendingItemName As Uri, Optional ByVal offendingItemID As String = Nothing)
         MyBase.New(strMessage, offendingItemName.ToString, offendingItemID)
     End Sub
 
@@ -44,7 +44,7 @@ Public Class ContainerNotFoundException
         MyBase.New(strMessage, CType(innerException, Exception))
     End Sub
 
-    Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal offendingItemName As String, ByVal offendingItemID As String)
+    Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal offendingItemName As String, Optional ByVal offendingItemID As String = Nothing)
         MyBase.New(strMessage, CType(innerException, Exception), offendingItemName, offendingItemID)
     End Sub
 
@@ -85,7 +85,7 @@ Public Class ConnectionTargetException
         MyBase.New(strMessage, offendingItemName.ToString, String.Empty)
     End Sub
 
-    Public Sub New(ByVal strMessage As String, ByVal offendingItemName As Uri, ByVal offendingItemID As String)
+    Public Sub New(ByVal strMessage As String, ByVal offendingItemName As Uri, Optional ByVal offendingItemID As String = Nothing)
         ' ToString on a Nothing Uri throws before this exception exists. Callers must pass a
         ' real Uri here.
         MyBase.New(strMessage, offendingItemName.ToString, offendingItemID)
@@ -95,11 +95,11 @@ Public Class ConnectionTargetException
         MyBase.New(strMessage, CType(innerException, Exception))
     End Sub
 
-    Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal offendingItemName As String, ByVal offendingItemID As String)
+    Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal offendingItemName As String, Optional ByVal offendingItemID As String = Nothing)
         MyBase.New(strMessage, CType(innerException, Exception), offendingItemName, offendingItemID)
     End Sub
 
-    Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal offendingItemName As Uri, ByVal offendingItemID As String)
+    Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal offendingItemName As Uri, Optional ByVal offendingItemID As String = Nothing)
         ' Same rule as the other Uri overloads: the Uri must not be Nothing, because ToString
         ' is called while the base constructor's arguments are evaluated.
         MyBase.New(strMessage, CType(innerException, Exception), offendingItemName.ToString, offendingItemID)
@@ -167,7 +167,7 @@ Public Class AccessDeniedException
         MyBase.New(strMessage)
     End Sub
 
-    Public Sub New(ByVal strMessage As String, ByVal offendingItemName As String, ByVal offendingItemID As String)
+    Public Sub New(ByVal strMessage As String, ByVal offendingItemName As String, Optional ByVal offendingItemID As String = Nothing)
         MyBase.New(strMessage, offendingItemName, offendingItemID)
     End Sub
 
@@ -175,7 +175,7 @@ Public Class AccessDeniedException
         MyBase.New(strMessage, CType(innerException, Exception))
     End Sub
 
-    Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal offendingItemName As String, ByVal offendingItemID As String)
+    Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal offendingItemName As String, Optional ByVal offendingItemID As String = Nothing)
         MyBase.New(strMessage, CType(innerException, Exception), offendingItemName, offendingItemID)
     End Sub
 
@@ -205,7 +205,7 @@ Public Class ConnectionLostExcepton
         MyBase.New(strMessage)
     End Sub
 
-    Public Sub New(ByVal strMessage As String, ByVal offendingItemName As String, ByVal offendingItemID As String)
+    Public Sub New(ByVal strMessage As String, ByVal offendingItemName As String, Optional ByVal offendingItemID As String = Nothing)
         MyBase.New(strMessage, offendingItemName, offendingItemID)
     End Sub
 
@@ -213,7 +213,7 @@ Public Class ConnectionLostExcepton
         MyBase.New(strMessage, CType(innerException, Exception))
     End Sub
 
-    Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal offendingItemName As String, ByVal offendingItemID As String)
+    Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal offendingItemName As String, Optional ByVal offendingItemID As String = Nothing)
         MyBase.New(strMessage, CType(innerException, Exception), offendingItemName, offendingItemID)
     End Sub
 
@@ -311,7 +311,7 @@ Public Class DestinationException
         MyBase.New(strMessage)
     End Sub
 
-    Public Sub New(ByVal strMessage As String, ByVal offendingItemName As String, ByVal offendingItemID As String)
+    Public Sub New(ByVal strMessage As String, ByVal offendingItemName As String, Optional ByVal offendingItemID As String = Nothing)
         MyBase.New(strMessage, offendingItemName, offendingItemID)
     End Sub
 
@@ -319,7 +319,7 @@ Public Class DestinationException
         MyBase.New(strMessage, CType(innerException, Exception))
     End Sub
 
-    Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal offendingItemName As String, ByVal offendingItemID As String)
+    Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal offendingItemName As String, Optional ByVal offendingItemID As String = Nothing)
         MyBase.New(strMessage, CType(innerException, Exception), offendingItemName, offendingItemID)
     End Sub
 
@@ -1142,7 +1142,7 @@ Public Class FieldTypeNotSupportedException
         MyBase.New(strMessage)
     End Sub
 
-    Public Sub New(ByVal strMessage As String, ByVal offendingItemName As String, ByVal offendingItemID As String)
+    Public Sub New(ByVal strMessage As String, ByVal offendingItemName As String, Optional ByVal offendingItemID As String = Nothing)
         MyBase.New(strMessage, offendingItemName, offendingItemID)
     End Sub
 
@@ -1150,7 +1150,7 @@ Public Class FieldTypeNotSupportedException
         MyBase.New(strMessage, CType(innerException, Exception))
     End Sub
 
-    Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal offendingItemName As String, ByVal offendingItemID As String)
+    Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal offendingItemName As String, Optional ByVal offendingItemID As String = Nothing)
         MyBase.New(strMessage, CType(innerException, Exception), offendingItemName, offendingItemID)
     End Sub
 
@@ -1198,7 +1198,7 @@ Public Class FolderNameEmptyException
         MyBase.New(strMessage)
     End Sub
 
-    Public Sub New(ByVal strMessage As String, ByVal offendingItemName As String, ByVal offendingItemID As String)
+    Public Sub New(ByVal strMessage As String, ByVal offendingItemName As String, Optional ByVal offendingItemID As String = Nothing)
         MyBase.New(strMessage, offendingItemName, offendingItemID)
     End Sub
 
@@ -1206,7 +1206,7 @@ Public Class FolderNameEmptyException
         MyBase.New(strMessage, CType(innerException, Exception))
     End Sub
 
-    Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal offendingItemName As String, ByVal offendingItemID As String)
+    Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal offendingItemName As String, Optional ByVal offendingItemID As String = Nothing)
         MyBase.New(strMessage, CType(innerException, Exception), offendingItemName, offendingItemID)
     End Sub
 
@@ -1236,7 +1236,7 @@ Public Class FolderNameOrPathTooLongException
         MyBase.New(strMessage)
     End Sub
 
-    Public Sub New(ByVal strMessage As String, ByVal offendingItemName As String, ByVal offendingItemID As String)
+    Public Sub New(ByVal strMessage As String, ByVal offendingItemName As String, Optional ByVal offendingItemID As String = Nothing)
         MyBase.New(strMessage, offendingItemName, offendingItemID)
     End Sub
 
@@ -1244,7 +1244,7 @@ Public Class FolderNameOrPathTooLongException
         MyBase.New(strMessage, CType(innerException, Exception))
     End Sub
 
-    Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal offendingItemName As String, ByVal offendingItemID As String)
+    Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal offendingItemName As String, Optional ByVal offendingItemID As String = Nothing)
         MyBase.New(strMessage, CType(innerException, Exception), offendingItemName, offendingItemID)
     End Sub
 
@@ -1274,7 +1274,7 @@ Public Class InvalidFolderNameException
         MyBase.New(strMessage)
     End Sub
 
-    Public Sub New(ByVal strMessage As String, ByVal offendingItemName As String, ByVal offendingItemID As String)
+    Public Sub New(ByVal strMessage As String, ByVal offendingItemName As String, Optional ByVal offendingItemID As String = Nothing)
         MyBase.New(strMessage, offendingItemName, offendingItemID)
     End Sub
 
@@ -1282,7 +1282,7 @@ Public Class InvalidFolderNameException
         MyBase.New(strMessage, CType(innerException, Exception))
     End Sub
 
-    Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal offendingItemName As String, ByVal offendingItemID As String)
+    Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal offendingItemName As String, Optional ByVal offendingItemID As String = Nothing)
         MyBase.New(strMessage, CType(innerException, Exception), offendingItemName, offendingItemID)
     End Sub
 
@@ -1398,7 +1398,7 @@ Public Class RequiredMetadataMissingException
         MyBase.New(strMessage)
     End Sub
 
-    Public Sub New(ByVal strMessage As String, ByVal offendingItemName As String, ByVal offendingItemID As String)
+    Public Sub New(ByVal strMessage As String, ByVal offendingItemName As String, Optional ByVal offendingItemID As String = Nothing)
         MyBase.New(strMessage, offendingItemName, offendingItemID)
     End Sub
 
@@ -1406,7 +1406,7 @@ Public Class RequiredMetadataMissingException
         MyBase.New(strMessage, CType(innerException, Exception))
     End Sub
 
-    Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal offendingItemName As String, ByVal offendingItemID As String)
+    Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal offendingItemName As String, Optional ByVal offendingItemID As String = Nothing)
         MyBase.New(strMessage, CType(innerException, Exception), offendingItemName, offendingItemID)
     End Sub
 
@@ -1505,7 +1505,7 @@ Public Class UploadTimeoutException
         MyBase.New(strMessage)
     End Sub
 
-    Public Sub New(ByVal strMessage As String, ByVal offendingItemName As String, ByVal offendingItemID As String)
+    Public Sub New(ByVal strMessage As String, ByVal offendingItemName As String, Optional ByVal offendingItemID As String = Nothing)
         MyBase.New(strMessage, offendingItemName, offendingItemID)
     End Sub
 
@@ -1513,7 +1513,7 @@ Public Class UploadTimeoutException
         MyBase.New(strMessage, CType(innerException, Exception))
     End Sub
 
-    Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal offendingItemName As String, ByVal offendingItemID As String)
+    Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal offendingItemName As String, Optional ByVal offendingItemID As String = Nothing)
         MyBase.New(strMessage, CType(innerException, Exception), offendingItemName, offendingItemID)
     End Sub
 
@@ -1543,7 +1543,7 @@ Public Class UnauthorizedException
         MyBase.New(strMessage)
     End Sub
 
-    Public Sub New(ByVal strMessage As String, ByVal offendingItemName As String, ByVal offendingItemID As String)
+    Public Sub New(ByVal strMessage As String, ByVal offendingItemName As String, Optional ByVal offendingItemID As String = Nothing)
         MyBase.New(strMessage, offendingItemName, offendingItemID)
     End Sub
 
@@ -1551,7 +1551,7 @@ Public Class UnauthorizedException
         MyBase.New(strMessage, CType(innerException, Exception))
     End Sub
 
-    Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal offendingItemName As String, ByVal offendingItemID As String)
+    Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal offendingItemName As String, Optional ByVal offendingItemID As String = Nothing)
         MyBase.New(strMessage, CType(innerException, Exception), offendingItemName, offendingItemID)
     End Sub
 

@@ -19,10 +19,14 @@ Namespace SP.Versions
 
     <System.Runtime.Serialization.DataContractAttribute([Namespace]:="http://schemas.microsoft.com/sharepoint/soap/")> _
     Public Class RestoreVersionResponseBody
+        <System.Runtime.Serialization.DataMemberAttribute(EmitDefaultValue:=False, Order:=0)> _
+        Public RestoreVersionResult As System.Xml.Linq.XElement
     End Class
 
     <System.Runtime.Serialization.DataContractAttribute([Namespace]:="http://schemas.microsoft.com/sharepoint/soap/")> _
     Public Class DeleteVersionResponseBody
+        <System.Runtime.Serialization.DataMemberAttribute(EmitDefaultValue:=False, Order:=0)> _
+        Public DeleteVersionResult As System.Xml.Linq.XElement
     End Class
 
 End Namespace
