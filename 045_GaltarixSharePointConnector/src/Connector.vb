@@ -114,7 +114,12 @@ Public Class Connector
     ''' </summary>
     Private Function GetBinding(ByVal url As Uri) As BasicHttpBinding
         Dim binding As New BasicHttpBinding(If(url.Scheme = Uri.UriSchemeHttps, BasicHttpSecurityMode.Transport, BasicHttpSecurityMode.TransportCredentialOnly))
-        binding.Security.Transport.ClientCredentialType = HttpClientCredentialType.Ntlm
+        ' Without an account (no logged-on user name to hand over) there is nothing to authenticate with.
+        If String.IsNullOrEmpty(Credentials().UserName) Then
+            binding.Security.Mode = If(url.Scheme = Uri.UriSchemeHttps, BasicHttpSecurityMode.Transport, BasicHttpSecurityMode.None)
+        Else
+            binding.Security.Transport.ClientCredentialType = HttpClientCredentialType.Ntlm
+        End If
         binding.MaxReceivedMessageSize = Integer.MaxValue
         binding.MaxBufferSize = Integer.MaxValue
         binding.ReaderQuotas = Xml.XmlDictionaryReaderQuotas.Max
