@@ -1119,7 +1119,7 @@ Partial Friend Class Containers
         clientContext.ExecuteQuery()
         ' This optional refresh only logs its own failures, so it never stops the creation.
         If _connector.Config.UpdateDocumentSet Then
-            UpdateDocumentSet(_connector.SiteURL.ToString(), docSetName, docSetContentTypeId)
+            UpdateDocumentSet(clientContext.Url, list.Title, newDocSet.Id.ToString())
         End If
         Return newDocSet
     End Function

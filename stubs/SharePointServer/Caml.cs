@@ -18,8 +18,13 @@ namespace SharePointServer
             var where = query?.Descendants().FirstOrDefault(e => e.Name.LocalName == "Where");
             var root = SiteModel.ListPath(list);
             var scope = string.IsNullOrEmpty(folder) ? root : string.Join("/", SiteModel.Split(folder));
+            // A folder is named relative to the web; one that is no folder of the list is taken relative to its root folder.
             if (!string.IsNullOrEmpty(folder) && !scope.StartsWith(root, StringComparison.OrdinalIgnoreCase))
+            {
                 scope = SiteModel.Join(SiteModel.WebPath(list.Parent), scope);
+                if (!SiteModel.Same(scope, root) && !SiteModel.Items(list).Any(i => SiteModel.Same(SiteModel.FileRef(i), scope)))
+                    scope = SiteModel.Join(root, string.Join("/", SiteModel.Split(folder)));
+            }
             return SiteModel.Items(list)
                 .Where(i => recursive || SiteModel.Same((string)i.Attribute("FileDirRef"), scope))
                 .Where(i => where == null || !where.Elements().Any() || Test(where.Elements().First(), SiteModel.Values(list, i)))
