@@ -130,7 +130,11 @@ Public Class Connector
     End Function
 
     Private Function Configure(Of T As Class)(ByVal client As ClientBase(Of T)) As ClientBase(Of T)
-        client.ClientCredentials.Windows.ClientCredential = Credentials()
+        Dim credential As NetworkCredential = Credentials()
+        client.ClientCredentials.Windows.ClientCredential = credential
+        ' Mono's HTTP channel takes the NTLM account from the user name credentials.
+        client.ClientCredentials.UserName.UserName = If(String.IsNullOrEmpty(credential.Domain), credential.UserName, credential.Domain & "\" & credential.UserName)
+        client.ClientCredentials.UserName.Password = credential.Password
         client.ClientCredentials.Windows.AllowedImpersonationLevel = System.Security.Principal.TokenImpersonationLevel.Impersonation
         Return client
     End Function
