@@ -6,11 +6,11 @@ Imports Galtarix.SharePoint.ConnectorInterface
 Public Class BackendContainer
     Implements IBackendContainer
 
-    Private _canContainDocuments As Boolean
-    Private _id As String
-    Private _name As String
-    Private _path As Uri
-    Private _type As IBackendContainer.TypeEnum
+    <DataMember()> Private _canContainDocuments As Boolean
+    <DataMember()> Private _id As String
+    <DataMember()> Private _name As String
+    <DataMember()> Private _path As Uri
+    <DataMember()> Private _type As IBackendContainer.TypeEnum
 
     Public Sub New()
         _canContainDocuments = False

@@ -2,25 +2,26 @@ Imports System.Runtime.Serialization
 Imports Galtarix.SharePoint.ConnectorInterface
 
 <DataContract()> _
+<KnownType(GetType(ChoiceBackendField)), KnownType(GetType(LookupBackendField)), KnownType(GetType(TaxonomyBackendField))> _
 Public Class BackendField
     Implements IBackendField
 
-    Private _id As String = ""
-    Private _displayName As String = ""
-    Private _name As String = ""
-    Private _isHidden As Boolean = False
-    Private _isReadOnly As Boolean = False
-    Private _isRequired As Boolean = False
-    Private _type As IBackendField.TypeEnum
+    <DataMember()> Private _id As String = ""
+    <DataMember()> Private _displayName As String = ""
+    <DataMember()> Private _name As String = ""
+    <DataMember()> Private _isHidden As Boolean = False
+    <DataMember()> Private _isReadOnly As Boolean = False
+    <DataMember()> Private _isRequired As Boolean = False
+    <DataMember()> Private _type As IBackendField.TypeEnum
     ''' <summary>
     ''' This stays Nothing until set, and SplitValue and ProcessValues fail on Nothing.
     ''' </summary>
-    Private _valueString As String
-    Private _maxLength As Integer
-    Private _defaultValue As String
-    Private _relatedFields As New List(Of IBackendField)
+    <DataMember()> Private _valueString As String
+    <DataMember()> Private _maxLength As Integer
+    <DataMember()> Private _defaultValue As String
+    <DataMember()> Private _relatedFields As New List(Of IBackendField)
 
-    Public Property ValidationData As String
+    <DataMember()> Public Property ValidationData As String
 
     Public Sub New(ByVal name As String, ByVal id As String, ByVal type As IBackendField.TypeEnum, ByVal displayName As String)
         _name = name

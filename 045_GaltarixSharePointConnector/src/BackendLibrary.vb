@@ -6,10 +6,10 @@ Partial Public Class BackendLibrary
     Inherits BackendContainer
     Implements IBackendLibrary
 
-    Private _hidden As Boolean = False
-    Private _fields As New List(Of IBackendField)
-    Private _requiresCheckout As Boolean
-    Private _baseType As LibraryBaseType
+    <DataMember()> Private _hidden As Boolean = False
+    <DataMember()> Private _fields As New List(Of IBackendField)
+    <DataMember()> Private _requiresCheckout As Boolean
+    <DataMember()> Private _baseType As LibraryBaseType
 
     ''' <summary>
     ''' Hidden and RequireCheckout both start False, and Path stays Nothing.

@@ -19,7 +19,7 @@ Public Class TaxonomyBackendField
 		End Get
 	End Property
 
-	Private _taxSource As TaxonomySource
+	<DataMember()> Private _taxSource As TaxonomySource
 	Public Property TaxSource() As TaxonomySource
 		Get
 			Return _taxSource
