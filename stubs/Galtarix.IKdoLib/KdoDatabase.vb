@@ -20,7 +20,7 @@ Namespace Galtarix.IKdoLib
         Function OpenRecordset(ByVal strSQL As String) As KdoRecordset
         Function OpenTableForInsert(ByVal strTable As String) As KdoRecordset
         Function GetSemaphore(ByVal eType As SemaphoreType, ByVal strName As String) As IKdoSemaphore
-        Function FormatCommandValue(ByVal strTable As String, ByVal strColumn As String, ByVal vValue As Object, ByVal oCommand As KdoCommand) As String
+        Function FormatCommandValue(ByVal strTable As String, ByVal strColumn As String, ByVal vValue As Object, ByVal oCommand As IKdoCommand) As String
     End Interface
 
     Public Interface KdoDatabase
@@ -172,7 +172,7 @@ Namespace Galtarix.IKdoLib
         ''' The value of a column for the text of oCommand: it becomes a parameter of the command, and
         ''' the text takes the parameter's name.
         ''' </summary>
-        Public Function FormatCommandValue(ByVal strTable As String, ByVal strColumn As String, ByVal vValue As Object, ByVal oCommand As KdoCommand) As String Implements IKdoDatabase.FormatCommandValue
+        Public Function FormatCommandValue(ByVal strTable As String, ByVal strColumn As String, ByVal vValue As Object, ByVal oCommand As IKdoCommand) As String Implements IKdoDatabase.FormatCommandValue
             Dim strName As String = "v" & Guid.NewGuid().ToString("N")
             oCommand.AddParameter(strName, vValue, 0)
             Return "@" & strName
