@@ -373,7 +373,7 @@ Friend Class CImp
                 ' FinalReleaseComObject drops every reference held through this wrapper, so
                 ' the processor cannot be used after Dispose. It runs only on an explicit
                 ' Dispose, not from a finalizer.
-                Marshal.FinalReleaseComObject(Me.ocrProcessor)
+                If Marshal.IsComObject(Me.ocrProcessor) Then Marshal.FinalReleaseComObject(Me.ocrProcessor)
             End If
         End If
         ' Set even when not disposing, so a later call does nothing.

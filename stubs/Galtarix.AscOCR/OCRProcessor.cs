@@ -1,7 +1,7 @@
 // Stand-in for the OCR engine: the full-text processor that takes a batch of the session, reads each
 // page of each document not yet converted and stores the page's text beside its image (<image>.txt).
 // The recognition is handed on to the `tesseract` program (Debian's tesseract-ocr): its word
-// confidences split each word's characters into recognised characters and errors.
+// confidences, weighted by word length, split a page's characters into recognised characters and errors.
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;
@@ -133,7 +133,8 @@ namespace Galtarix.AscOCR
                 if (process.ExitCode != 0) throw new IOException("The page " + imageFile + " could not be read: " + messages.Trim());
             }
             // TSV columns: level page block par line word left top width height conf text; level 5 is a word.
-            characters = errors = 0;
+            int length = 0;
+            double weighted = 0;
             var lines = new List<string>();
             string current = null;
             foreach (string[] cols in output.Split('\n').Skip(1).Select(l => l.TrimEnd('\r').Split('\t')))
@@ -142,11 +143,11 @@ namespace Galtarix.AscOCR
                 string line = cols[2] + "." + cols[3] + "." + cols[4];
                 if (line != current) { lines.Add(cols[11]); current = line; }
                 else lines[lines.Count - 1] += " " + cols[11];
-                double confidence = Math.Max(0, double.Parse(cols[10], CultureInfo.InvariantCulture));
-                int recognised = (int)Math.Round(cols[11].Length * confidence / 100);
-                characters += recognised;
-                errors += cols[11].Length - recognised;
+                length += cols[11].Length;
+                weighted += cols[11].Length * Math.Max(0, double.Parse(cols[10], CultureInfo.InvariantCulture)) / 100;
             }
+            characters = (int)Math.Round(weighted);
+            errors = length - characters;
             return string.Join(Environment.NewLine, lines) + Environment.NewLine;
         }
     }
