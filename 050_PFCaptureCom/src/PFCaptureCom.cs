@@ -522,7 +522,22 @@ namespace PFCaptureCom
     /// <summary>
     /// It represents eeBatchDefIDTable.
     /// </summary>
-    BatchDefIDTable = 3
+    BatchDefIDTable = 3,
+
+    /// <summary>
+    /// It represents eePTUserAllocationRights.
+    /// </summary>
+    PTUserAllocationRights = 4
+  }
+
+  /// <summary>
+  /// Represents the rights of the PTUserAllocationRights table
+  /// </summary>
+  [ComVisible(true)]
+  [Guid(IDs.ProfileRights)]
+  public enum ProfileRights
+  {
+    PTRightHideRSAWorkspace = 1
   }
 
   /// <summary>
@@ -543,5 +558,6 @@ namespace PFCaptureCom
     public const string cProfileCapture = "70641664-AEA9-4765-86ED-6D748DA8EFEB";
     public const string ProfileRight = "B1ED800B-2CD3-4CAE-9D8A-C1C869E8B385";
     public const string TableType = "0FA9628D-C135-42E6-91A0-29A4E380A23B";
+    public const string ProfileRights = "5E0C2A51-8D3B-4F6E-9A71-2C4B8E6D1F93";
   }
 }

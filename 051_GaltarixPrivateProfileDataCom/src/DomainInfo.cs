@@ -60,17 +60,24 @@ namespace Galtarix.PrivateProfileDataCom
     public IUserInfoColl Users
     {
       get { return new UserInfoColl(this.domainInfo.Users); }
+      set { this.domainInfo.Users = ((UserInfoColl)value).UnderlyingObject; }
     }
 
     public IGroupInfoColl Groups
     {
       get { return new GroupInfoColl(this.domainInfo.Groups); }
+      set { this.domainInfo.Groups = ((GroupInfoColl)value).UnderlyingObject; }
     }
 
     public bool IsLocal
     {
       get { return domainInfo.IsLocal; }
       set { domainInfo.IsLocal = value; }
+    }
+
+    public void GetDomainFromADsPath(ref string oADsPAth)
+    {
+      domainInfo.GetDomainFromADsPath(ref oADsPAth);
     }
   }
 }

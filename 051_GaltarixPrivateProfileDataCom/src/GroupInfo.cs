@@ -84,6 +84,7 @@ namespace Galtarix.PrivateProfileDataCom
     public IDomainInfo Domain
     {
        get { return new DomainInfo(this.groupInfo.Domain); }
+       set { this.groupInfo.Domain = ((DomainInfo)value).UnderlyingObject; }
     }
 
     public string SID

@@ -30,6 +30,12 @@ namespace Galtarix.PrivateProfileDataCom
     {
       get { return this.profileData; }
     }
+
+    public string AscentPath
+    {
+      get { return this.profileData.AscentPath; }
+      set { this.profileData.AscentPath = value; }
+    }
     
     public void InitProfileData()
     {
@@ -271,12 +277,9 @@ namespace Galtarix.PrivateProfileDataCom
       return null;
     }
     
-    /// <summary>
-    /// Forwards to UpdateGroupTimeOut with the given key, not to a user-specific call.
-    /// </summary>
     public object UpdateUserTimeOut(int lProfKey, int lTimeOut)
     {
-      this.profileData.UpdateGroupTimeOut(lProfKey, lTimeOut);
+      this.profileData.UpdateUserTimeOut(lProfKey, lTimeOut);
       return null;
     }
     public object UpdateGroup(int lProfKey, string sName, string sDesc, int lTimeOut)
@@ -331,6 +334,21 @@ namespace Galtarix.PrivateProfileDataCom
     public void InitUserProfilesSetup()
     {
       this.profileData.InitUserProfilesSetup();
+    }
+
+    public void InitLinkedUnlinkedUsersGroups()
+    {
+      this.profileData.InitLinkedUnlinkedUsersGroups();
+    }
+
+    public void InitLinkedUnlinkedUsers()
+    {
+      this.profileData.InitLinkedUnlinkedUsers();
+    }
+
+    public void InitLinkedUnlinkedGroups()
+    {
+      this.profileData.InitLinkedUnlinkedGroups();
     }
     
     /// <summary>

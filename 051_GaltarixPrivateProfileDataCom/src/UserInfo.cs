@@ -85,6 +85,7 @@ namespace Galtarix.PrivateProfileDataCom
     public IDomainInfo Domain
     {
       get { return new DomainInfo(this.userInfo.Domain); }
+      set { this.userInfo.Domain = ((DomainInfo)value).UnderlyingObject; }
     }
     public string SID
     {
