@@ -2,6 +2,7 @@
 ' Open() opens the SQLite file <ServerPath>/AdminDB/ACSystem.db (ServerPath from the product's
 ' registry key), made from the db/*.sql files beside this assembly, in name order. Stored
 ' procedures and named queries are rows of table KdoProcedure.
+Imports System.Runtime.InteropServices
 Imports Microsoft.Win32
 Imports Mono.Data.Sqlite
 
@@ -20,8 +21,11 @@ Namespace Galtarix.IKdoLib
         Function OpenRecordset(ByVal strSQL As String) As KdoRecordset
         Function OpenTableForInsert(ByVal strTable As String) As KdoRecordset
         Function GetSemaphore(ByVal eType As SemaphoreType, ByVal strName As String) As IKdoSemaphore
+        Sub OpenOldAdmin(ByVal strFile As String, ByVal nFlags As Integer)
+        Function FormatValue(ByVal strTable As String, ByVal strColumn As String, ByVal vValue As Object) As String
     End Interface
 
+    <CoClass(GetType(KdoDatabaseClass))>
     Public Interface KdoDatabase
         Inherits IKdoDatabase
     End Interface
@@ -165,6 +169,24 @@ Namespace Galtarix.IKdoLib
                 oCommand.Parameters.AddWithValue("@Name", strName)
                 Return TryCast(oCommand.ExecuteScalar(), String)
             End Using
+        End Function
+
+        ''' <summary>
+        ''' Opens an old admin database file (admin.mdb): the stand-in for the Access engine opens it as
+        ''' a SQLite file, as it opens the site's own database.
+        ''' </summary>
+        Public Sub OpenOldAdmin(ByVal strFile As String, ByVal nFlags As Integer) Implements IKdoDatabase.OpenOldAdmin
+            If m_oConnection IsNot Nothing Then Return
+            m_oConnection = New SqliteConnection("Data Source=" & strFile.Replace("\", "/") & ";Version=3;Default Timeout=30")
+            m_oConnection.Open()
+            ApplyDbFiles()
+        End Sub
+
+        ''' <summary>The value as an SQL literal for the column: a number as it is, text quoted.</summary>
+        Public Function FormatValue(ByVal strTable As String, ByVal strColumn As String, ByVal vValue As Object) As String Implements IKdoDatabase.FormatValue
+            If vValue Is Nothing OrElse IsDBNull(vValue) Then Return "NULL"
+            If TypeOf vValue Is String Then Return "'" & CStr(vValue).Replace("'", "''") & "'"
+            Return Convert.ToString(vValue, Globalization.CultureInfo.InvariantCulture)
         End Function
     End Class
 

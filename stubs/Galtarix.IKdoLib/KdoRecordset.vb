@@ -16,6 +16,8 @@ Namespace Galtarix.IKdoLib
         Sub AddNew()
         Sub Update()
         Sub Close()
+        ReadOnly Property FieldCount As Integer
+        ReadOnly Property FieldName(ByVal nIndex As Integer) As String
     End Interface
 
     Public Interface KdoRecordset
@@ -134,6 +136,18 @@ Namespace Galtarix.IKdoLib
             m_oRows.Clear()
             m_oNewRow = Nothing
         End Sub
+
+        Public ReadOnly Property FieldCount As Integer Implements IKdoRecordset.FieldCount
+            Get
+                Return m_astrColumns.Count
+            End Get
+        End Property
+
+        Public ReadOnly Property FieldName(ByVal nIndex As Integer) As String Implements IKdoRecordset.FieldName
+            Get
+                Return m_astrColumns(nIndex)
+            End Get
+        End Property
     End Class
 
 End Namespace
