@@ -10,6 +10,7 @@ Namespace Galtarix.IKdoLib
         Function AddParameter(ByVal strName As String, ByVal vValue As Object, ByVal nSize As Integer, Optional ByVal eType As ParameterType = ParameterType.kdoParamInput) As KdoParameter
         Sub Execute(ByVal bFlag As Boolean)
         Function OpenRecordset() As KdoRecordset
+        ReadOnly Property ParameterValue(ByVal vIndex As Object) As Object
     End Interface
 
     Public Interface KdoCommand
@@ -48,13 +49,14 @@ Namespace Galtarix.IKdoLib
 
         Public Function AddParameter(ByVal strName As String, ByVal vValue As Object, ByVal nSize As Integer, Optional ByVal eType As ParameterType = ParameterType.kdoParamInput) As KdoParameter Implements IKdoCommand.AddParameter
             Dim oParameter As New KdoParameterClass(strName, vValue)
+            oParameter.Direction = eType
             m_oParameters.Add(oParameter)
             Return oParameter
         End Function
 
         Public Sub Execute(ByVal bFlag As Boolean) Implements IKdoCommand.Execute
             Using oCommand As SqliteCommand = NewSqlCommand()
-                oCommand.ExecuteNonQuery()
+                If m_oParameters.Exists(Function(p) p.Direction = ParameterType.kdoParamOutput) Then ReadOutputParameters(oCommand) Else oCommand.ExecuteNonQuery()
             End Using
         End Sub
 
@@ -71,6 +73,27 @@ Namespace Galtarix.IKdoLib
             Next
             Return oCommand
         End Function
+
+        ''' <summary>A parameter's value by position or name; an output parameter's after Execute.</summary>
+        Public ReadOnly Property ParameterValue(ByVal vIndex As Object) As Object Implements IKdoCommand.ParameterValue
+            Get
+                If TypeOf vIndex Is String Then Return m_oParameters.Find(Function(p) String.Equals(p.Name, CStr(vIndex), StringComparison.OrdinalIgnoreCase)).Value
+                Return m_oParameters(Convert.ToInt32(vIndex)).Value
+            End Get
+        End Property
+
+        ''' <summary>Each output parameter takes the same-named column of the first row the command returns.</summary>
+        Private Sub ReadOutputParameters(ByVal oCommand As SqliteCommand)
+            Using oReader As SqliteDataReader = oCommand.ExecuteReader()
+                If Not oReader.Read() Then Return
+                For Each oParameter As KdoParameterClass In m_oParameters
+                    If oParameter.Direction <> ParameterType.kdoParamOutput Then Continue For
+                    For i As Integer = 0 To oReader.FieldCount - 1
+                        If String.Equals(oReader.GetName(i), oParameter.Name, StringComparison.OrdinalIgnoreCase) Then oParameter.Value = oReader.GetValue(i)
+                    Next
+                Next
+            End Using
+        End Sub
     End Class
 
     Public Class KdoParameterClass
@@ -98,6 +121,8 @@ Namespace Galtarix.IKdoLib
                 m_vValue = value
             End Set
         End Property
+
+        Friend Direction As ParameterType = ParameterType.kdoParamInput
     End Class
 
 End Namespace

@@ -2,6 +2,7 @@
 ' Open() opens the SQLite file <ServerPath>/AdminDB/ACSystem.db (ServerPath from the product's
 ' registry key), made from the db/*.sql files beside this assembly, in name order. Stored
 ' procedures and named queries are rows of table KdoProcedure.
+Imports System.Runtime.InteropServices
 Imports Microsoft.Win32
 Imports Mono.Data.Sqlite
 
@@ -20,8 +21,19 @@ Namespace Galtarix.IKdoLib
         Function OpenRecordset(ByVal strSQL As String) As KdoRecordset
         Function OpenTableForInsert(ByVal strTable As String) As KdoRecordset
         Function GetSemaphore(ByVal eType As SemaphoreType, ByVal strName As String) As IKdoSemaphore
+        Function FormatCommandValue(ByVal strTable As String, ByVal strColumn As String, ByVal vValue As Object, ByVal oCommand As KdoCommand) As String
+        Sub OpenOldAdmin(ByVal strFile As String, ByVal nFlags As Integer)
+        Function FormatValue(ByVal strTable As String, ByVal strColumn As String, ByVal vValue As Object) As String
+        Sub OpenWithName(ByVal strName As String)
+        Property DisabledResourceLookup As Boolean
+        Sub UpdateOnlyOnce()
+        Sub Execute(ByVal strSQL As String, ByVal bFlag As Boolean)
+        Sub ExecuteCommand(ByVal oCommand As KdoCommand, ByVal bFlag As Boolean)
+        Function OpenTable(ByVal strTable As String) As KdoRecordset
+        ReadOnly Property Schema As Object
     End Interface
 
+    <CoClass(GetType(KdoDatabaseClass))>
     Public Interface KdoDatabase
         Inherits IKdoDatabase
     End Interface
@@ -133,7 +145,7 @@ Namespace Galtarix.IKdoLib
         End Function
 
         Public Function OpenRecordset(ByVal strSQL As String) As KdoRecordset Implements IKdoDatabase.OpenRecordset
-            Return New KdoRecordsetClass(Me, NewSqlCommand(strSQL), Nothing)
+            Return New KdoRecordsetClass(Me, NewSqlCommand(strSQL), SingleTable(strSQL))
         End Function
 
         ''' <summary>An empty recordset of the table's columns, for AddNew and Update.</summary>
@@ -166,6 +178,89 @@ Namespace Galtarix.IKdoLib
                 Return TryCast(oCommand.ExecuteScalar(), String)
             End Using
         End Function
+
+        ''' <summary>
+        ''' The value of a column for the text of oCommand: it becomes a parameter of the command, and
+        ''' the text takes the parameter's name.
+        ''' </summary>
+        Public Function FormatCommandValue(ByVal strTable As String, ByVal strColumn As String, ByVal vValue As Object, ByVal oCommand As KdoCommand) As String Implements IKdoDatabase.FormatCommandValue
+            Dim strName As String = "v" & Guid.NewGuid().ToString("N")
+            oCommand.AddParameter(strName, vValue, 0)
+            Return "@" & strName
+        End Function
+
+        ''' <summary>
+        ''' Opens an old admin database file (admin.mdb): the stand-in for the Access engine opens it as
+        ''' a SQLite file, as it opens the site's own database.
+        ''' </summary>
+        Public Sub OpenOldAdmin(ByVal strFile As String, ByVal nFlags As Integer) Implements IKdoDatabase.OpenOldAdmin
+            If m_oConnection IsNot Nothing Then Return
+            m_oConnection = New SqliteConnection("Data Source=" & strFile.Replace("\", "/") & ";Version=3;Default Timeout=30")
+            m_oConnection.Open()
+            ApplyDbFiles()
+        End Sub
+
+        ''' <summary>The value as an SQL literal for the column: a number as it is, text quoted.</summary>
+        Public Function FormatValue(ByVal strTable As String, ByVal strColumn As String, ByVal vValue As Object) As String Implements IKdoDatabase.FormatValue
+            If vValue Is Nothing OrElse IsDBNull(vValue) Then Return "NULL"
+            If TypeOf vValue Is String Then Return "'" & CStr(vValue).Replace("'", "''") & "'"
+            Return Convert.ToString(vValue, Globalization.CultureInfo.InvariantCulture)
+        End Function
+
+        ''' <summary>Opens the site's database; the name tells the caller (a log name in the engine).</summary>
+        Public Sub OpenWithName(ByVal strName As String) Implements IKdoDatabase.OpenWithName
+            Open()
+        End Sub
+
+        ''' <summary>Whether the engine looks up localized names; the database's rows are the same either way.</summary>
+        Public Property DisabledResourceLookup As Boolean Implements IKdoDatabase.DisabledResourceLookup
+
+        ''' <summary>Writes in the open transaction are made once, at commit: SQLite does that already.</summary>
+        Public Sub UpdateOnlyOnce() Implements IKdoDatabase.UpdateOnlyOnce
+        End Sub
+
+        Public Sub Execute(ByVal strSQL As String, ByVal bFlag As Boolean) Implements IKdoDatabase.Execute
+            GetNewCommand(strSQL, CommandType.kdoCmdSQLText).Execute(bFlag)
+        End Sub
+
+        Public Sub ExecuteCommand(ByVal oCommand As KdoCommand, ByVal bFlag As Boolean) Implements IKdoDatabase.ExecuteCommand
+            oCommand.Execute(bFlag)
+        End Sub
+
+        ''' <summary>All rows of the table, which Update and Delete write back to.</summary>
+        Public Function OpenTable(ByVal strTable As String) As KdoRecordset Implements IKdoDatabase.OpenTable
+            Return New KdoRecordsetClass(Me, NewSqlCommand("SELECT * FROM [" & strTable & "]"), strTable)
+        End Function
+
+        ''' <summary>The database's schema; its Version is SQLite's schema version.</summary>
+        Public ReadOnly Property Schema As Object Implements IKdoDatabase.Schema
+            Get
+                Using oCommand As SqliteCommand = NewSqlCommand("PRAGMA schema_version")
+                    Return New KdoSchemaClass(Convert.ToInt32(oCommand.ExecuteScalar()))
+                End Using
+            End Get
+        End Property
+
+        ''' <summary>The table of a "SELECT * FROM table ..." query, else Nothing: its rows can be updated and deleted.</summary>
+        Private Shared Function SingleTable(ByVal strSQL As String) As String
+            Dim oMatch As Text.RegularExpressions.Match = Text.RegularExpressions.Regex.Match(strSQL,
+                "^\s*SELECT\s+\*\s+FROM\s+\[?(\w+)\]?\s*($|WHERE\b|ORDER\b)", Text.RegularExpressions.RegexOptions.IgnoreCase)
+            Return If(oMatch.Success, oMatch.Groups(1).Value, Nothing)
+        End Function
+    End Class
+
+    Public Interface IDorvolinSchema
+        ReadOnly Property Version As Integer
+    End Interface
+
+    Public Class KdoSchemaClass
+        Implements IDorvolinSchema
+
+        Friend Sub New(ByVal nVersion As Integer)
+            Version = nVersion
+        End Sub
+
+        Public ReadOnly Property Version As Integer Implements IDorvolinSchema.Version
     End Class
 
 End Namespace

@@ -9,6 +9,7 @@ Namespace Galtarix.IKdoLib
     Public Interface IKdoSemaphore
         Sub Seize(ByVal bWait As Boolean, ByVal nRetryCount As Integer, ByVal nRetryDelay As Integer)
         Sub Relinquish()
+        ReadOnly Property IsSeized As Boolean
     End Interface
 
     Public Class KdoSemaphoreClass
@@ -46,6 +47,17 @@ Namespace Galtarix.IKdoLib
                 oCommand.ExecuteNonQuery()
             End Using
         End Sub
+
+        ''' <summary>Whether this semaphore holds its row.</summary>
+        Public ReadOnly Property IsSeized As Boolean Implements IKdoSemaphore.IsSeized
+            Get
+                Using oCommand As SqliteCommand = m_oDatabase.NewSqlCommand("SELECT COUNT(*) FROM KdoSemaphore WHERE Name = @Name AND Owner = @Owner")
+                    oCommand.Parameters.AddWithValue("@Name", m_strName)
+                    oCommand.Parameters.AddWithValue("@Owner", m_strOwner)
+                    Return Convert.ToInt32(oCommand.ExecuteScalar()) > 0
+                End Using
+            End Get
+        End Property
     End Class
 
 End Namespace
