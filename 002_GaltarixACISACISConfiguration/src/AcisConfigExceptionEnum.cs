@@ -36,6 +36,7 @@ namespace Galtarix.ACIS.ACISConfiguration
         SiteNotSynchronized = 114,
         RemoveAlternateSite = 115,
         DuplicateSiteName = 116,
-        DatabaseNeedsRefresh = 117
+        DatabaseNeedsRefresh = 117,
+        CannotRecallBatchDatabaseVersionMismatch = 118
     }
 }

@@ -23,6 +23,16 @@ Namespace Galtarix.IKdoLib
         Function GetSemaphore(ByVal eType As SemaphoreType, ByVal strName As String) As IKdoSemaphore
         Sub OpenOldAdmin(ByVal strFile As String, ByVal nFlags As Integer)
         Function FormatValue(ByVal strTable As String, ByVal strColumn As String, ByVal vValue As Object) As String
+        Function FormatCommandValue(ByVal strTable As String, ByVal strColumn As String, ByVal vValue As Object, ByVal oCommand As KdoCommand) As String
+        Sub OpenOldAdmin(ByVal strFile As String, ByVal nFlags As Integer)
+        Function FormatValue(ByVal strTable As String, ByVal strColumn As String, ByVal vValue As Object) As String
+        Sub OpenWithName(ByVal strName As String)
+        Property DisabledResourceLookup As Boolean
+        Sub UpdateOnlyOnce()
+        Sub Execute(ByVal strSQL As String, ByVal bFlag As Boolean)
+        Sub ExecuteCommand(ByVal oCommand As KdoCommand, ByVal bFlag As Boolean)
+        Function OpenTable(ByVal strTable As String) As KdoRecordset
+        ReadOnly Property Schema As Object
     End Interface
 
     <CoClass(GetType(KdoDatabaseClass))>
@@ -137,7 +147,7 @@ Namespace Galtarix.IKdoLib
         End Function
 
         Public Function OpenRecordset(ByVal strSQL As String) As KdoRecordset Implements IKdoDatabase.OpenRecordset
-            Return New KdoRecordsetClass(Me, NewSqlCommand(strSQL), Nothing)
+            Return New KdoRecordsetClass(Me, NewSqlCommand(strSQL), SingleTable(strSQL))
         End Function
 
         ''' <summary>An empty recordset of the table's columns, for AddNew and Update.</summary>
@@ -172,6 +182,16 @@ Namespace Galtarix.IKdoLib
         End Function
 
         ''' <summary>
+        ''' The value of a column for the text of oCommand: it becomes a parameter of the command, and
+        ''' the text takes the parameter's name.
+        ''' </summary>
+        Public Function FormatCommandValue(ByVal strTable As String, ByVal strColumn As String, ByVal vValue As Object, ByVal oCommand As KdoCommand) As String Implements IKdoDatabase.FormatCommandValue
+            Dim strName As String = "v" & Guid.NewGuid().ToString("N")
+            oCommand.AddParameter(strName, vValue, 0)
+            Return "@" & strName
+        End Function
+
+        ''' <summary>
         ''' Opens an old admin database file (admin.mdb): the stand-in for the Access engine opens it as
         ''' a SQLite file, as it opens the site's own database.
         ''' </summary>
@@ -188,6 +208,61 @@ Namespace Galtarix.IKdoLib
             If TypeOf vValue Is String Then Return "'" & CStr(vValue).Replace("'", "''") & "'"
             Return Convert.ToString(vValue, Globalization.CultureInfo.InvariantCulture)
         End Function
+
+        ''' <summary>Opens the site's database; the name tells the caller (a log name in the engine).</summary>
+        Public Sub OpenWithName(ByVal strName As String) Implements IKdoDatabase.OpenWithName
+            Open()
+        End Sub
+
+        ''' <summary>Whether the engine looks up localized names; the database's rows are the same either way.</summary>
+        Public Property DisabledResourceLookup As Boolean Implements IKdoDatabase.DisabledResourceLookup
+
+        ''' <summary>Writes in the open transaction are made once, at commit: SQLite does that already.</summary>
+        Public Sub UpdateOnlyOnce() Implements IKdoDatabase.UpdateOnlyOnce
+        End Sub
+
+        Public Sub Execute(ByVal strSQL As String, ByVal bFlag As Boolean) Implements IKdoDatabase.Execute
+            GetNewCommand(strSQL, CommandType.kdoCmdSQLText).Execute(bFlag)
+        End Sub
+
+        Public Sub ExecuteCommand(ByVal oCommand As KdoCommand, ByVal bFlag As Boolean) Implements IKdoDatabase.ExecuteCommand
+            oCommand.Execute(bFlag)
+        End Sub
+
+        ''' <summary>All rows of the table, which Update and Delete write back to.</summary>
+        Public Function OpenTable(ByVal strTable As String) As KdoRecordset Implements IKdoDatabase.OpenTable
+            Return New KdoRecordsetClass(Me, NewSqlCommand("SELECT * FROM [" & strTable & "]"), strTable)
+        End Function
+
+        ''' <summary>The database's schema; its Version is SQLite's schema version.</summary>
+        Public ReadOnly Property Schema As Object Implements IKdoDatabase.Schema
+            Get
+                Using oCommand As SqliteCommand = NewSqlCommand("PRAGMA schema_version")
+                    Return New KdoSchemaClass(Convert.ToInt32(oCommand.ExecuteScalar()))
+                End Using
+            End Get
+        End Property
+
+        ''' <summary>The table of a "SELECT * FROM table ..." query, else Nothing: its rows can be updated and deleted.</summary>
+        Private Shared Function SingleTable(ByVal strSQL As String) As String
+            Dim oMatch As Text.RegularExpressions.Match = Text.RegularExpressions.Regex.Match(strSQL,
+                "^\s*SELECT\s+\*\s+FROM\s+\[?(\w+)\]?\s*($|WHERE\b|ORDER\b)", Text.RegularExpressions.RegexOptions.IgnoreCase)
+            Return If(oMatch.Success, oMatch.Groups(1).Value, Nothing)
+        End Function
+    End Class
+
+    Public Interface IDorvolinSchema
+        ReadOnly Property Version As Integer
+    End Interface
+
+    Public Class KdoSchemaClass
+        Implements IDorvolinSchema
+
+        Friend Sub New(ByVal nVersion As Integer)
+            Version = nVersion
+        End Sub
+
+        Public ReadOnly Property Version As Integer Implements IDorvolinSchema.Version
     End Class
 
 End Namespace
