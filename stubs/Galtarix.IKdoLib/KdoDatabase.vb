@@ -21,8 +21,6 @@ Namespace Galtarix.IKdoLib
         Function OpenRecordset(ByVal strSQL As String) As KdoRecordset
         Function OpenTableForInsert(ByVal strTable As String) As KdoRecordset
         Function GetSemaphore(ByVal eType As SemaphoreType, ByVal strName As String) As IKdoSemaphore
-        Sub OpenOldAdmin(ByVal strFile As String, ByVal nFlags As Integer)
-        Function FormatValue(ByVal strTable As String, ByVal strColumn As String, ByVal vValue As Object) As String
         Function FormatCommandValue(ByVal strTable As String, ByVal strColumn As String, ByVal vValue As Object, ByVal oCommand As KdoCommand) As String
         Sub OpenOldAdmin(ByVal strFile As String, ByVal nFlags As Integer)
         Function FormatValue(ByVal strTable As String, ByVal strColumn As String, ByVal vValue As Object) As String

@@ -16,8 +16,6 @@ Namespace Galtarix.IKdoLib
         Sub AddNew()
         Sub Update()
         Sub Close()
-        ReadOnly Property FieldCount As Integer
-        ReadOnly Property FieldName(ByVal nIndex As Integer) As String
         ReadOnly Property FieldValueShort(ByVal vIndex As Object) As Short
         Sub Delete()
         ReadOnly Property FieldCount As Integer
