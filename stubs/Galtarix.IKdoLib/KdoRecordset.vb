@@ -18,6 +18,10 @@ Namespace Galtarix.IKdoLib
         Sub Close()
         ReadOnly Property FieldValueShort(ByVal vIndex As Object) As Short
         Sub Delete()
+        ReadOnly Property FieldCount As Integer
+        ReadOnly Property FieldName(ByVal nIndex As Integer) As String
+        Sub MoveLast()
+        ReadOnly Property RowCount As Integer
     End Interface
 
     Public Interface KdoRecordset
@@ -197,6 +201,27 @@ Namespace Galtarix.IKdoLib
             Next
             Return oResult
         End Function
+        Public ReadOnly Property FieldCount As Integer Implements IKdoRecordset.FieldCount
+            Get
+                Return m_astrColumns.Count
+            End Get
+        End Property
+
+        Public ReadOnly Property FieldName(ByVal nIndex As Integer) As String Implements IKdoRecordset.FieldName
+            Get
+                Return m_astrColumns(nIndex)
+            End Get
+        End Property
+
+        Public Sub MoveLast() Implements IKdoRecordset.MoveLast
+            m_nPosition = Math.Max(m_oRows.Count - 1, 0)
+        End Sub
+
+        Public ReadOnly Property RowCount As Integer Implements IKdoRecordset.RowCount
+            Get
+                Return m_oRows.Count
+            End Get
+        End Property
     End Class
 
 End Namespace
