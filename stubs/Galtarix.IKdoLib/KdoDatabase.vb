@@ -22,7 +22,6 @@ Namespace Galtarix.IKdoLib
         Function OpenTableForInsert(ByVal strTable As String) As KdoRecordset
         Function GetSemaphore(ByVal eType As SemaphoreType, ByVal strName As String) As IKdoSemaphore
         Function FormatCommandValue(ByVal strTable As String, ByVal strColumn As String, ByVal vValue As Object, ByVal oCommand As IKdoCommand) As String
-        Function FormatCommandValue(ByVal strTable As String, ByVal strColumn As String, ByVal vValue As Object, ByVal oCommand As KdoCommand) As String
         Sub OpenOldAdmin(ByVal strFile As String, ByVal nFlags As Integer)
         Function FormatValue(ByVal strTable As String, ByVal strColumn As String, ByVal vValue As Object) As String
         Sub OpenWithName(ByVal strName As String)
@@ -185,7 +184,6 @@ Namespace Galtarix.IKdoLib
         ''' the text takes the parameter's name.
         ''' </summary>
         Public Function FormatCommandValue(ByVal strTable As String, ByVal strColumn As String, ByVal vValue As Object, ByVal oCommand As IKdoCommand) As String Implements IKdoDatabase.FormatCommandValue
-        Public Function FormatCommandValue(ByVal strTable As String, ByVal strColumn As String, ByVal vValue As Object, ByVal oCommand As KdoCommand) As String Implements IKdoDatabase.FormatCommandValue
             Dim strName As String = "v" & Guid.NewGuid().ToString("N")
             oCommand.AddParameter(strName, vValue, 0)
             Return "@" & strName
