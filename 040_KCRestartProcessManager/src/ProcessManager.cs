@@ -11,6 +11,7 @@ using System.Xml;
 using System.Threading;
 using System.Security.Principal;
 using System.Security.AccessControl;
+using ServiceController = ServiceControlManager.ServiceController;
 
 namespace KCRestartProcessManager
 {
@@ -488,7 +489,7 @@ namespace KCRestartProcessManager
 
                     try
                     {
-                        strProcessFileName = oProcess.MainModule.FileName;
+                        strProcessFileName = ProcessCommandLine.MainFileName(oProcess);
                     }
                     catch (Exception ex)
                     {
@@ -659,7 +660,7 @@ namespace KCRestartProcessManager
                 {
                     try
                     {
-                        strProcessFileName = oProcess.MainModule.FileName;
+                        strProcessFileName = ProcessCommandLine.MainFileName(oProcess);
                     }
                     catch (Exception ex)
                     {
@@ -1205,7 +1206,7 @@ namespace KCRestartProcessManager
             {
                 ProcessInfo oProcInfo = new ProcessInfo();
                 oProcInfo.SetProcess(oProcess);
-                oProcInfo.ProcessName = oProcess.MainModule.ModuleName;
+                oProcInfo.ProcessName = Path.GetFileName(ProcessCommandLine.MainFileName(oProcess));
                 ServiceController oService = GetProcessService(oProcInfo, false);
                 oProcInfo.SetService(oService);
                 if (oService != null)

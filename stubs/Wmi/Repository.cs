@@ -175,8 +175,11 @@ namespace System.Management
 		{
 			if (!ServiceControlManager.ServiceRegistry.IsInstalled(strName))
 				return null;
-			using (ServiceControlManager.ServiceController oService = new ServiceControlManager.ServiceController(strName))
+			// One registry handle at a time: under Mono, closing a key's handle empties the other open ones.
+			object oProcessId;
 			using (RegistryKey oKey = ServiceControlManager.ServiceRegistry.OpenService(strName))
+				oProcessId = oKey.GetValue("ProcessId", 0);
+			using (ServiceControlManager.ServiceController oService = new ServiceControlManager.ServiceController(strName))
 			{
 				bool bRunning = oService.Status == System.ServiceProcess.ServiceControllerStatus.Running;
 				return new Dictionary<string, object>(StringComparer.OrdinalIgnoreCase)
@@ -184,7 +187,7 @@ namespace System.Management
 					{ "Name", oService.ServiceName },
 					{ "DisplayName", oService.DisplayName },
 					{ "PathName", oService.ImagePath },
-					{ "ProcessId", bRunning ? Convert.ToUInt32(oKey.GetValue("ProcessId", 0)) : 0u },
+					{ "ProcessId", bRunning ? Convert.ToUInt32(oProcessId) : 0u },
 					{ "StartMode", oService.StartType == System.ServiceProcess.ServiceStartMode.Automatic ? "Auto" : oService.StartType.ToString() },
 					{ "State", bRunning ? "Running" : "Stopped" },
 					{ "Started", bRunning },
