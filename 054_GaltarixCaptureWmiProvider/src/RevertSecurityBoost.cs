@@ -93,7 +93,7 @@ namespace Galtarix.Capture.WmiProvider
                     if (m_oSecurityBoost != null)
                     {
                         m_oSecurityBoost.Cleanup();
-                        System.Runtime.InteropServices.Marshal.ReleaseComObject(m_oSecurityBoost);
+                        if (System.Runtime.InteropServices.Marshal.IsComObject(m_oSecurityBoost)) System.Runtime.InteropServices.Marshal.ReleaseComObject(m_oSecurityBoost);
                         m_oSecurityBoost = null;
                     }
                 }

@@ -300,7 +300,7 @@ namespace Galtarix.Capture.WmiProvider
             finally
             {
                 // The COM object is released even if reading the version fails.
-                Marshal.ReleaseComObject(repository);
+                if (Marshal.IsComObject(repository)) Marshal.ReleaseComObject(repository);
             }
         }
 
@@ -310,7 +310,7 @@ namespace Galtarix.Capture.WmiProvider
             IKdoRecordset recordset = null;
             try
             {
-                command = this.database.GetNewCommand("procGetSiteInfo", CommandType.KdoCmdStoredProcedure);
+                command = this.database.GetNewCommand("procGetSiteInfo", CommandType.kdoCmdStoredProcedure);
                 recordset = this.database.OpenCommandRecordset(command);
 
                 // Just read the first record (there will only be one)
@@ -325,8 +325,8 @@ namespace Galtarix.Capture.WmiProvider
                 // If we don't explicitly close the recordset then second attempts to open a 
                 // recordset/command will not work because the connection is already in use
                 recordset.Close();
-                Marshal.ReleaseComObject(recordset);
-                Marshal.ReleaseComObject(command);
+                if (Marshal.IsComObject(recordset)) Marshal.ReleaseComObject(recordset);
+                if (Marshal.IsComObject(command)) Marshal.ReleaseComObject(command);
             }
         }
 
@@ -368,8 +368,8 @@ namespace Galtarix.Capture.WmiProvider
                 // If we don't explicitly close the recordset then second attempts to open a 
                 // recordset/command will not work because the connection is already in use
                 recordset.Close();
-                Marshal.ReleaseComObject(recordset);
-                Marshal.ReleaseComObject(command);
+                if (Marshal.IsComObject(recordset)) Marshal.ReleaseComObject(recordset);
+                if (Marshal.IsComObject(command)) Marshal.ReleaseComObject(command);
             }
         }
 
@@ -388,7 +388,7 @@ namespace Galtarix.Capture.WmiProvider
             finally
             {
                 recordset.Close();
-                Marshal.ReleaseComObject(recordset);
+                if (Marshal.IsComObject(recordset)) Marshal.ReleaseComObject(recordset);
             }
             return queueLength;
         }
