@@ -21,6 +21,7 @@ Namespace Galtarix.IKdoLib
         Function OpenTableForInsert(ByVal strTable As String) As KdoRecordset
         Function GetSemaphore(ByVal eType As SemaphoreType, ByVal strName As String) As IKdoSemaphore
         Function FormatCommandValue(ByVal strTable As String, ByVal strColumn As String, ByVal vValue As Object, ByVal oCommand As IKdoCommand) As String
+        Function OpenCommandRecordset(ByVal oCommand As KdoCommand) As KdoRecordset
     End Interface
 
     Public Interface KdoDatabase
@@ -176,6 +177,11 @@ Namespace Galtarix.IKdoLib
             Dim strName As String = "v" & Guid.NewGuid().ToString("N")
             oCommand.AddParameter(strName, vValue, 0)
             Return "@" & strName
+        End Function
+
+        ''' <summary>The rows of a command made by GetNewCommand.</summary>
+        Public Function OpenCommandRecordset(ByVal oCommand As KdoCommand) As KdoRecordset Implements IKdoDatabase.OpenCommandRecordset
+            Return oCommand.OpenRecordset()
         End Function
     End Class
 

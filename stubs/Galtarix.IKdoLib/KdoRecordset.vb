@@ -18,6 +18,7 @@ Namespace Galtarix.IKdoLib
         Sub Close()
         ReadOnly Property FieldValueShort(ByVal vIndex As Object) As Short
         Sub Delete()
+        ReadOnly Property RowCount As Integer
     End Interface
 
     Public Interface KdoRecordset
@@ -197,6 +198,12 @@ Namespace Galtarix.IKdoLib
             Next
             Return oResult
         End Function
+
+        Public ReadOnly Property RowCount As Integer Implements IKdoRecordset.RowCount
+            Get
+                Return m_oRows.Count
+            End Get
+        End Property
     End Class
 
 End Namespace
