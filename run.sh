@@ -8,7 +8,8 @@ mkdir -p "$run/site"
 [ -d "$root/site" ] && cp -rn "$root/site/." "$run/site/"
 key="$run/registry/LocalMachine/software/galtarix image products/ascent capture/3.0"
 mkdir -p "$key"
-cat > "$key/values.xml" <<XML
+# Kept between starts (installers add values to the key) once it names this run folder.
+grep -qs ">$run/site<" "$key/values.xml" || cat > "$key/values.xml" <<XML
 <values>
 <value name="ServerPath" type="string">$run/site</value>
 <value name="LocalPath" type="string">$run/site/Local</value>
