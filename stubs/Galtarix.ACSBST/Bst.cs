@@ -42,10 +42,9 @@ namespace Galtarix.ACSBST
 			return s_bActive;
 		}
 
-		/// <summary>Ends the boost and the session.</summary>
+		/// <summary>Ends this object's session; the process keeps its boost state.</summary>
 		public void Cleanup()
 		{
-			s_bActive = false;
 			m_bInitialized = false;
 		}
 
