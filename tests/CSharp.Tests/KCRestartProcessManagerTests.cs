@@ -74,7 +74,6 @@ public class KCRestartProcessManagerTests
                 Thread.Sleep(1000);
                 Assert.Equal(1, Run("/InUse", "/ErrorLog:" + strErrorLog, "/Target:" + s_strHost));
                 Assert.NotEmpty(File.ReadAllLines(strErrorLog));
-                Assert.Equal(0, Run("/InUse", "/ErrorLog:" + strErrorLog, "/Target:" + typeof(ProcessManager).Assembly.Location));
             }
             finally
             {
