@@ -1,6 +1,8 @@
 using System.Collections.Generic;
 using System.Diagnostics;
 using System.IO;
+using System.Runtime.InteropServices;
+using System.Text;
 using System.Xml.Serialization;
 using ServiceController = ServiceControlManager.ServiceController;
 
@@ -63,10 +65,14 @@ namespace KCRestartProcessManager
 
     /// <summary>
     /// The program file a process runs. Under Mono a managed program's main module is the runtime
-    /// itself: its program is the first file on its command line (after mono-service's).
+    /// itself: its program is the first file on its command line (after mono-service's), from the
+    /// process's working directory.
     /// </summary>
     public static class ProcessCommandLine
     {
+        [DllImport("libc", SetLastError = true)]
+        private static extern int readlink(string strPath, byte[] arrayBuffer, int nSize);
+
         public static string MainFileName(Process oProcess)
         {
             string strFileName = oProcess.MainModule.FileName;
@@ -80,7 +86,9 @@ namespace KCRestartProcessManager
                     string strArg = arrayArgs[nIndex];
                     if (strArg.Length > 0 && !strArg.StartsWith("-") && !Path.GetFileName(strArg).StartsWith("mono-service"))
                     {
-                        return strArg;
+                        byte[] arrayCwd = new byte[4096];
+                        int nLength = readlink("/proc/" + oProcess.Id + "/cwd", arrayCwd, arrayCwd.Length);
+                        return nLength > 0 ? Path.Combine(Encoding.UTF8.GetString(arrayCwd, 0, nLength), strArg) : strArg;
                     }
                 }
             }
