@@ -40,7 +40,9 @@ public class WmiProviderTests
         typeof(ProjectInstaller).GetField("s_bUseFQDN", BindingFlags.NonPublic | BindingFlags.Static).SetValue(null, null);
         ProjectInstaller oInstaller = InstallProvider();
         Assert.Empty(WmiService.GetInstances());
-        Assert.Equal(new[] { Dns.GetHostEntry(Environment.MachineName).HostName }, Workstations(strSite));
+        string strHost;
+        try { strHost = Dns.GetHostEntry(Environment.MachineName).HostName; } catch (Exception) { strHost = Environment.MachineName; }
+        Assert.Equal(new[] { strHost }, Workstations(strSite));
 
         oInstaller.Uninstall(new Hashtable());
         Assert.Empty(Workstations(strSite));
