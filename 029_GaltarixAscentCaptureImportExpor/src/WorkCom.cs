@@ -87,8 +87,8 @@ namespace Galtarix.AscentCapture.ImportExportCom
 
         public TransferMode TransferMode
         {
-            set { work.TransferMode = value; }
-            get { return work.TransferMode; }
+            set { work.TransferMode = (Galtarix.AscentCapture.ImportExport.Work.TransferModes)value; }
+            get { return (TransferMode)work.TransferMode; }
         }
 
         /// <summary>
@@ -96,7 +96,7 @@ namespace Galtarix.AscentCapture.ImportExportCom
         /// </summary>
         public TransferDirection TransferType
         {   
-            set { work.TransferType = value; }
+            set { work.TransferType = (Galtarix.AscentCapture.ImportExport.Work.TransferDirection)value; }
         }
 
         public bool ShowProgressDialog
@@ -120,8 +120,8 @@ namespace Galtarix.AscentCapture.ImportExportCom
 
         public TransferMode KCNSTransferMode
         {
-            set { work.KCNSTransferMode = value; }
-            get { return work.KCNSTransferMode; }
+            set { work.KCNSTransferMode = (Galtarix.AscentCapture.ImportExport.Work.TransferModes)value; }
+            get { return (TransferMode)work.KCNSTransferMode; }
         }
 
         public void Transfer(string packFile)

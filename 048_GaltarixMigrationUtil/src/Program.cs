@@ -598,7 +598,7 @@ namespace Galtarix.MigrationUtil
                             ExportBatchClass(sFileName, oClasses, bUserProfile, bKCNSProfile);
                             // ExportBatchClass catches its own errors, so this release runs
                             // whether the export worked or not.
-                            Marshal.ReleaseComObject(oClasses);
+                            if (Marshal.IsComObject(oClasses)) Marshal.ReleaseComObject(oClasses);
                         }
                     }
 
@@ -663,7 +663,7 @@ namespace Galtarix.MigrationUtil
                             DorvolinCollection oClasses = null;
                             oClasses = GenerateDorvolinCollection(sClasses);
                             ImportBatchClass(sFileName, oClasses, eTransferMode, bUserProfile, bTransferFlags, KCNSMode);
-                            Marshal.ReleaseComObject(oClasses);
+                            if (Marshal.IsComObject(oClasses)) Marshal.ReleaseComObject(oClasses);
                         }
                     }
                 }
@@ -702,7 +702,7 @@ namespace Galtarix.MigrationUtil
                             if (oExternal.Count == 0)
                             {
                                 WriteLog("Parameter -values: The values param cann't be empty.");
-                                Marshal.ReleaseComObject(oExternal);
+                                if (Marshal.IsComObject(oExternal)) Marshal.ReleaseComObject(oExternal);
                                 goto EndExec;
                             }
 
@@ -710,14 +710,14 @@ namespace Galtarix.MigrationUtil
                             if (!ValidateParamValue(oParams["class"], out sClasses))
                             {
                                 WriteLog(string.Format("Parameter -class: Invalid file path {0}.", oParams["class"]));
-                                Marshal.ReleaseComObject(oExternal);
+                                if (Marshal.IsComObject(oExternal)) Marshal.ReleaseComObject(oExternal);
                                 goto EndExec;
                             }
 
                             if (String.IsNullOrEmpty(sClasses))
                             {
                                 WriteLog("Parameter -class: The class param cann't be empty.");
-                                Marshal.ReleaseComObject(oExternal);
+                                if (Marshal.IsComObject(oExternal)) Marshal.ReleaseComObject(oExternal);
                                 goto EndExec;
                             }
 
@@ -753,7 +753,7 @@ namespace Galtarix.MigrationUtil
                                 // Invalid value of param -a
                                 WriteLog(string.Format(Resources.StringInvalidParamValue, "-a"));
                             }
-                            Marshal.ReleaseComObject(oExternal);
+                            if (Marshal.IsComObject(oExternal)) Marshal.ReleaseComObject(oExternal);
                         }
                         else
                         {
@@ -778,7 +778,7 @@ namespace Galtarix.MigrationUtil
                                 if (oExternal.Count == 0)
                                 {
                                     WriteLog("Parameter -values: The values param cann't be empty.");
-                                    Marshal.ReleaseComObject(oExternal);
+                                    if (Marshal.IsComObject(oExternal)) Marshal.ReleaseComObject(oExternal);
                                 }
                                 else
                                 {
@@ -786,12 +786,12 @@ namespace Galtarix.MigrationUtil
                                     if (!ValidateParamValue(oParams["class"], out sClasses))
                                     {
                                         WriteLog(string.Format("Parameter -class: Invalid file path {0}.", oParams["class"]));
-                                        Marshal.ReleaseComObject(oExternal);
+                                        if (Marshal.IsComObject(oExternal)) Marshal.ReleaseComObject(oExternal);
                                     }
                                     else if (String.IsNullOrEmpty(sClasses))
                                     {
                                         WriteLog("Parameter -class: The class param cann't be empty.");
-                                        Marshal.ReleaseComObject(oExternal);
+                                        if (Marshal.IsComObject(oExternal)) Marshal.ReleaseComObject(oExternal);
                                     }
                                     else
                                     {
@@ -816,7 +816,7 @@ namespace Galtarix.MigrationUtil
                                             WriteLog(string.Format(Resources.StringInvalidParamValue, "-ua"));
                                         }
 
-                                        Marshal.ReleaseComObject(oExternal);
+                                        if (Marshal.IsComObject(oExternal)) Marshal.ReleaseComObject(oExternal);
                                     }
                                 }
                             }
