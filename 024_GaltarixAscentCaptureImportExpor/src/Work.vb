@@ -307,7 +307,7 @@ Public Class Work
                     rs.MoveNext()
                 End While
                 rs.Close()
-                Marshal.ReleaseComObject(rs)
+                If Marshal.IsComObject(rs) Then Marshal.ReleaseComObject(rs)
             End If
         End If
 
@@ -974,7 +974,7 @@ CheckErr:
                 dbSrc.Close()
                 m_bOpenedMdbSrc = False
             End If
-            Marshal.ReleaseComObject(dbSrc)
+            If Marshal.IsComObject(dbSrc) Then Marshal.ReleaseComObject(dbSrc)
             dbSrc = Nothing
         End If
 

@@ -18,6 +18,13 @@ Namespace Galtarix.CaptureDataObjects
             If m_oObject IsNot Nothing AndAlso Marshal.IsComObject(m_oObject) Then Marshal.ReleaseComObject(m_oObject)
             m_oObject = Nothing
         End Sub
+
+        ''' <summary>The wrapped object, until Dispose.</summary>
+        Protected ReadOnly Property WrappedObject As Object
+            Get
+                Return m_oObject
+            End Get
+        End Property
     End Class
 
     Public Class KcCommand
@@ -30,6 +37,18 @@ Namespace Galtarix.CaptureDataObjects
         Public Sub New(ByRef oCommand As KdoCommand)
             MyBase.New(CType(oCommand, IKdoCommand))
         End Sub
+
+        Public Function AddParameter(ByVal strName As String, ByVal vValue As Object, ByVal nSize As Integer, Optional ByVal eType As ParameterType = ParameterType.kdoParamInput) As KdoParameter
+            Return DirectCast(WrappedObject, IKdoCommand).AddParameter(strName, vValue, nSize, eType)
+        End Function
+
+        Public Sub Execute(ByVal bFlag As Boolean)
+            DirectCast(WrappedObject, IKdoCommand).Execute(bFlag)
+        End Sub
+
+        Public Function OpenRecordset() As KdoRecordset
+            Return DirectCast(WrappedObject, IKdoCommand).OpenRecordset()
+        End Function
     End Class
 
     Public Class KcParameter
