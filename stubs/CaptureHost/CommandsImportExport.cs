@@ -91,6 +91,7 @@ namespace CaptureHost
             IWork work = NewImportExport(args, out KdoDatabase database);
             work.Title = "Import";
             work.SourceDirectory = NewFolder();
+            work.DestinationDirectory = work.ServerPath;
             work.Unpack(Path.GetFullPath(args[0]));
             work.PopFromSrc();
             string[] classes = args.Skip(2).Where(a => a != "--progress").ToArray();

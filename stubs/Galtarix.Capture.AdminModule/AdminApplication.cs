@@ -97,6 +97,7 @@ namespace Galtarix.Capture.AdminModule.InteropServices
             {
                 oWork.SetDatabase(m_oDatabase);
                 oWork.SourceDirectory = strFolder;
+                oWork.DestinationDirectory = oWork.ServerPath;
                 oWork.UnPack(strFile);
                 oWork.PopFromSrc();
                 if (oClasses.Count > 0)

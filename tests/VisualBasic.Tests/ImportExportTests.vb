@@ -1,0 +1,196 @@
+Imports System.IO
+Imports System.Windows.Forms
+Imports Galtarix.AscentCapture.ImportExport
+Imports Galtarix.IKdoLib
+Imports Xunit
+
+Public Class ImportExportTests
+    Private Shared Function NewFolder() As String
+        Dim dir As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+        Directory.CreateDirectory(dir)
+        Return dir
+    End Function
+
+    ''' <summary>A new site with its database open.</summary>
+    Private Shared Function OpenSite() As KdoDatabase
+        TestSite.Create()
+        Dim db As KdoDatabase = New KdoDatabase()
+        db.Open()
+        Return db
+    End Function
+
+    Private Shared Sub Execute(ByVal db As KdoDatabase, ByVal sql As String, ParamArray values() As Object)
+        Dim cmd As KdoCommand = db.GetNewCommand(sql, CommandType.kdoCmdSQLText)
+        For i As Integer = 0 To values.Length - 1
+            cmd.AddParameter("p" & i, values(i), 0)
+        Next
+        cmd.Execute(False)
+    End Sub
+
+    Private Shared Function Scalar(ByVal db As KdoDatabase, ByVal sql As String) As String
+        Dim rs As KdoRecordset = db.OpenRecordset(sql)
+        Return If(rs.EOF, Nothing, rs.FieldValueString(0))
+    End Function
+
+    ''' <summary>A batch class with two batch fields.</summary>
+    Private Shared Sub AddBatchClass(ByVal db As KdoDatabase, ByVal name As String, ByVal relVersion As Integer)
+        Execute(db, "INSERT INTO BatchDef (Name, Description, ImageDir, RelVersion) VALUES (@p0, 'first', '/img', @p1)", name, relVersion)
+        Execute(db, "INSERT INTO UserFldDef (BatchDefID, Name) SELECT BatchDefID, 'Vendor' FROM BatchDef WHERE Name = @p0", name)
+        Execute(db, "INSERT INTO UserFldDef (BatchDefID, Name) SELECT BatchDefID, 'Total' FROM BatchDef WHERE Name = @p0", name)
+    End Sub
+
+    ''' <summary>Exports the batch classes of the site into a new folder (its AdminDB holds admin.xml) and returns it.</summary>
+    Private Shared Function Export(ByVal db As KdoDatabase, ParamArray names() As String) As Work
+        Dim work As New Work()
+        work.SetDatabase(db)
+        work.SourceDirectory = work.ServerPath
+        work.DestinationDirectory = NewFolder()
+        work.CreateDestinationDirectory()
+        work.ImportExportBatchClassData = True
+        For Each name As String In names
+            work.Add(name)
+        Next
+        work.Transfer()
+        Return work
+    End Function
+
+    ' 024a-d: a package made on one site lists and imports its batch class, fields and default-group right on another.
+    <Fact>
+    Public Sub ExportThenImportRoundTripsABatchClassBetweenTwoSites()
+        Dim siteA As KdoDatabase = OpenSite()
+        AddBatchClass(siteA, "Invoices", 3)
+        Dim cab As String = Path.Combine(NewFolder(), "p.cab")
+        Export(siteA, "Invoices").Pack(cab)
+        siteA.Close()
+
+        Dim siteB As KdoDatabase = OpenSite()
+        Dim work As New Work()
+        work.SetDatabase(siteB)
+        work.SourceDirectory = NewFolder()
+        work.UnPack(cab)
+        Assert.Equal("", If(work.SourceFile, ""))
+        work.PopFromSrc()
+        Assert.Equal(1, work.Count)
+        Assert.Equal("Invoices", work.Item(0))
+        work.ImportExportBatchClassData = True
+        work.Transfer()
+        Assert.Equal({"Invoices"}, work.TranferredBatchClassNames)
+        Dim id As String = Scalar(siteB, "SELECT BatchDefID FROM BatchDef WHERE Name = 'Invoices'")
+        Assert.Equal("2", Scalar(siteB, "SELECT COUNT(*) FROM UserFldDef WHERE BatchDefID = " & id))
+        Assert.Equal("Administrators", Scalar(siteB, "SELECT p.Name FROM ProfileRight r JOIN UserProfile p ON p.ProfileID = r.ProfileID WHERE r.RightID = 'Invoices'"))
+    End Sub
+
+    ' 024d: a class the site holds is kept, added under a new name, or replaced keeping its ID.
+    <Fact>
+    Public Sub ImportFollowsTheTransferMode()
+        Dim db As KdoDatabase = OpenSite()
+        AddBatchClass(db, "Invoices", 3)
+        Dim package As String = Export(db, "Invoices").DestinationDirectory
+        Execute(db, "UPDATE BatchDef SET Description = 'changed'")
+        Dim messages As New List(Of String)
+        Dim import = Function(mode As Work.TransferModes) As Work
+                         Dim work As New Work()
+                         AddHandler work.Message, Sub(ByRef msg As String) messages.Add(msg)
+                         work.SetDatabase(db)
+                         work.TransferType = Work.TransferDirection.ImportFromXml
+                         work.SourceDirectory = package
+                         work.PopFromSrc()
+                         work.TransferMode = mode
+                         work.ImportExportBatchClassData = True
+                         work.Transfer()
+                         Return work
+                     End Function
+
+        Assert.Empty(import(Work.TransferModes.CreateNewIfNotExist).TranferredBatchClassNames)
+        Assert.Contains(messages, Function(m) m.StartsWith("Warning") AndAlso m.Contains("Invoices"))
+        Assert.Equal("1", Scalar(db, "SELECT COUNT(*) FROM BatchDef"))
+
+        Dim duplicated As Work = import(Work.TransferModes.DuplicateIfExist)
+        Assert.Equal({"Invoices (2)"}, duplicated.TranferredBatchClassNames)
+        Assert.Equal(2, duplicated.GetNewBatchDefIDFromOldName("Invoices"))
+
+        import(Work.TransferModes.UpdateIfExist)
+        Assert.Equal("first", Scalar(db, "SELECT Description FROM BatchDef WHERE BatchDefID = 1"))
+        Assert.Equal("2", Scalar(db, "SELECT COUNT(*) FROM UserFldDef WHERE BatchDefID = 1"))
+        Assert.Equal("2", Scalar(db, "SELECT COUNT(*) FROM BatchDef"))
+    End Sub
+
+    ' 024e: a package holding an old admin.mdb offers its classes above release 2 and imports them.
+    <Fact>
+    Public Sub OldAdminDatabaseOffersAndImportsItsNewerClasses()
+        Dim db As KdoDatabase = OpenSite()
+        Dim folder As String = NewFolder()
+        Dim old As New KdoDatabaseClass()
+        old.OpenOldAdmin(Path.Combine(folder, "admin.mdb"), 0)
+        AddBatchClass(old, "Old", 2)
+        AddBatchClass(old, "Newer", 3)
+        old.Close()
+        Dim cab As String = Path.Combine(NewFolder(), "old.cab")
+        Dim compress As New CabLib.Compress()
+        compress.CompressFolder(folder, cab, "*.*", True, True, 0)
+
+        Dim work As New Work()
+        work.SetDatabase(db)
+        work.SourceDirectory = NewFolder()
+        work.DestinationDirectory = work.ServerPath
+        work.UnPack(cab)
+        Assert.EndsWith("admin.mdb", work.SourceFile)
+        work.PopFromSrc()
+        Assert.Equal(1, work.Count)
+        Assert.Equal("Newer", work.Item(0))
+        work.ImportExportBatchClassData = True
+        work.Transfer()
+        Assert.Equal("Newer", Scalar(db, "SELECT group_concat(Name) FROM BatchDef"))
+        Assert.Equal("2", Scalar(db, "SELECT COUNT(*) FROM UserFldDef"))
+    End Sub
+
+    ' 024f: the class a batch was published from goes to a read-only XML file.
+    <Fact>
+    Public Sub ExportsThePublishedClassOfABatch()
+        Dim db As KdoDatabase = OpenSite()
+        AddBatchClass(db, "Invoices", 3)
+        Execute(db, "INSERT INTO PublishedBatchDef (PubBatchDefID, BatchDefID, Name) VALUES (7, 1, 'Invoices')")
+        Dim work As New Work()
+        work.SetDatabase(db)
+        work.SourceDirectory = work.ServerPath
+        work.DestinationDirectory = Path.Combine(NewFolder(), "pub")
+        work.DestFile = Path.Combine(work.DestinationDirectory, "7.xml")
+        work.XmlExportBatchClass(12, 7)
+        Dim xml As String = File.ReadAllText(work.DestFile)
+        Assert.Contains("<BatchDef BatchDefID=""1"" Name=""Invoices""", xml)
+        Assert.Contains("Name=""Vendor""", xml)
+        Assert.True((File.GetAttributes(work.DestFile) And FileAttributes.ReadOnly) <> 0)
+    End Sub
+
+    ' 024g: the progress window shows the messages; a cancel stops the transfer (error 122, not shown) before any class is written.
+    <Fact>
+    Public Sub ProgressWindowCancelStopsTheTransfer()
+        Dim db As KdoDatabase = OpenSite()
+        AddBatchClass(db, "Invoices", 3)
+        Dim package As String = Export(db, "Invoices").DestinationDirectory
+        Execute(db, "DELETE FROM BatchDef")
+        Dim work As New Work()
+        work.SetDatabase(db)
+        work.TransferType = Work.TransferDirection.ImportFromXml
+        work.SourceDirectory = package
+        work.PopFromSrc()
+        work.ImportExportBatchClassData = True
+        AddHandler work.Message, Sub(ByRef msg As String) If msg.StartsWith("Batch Class") Then work.DoCancel = True
+        Dim dialog As New frmMain(work)
+        Dim shown As String = Nothing
+        Dim timer As New Timer With {.Interval = 300}
+        AddHandler timer.Tick, Sub()
+                                   If dialog.Visible AndAlso dialog.btnCancel.Text = "&Ok" Then
+                                       timer.Stop()
+                                       shown = dialog.txtMsg.Text
+                                       dialog.btnCancel.PerformClick()
+                                   End If
+                               End Sub
+        timer.Start()
+        dialog.Transfer(Nothing)
+        Assert.Equal(122, dialog.ErrNum)
+        Assert.Contains("Transfer started", shown)
+        Assert.DoesNotContain("Completed", shown)
+        Assert.Equal("0", Scalar(db, "SELECT COUNT(*) FROM BatchDef"))
+    End Sub
+End Class
