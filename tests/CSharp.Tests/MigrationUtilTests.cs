@@ -1,0 +1,112 @@
+using System;
+using System.Diagnostics;
+using System.IO;
+using Galtarix.IKdoLib;
+using Xunit;
+
+public class MigrationUtilTests
+{
+    /// <summary>Runs the tool as its own process (no input: the closing "press any key" reads end of input).</summary>
+    static string Run(params string[] args)
+    {
+        var info = new ProcessStartInfo("mono", "\"" + Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Galtarix.MigrationUtil.exe") + "\" " + string.Join(" ", args))
+        {
+            UseShellExecute = false,
+            RedirectStandardInput = true,
+            RedirectStandardOutput = true
+        };
+        using (Process process = Process.Start(info))
+        {
+            process.StandardInput.Close();
+            string output = process.StandardOutput.ReadToEnd();
+            process.WaitForExit();
+            return output;
+        }
+    }
+
+    static KdoDatabase NewSite()
+    {
+        TestSite.Create();
+        KdoDatabase db = new KdoDatabaseClass();
+        db.Open();
+        Sql(db, "INSERT INTO BatchDef (Name, ImageDir) VALUES ('Invoices', '/img')");
+        Sql(db, "INSERT INTO BatchDef (Name) VALUES ('Orders')");
+        return db;
+    }
+
+    static void Sql(KdoDatabase db, string sql)
+    {
+        db.GetNewCommand(sql, CommandType.kdoCmdSQLText).Execute(false);
+    }
+
+    static string Scalar(KdoDatabase db, string sql)
+    {
+        KdoRecordset rs = db.OpenRecordset(sql);
+        return rs.EOF ? null : rs.get_FieldValueString(0);
+    }
+
+    static string NewCab()
+    {
+        string folder = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"));
+        Directory.CreateDirectory(folder);
+        return Path.Combine(folder, "bc.cab");
+    }
+
+    // 048a, b: an export of the named classes imports back under Rename as a copy; unknown names and modes stop it.
+    [Fact]
+    public void ExportThenImportRenamesTheCopy()
+    {
+        KdoDatabase db = NewSite();
+        string cab = NewCab();
+        Assert.Contains("The batch class Nope is not in the system", Run("-u:admin", "-p:x", "-e", "-path:" + cab, "-class:Invoices,Nope"));
+        Assert.False(File.Exists(cab));
+        Assert.Contains("Export BatchClass completely", Run("-u:admin", "-p:x", "-e", "-path:" + cab, "-class:Invoices"));
+        Assert.Contains("Parameter -transfermode: Invalid parameter value.", Run("-u:admin", "-p:x", "-i", "-path:" + cab, "-transfermode:Merge"));
+        Assert.Contains("Import batch class completely", Run("-u:admin", "-p:x", "-i", "-path:" + cab, "-transfermode:Rename"));
+        Assert.Equal("Invoices,Invoices (2),Orders", Scalar(db, "SELECT group_concat(Name) FROM (SELECT Name FROM BatchDef ORDER BY Name)"));
+        db.Close();
+    }
+
+    // 048c: publishing reports the checks; a class with an error is not published.
+    [Fact]
+    public void PublishReportsWarningsAndErrors()
+    {
+        KdoDatabase db = NewSite();
+        string output = Run("-u:admin", "-p:x", "-publish:invoices");
+        Assert.Contains(" - The batch class has no document classes.", output);
+        Assert.Contains("Publishing successful: invoices", output);
+        output = Run("-u:admin", "-p:x", "-publish:Orders");
+        Assert.Contains(" - The batch class has no image folder.", output);
+        Assert.Contains("Publishing aborted: Orders", output);
+        Assert.Equal("Invoices", Scalar(db, "SELECT group_concat(Name) FROM PublishedBatchDef"));
+        db.Close();
+    }
+
+    // 048d: users and remote-site profiles are assigned to the listed classes and taken off again.
+    [Fact]
+    public void AssignsAndUnassignsUsersAndRemoteSiteProfiles()
+    {
+        KdoDatabase db = NewSite();
+        Sql(db, "INSERT INTO UserProfile (Name) VALUES ('jane')");
+        Sql(db, "INSERT INTO RSProfile (Name) VALUES ('Branch1')");
+        Assert.Contains("Assign Users to batch class completely", Run("-u:admin", "-p:x", "-a:user", "-class:Invoices,Orders", "-values:jane"));
+        Assert.Contains("Assign Remote Site Profile to batch class completely", Run("-u:admin", "-p:x", "-a:RemoteProfile", "-class:Orders", "-values:Branch1"));
+        Assert.Equal("Invoices,Orders", Scalar(db, "SELECT group_concat(RightID) FROM (SELECT RightID FROM ProfileRight ORDER BY RightID)"));
+        Assert.Equal("1", Scalar(db, "SELECT COUNT(*) FROM BatchDef_RSProfile"));
+        Assert.Contains("Unassign Users to batch class completely", Run("-u:admin", "-p:x", "-ua:user", "-class:orders", "-values:jane"));
+        Assert.Equal("Invoices", Scalar(db, "SELECT group_concat(RightID) FROM ProfileRight"));
+        Assert.Contains("Not found any of batch classes name: Unknown", Run("-u:admin", "-p:x", "-a:group", "-class:Unknown", "-values:Administrators"));
+        db.Close();
+    }
+
+    // 048e: -? shows the help; two commands at once are a conflict.
+    [Fact]
+    public void HelpAndConflictingCommands()
+    {
+        TestSite.Create();
+        Assert.StartsWith("Galtarix.MigrationUtil: exports, imports", Run("-?"));
+        string output = Run("-e", "-publish:Invoices");
+        Assert.StartsWith("There are conflict paramters", output);
+        Assert.DoesNotContain("Logging-in", output);
+    }
+}
