@@ -1,23 +1,17 @@
--- Batch classes as import/export (024, lib/Galtarix.DBCopy with its AcMap.xml) and the admin API stand-in (048) move them:
--- the batch class, its batch fields and its document class links; RelVersion tells an old admin database's classes.
-CREATE TABLE IF NOT EXISTS BatchDef (BatchDefID INTEGER PRIMARY KEY AUTOINCREMENT, Name TEXT NOT NULL, Description TEXT, ImageDir TEXT, RelVersion INTEGER NOT NULL DEFAULT 3);
-CREATE TABLE IF NOT EXISTS UserFldDef (UserFldDefID INTEGER PRIMARY KEY AUTOINCREMENT, BatchDefID INTEGER NOT NULL, FieldDefID INTEGER, Name TEXT NOT NULL, DefaultValue TEXT);
-CREATE TABLE IF NOT EXISTS DocumentDef (DocDefID INTEGER PRIMARY KEY AUTOINCREMENT, Name TEXT NOT NULL);
-CREATE TABLE IF NOT EXISTS BatchDef_DocDef (BatchDefID INTEGER NOT NULL, DocDefID INTEGER NOT NULL);
+-- Batch classes as import/export moves them (024, lib/Galtarix.DBCopy with its AcMap.xml; the tables are in
+-- 008_admin_data_substitution.sql) and as the admin API stand-in (048) publishes and assigns them.
+-- RelVersion: the release a batch class was made with; an old admin database offers those above 2.
+ALTER TABLE BatchDef ADD COLUMN RelVersion INTEGER NOT NULL DEFAULT 3;
 -- The current name of each batch class by its ID.
-CREATE VIEW IF NOT EXISTS BatchDefID AS SELECT BatchDefID AS OriginalBatchDefID, Name FROM BatchDef;
+CREATE VIEW BatchDefID AS SELECT BatchDefID AS OriginalBatchDefID, Name FROM BatchDef;
 -- Published batch classes, each made from a batch class.
-CREATE TABLE IF NOT EXISTS PublishedBatchDef (PubBatchDefID INTEGER PRIMARY KEY AUTOINCREMENT, BatchDefID INTEGER NOT NULL, Name TEXT NOT NULL);
--- User and group profiles; rights on items (TableType 1: batch class, RightID its name); IsDefault marks the default group.
-CREATE TABLE IF NOT EXISTS UserProfile (ProfileID INTEGER PRIMARY KEY AUTOINCREMENT, Name TEXT NOT NULL, IsGroup INTEGER NOT NULL DEFAULT 0, IsDefault INTEGER NOT NULL DEFAULT 0);
-CREATE TABLE IF NOT EXISTS ProfileRight (ProfileID INTEGER NOT NULL, TableType INTEGER NOT NULL, RightID TEXT NOT NULL);
-INSERT INTO UserProfile (Name, IsGroup, IsDefault) SELECT 'Administrators', 1, 1 WHERE NOT EXISTS (SELECT 1 FROM UserProfile WHERE IsDefault = 1);
+CREATE TABLE PublishedBatchDef (PubBatchDefID INTEGER PRIMARY KEY, BatchDefID INTEGER NOT NULL, Name TEXT NOT NULL);
 -- Remote-site (KCNS) profiles and the batch classes assigned to them.
-CREATE TABLE IF NOT EXISTS RSProfile (RSProfileID INTEGER PRIMARY KEY AUTOINCREMENT, Name TEXT NOT NULL, Description TEXT);
-CREATE TABLE IF NOT EXISTS BatchDef_RSProfile (BatchDefID INTEGER NOT NULL, RSProfileID INTEGER NOT NULL);
+CREATE TABLE RSProfile (RSProfileID INTEGER PRIMARY KEY, Name TEXT NOT NULL, Description TEXT);
+CREATE TABLE BatchDef_RSProfile (BatchDefID INTEGER NOT NULL, RSProfileID INTEGER NOT NULL);
+-- Rights on batch classes (050_profiles.sql: ProfileRight TableType 3, RightID the batch class name).
 INSERT INTO KdoProcedure (Name, Body) VALUES ('procLinkToDefaultGroup',
 'DELETE FROM ProfileRight WHERE @bDeleteRelationships = 1 AND TableType = @lTableType AND RightID = @strRightID;
-INSERT INTO ProfileRight (ProfileID, TableType, RightID) SELECT ProfileID, @lTableType, @strRightID FROM UserProfile p WHERE IsDefault = 1
- AND NOT EXISTS (SELECT 1 FROM ProfileRight r WHERE r.ProfileID = p.ProfileID AND r.TableType = @lTableType AND r.RightID = @strRightID)');
+INSERT OR IGNORE INTO ProfileRight (ProfilePrimaryKey, TableType, RightID) SELECT GroupKey, @lTableType, @strRightID FROM ProfileDefaultGroup WHERE TableType = @lTableType');
 INSERT INTO KdoProcedure (Name, Body) VALUES ('procGetRSProfWithoutBCs',
 'SELECT Name FROM RSProfile WHERE RSProfileID NOT IN (SELECT RSProfileID FROM BatchDef_RSProfile)');

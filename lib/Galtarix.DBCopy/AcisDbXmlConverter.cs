@@ -25,7 +25,7 @@ namespace Galtarix.DBCopy
         {
             UserProfileNames.Clear();
             GroupProfileNames.Clear();
-            XElement oRoot = ExportTable(oDatabase, "UserProfiles", "UserProfile", strXmlFile);
+            XElement oRoot = ExportTable(oDatabase, "UserProfiles", "Profile", strXmlFile);
             foreach (XElement oProfile in oRoot.Elements())
                 ProfileNames(oProfile).Add((string)oProfile.Attribute("Name"));
         }
@@ -35,7 +35,7 @@ namespace Galtarix.DBCopy
         {
             UserProfileNames.Clear();
             GroupProfileNames.Clear();
-            foreach (XElement oProfile in ImportTable(oDatabase, "UserProfile", "ProfileID", strXmlFile))
+            foreach (XElement oProfile in ImportTable(oDatabase, "Profile", "ProfilePrimaryKey", strXmlFile))
                 ProfileNames(oProfile).Add((string)oProfile.Attribute("Name"));
         }
 

@@ -16,7 +16,7 @@ namespace Galtarix.DBCopy
     /// <summary>The kinds of item an access right is given on (ProfileRight.TableType).</summary>
     public enum AcAssigneeTypes
     {
-        kAclAssigneeBatchClass = 1
+        kAclAssigneeBatchClass = 3
     }
 
     /// <summary>A batch class that an import created or replaced.</summary>
@@ -173,12 +173,18 @@ namespace Galtarix.DBCopy
         {
             var oText = new System.Text.StringBuilder();
             oText.AppendLine("<!ELEMENT Admin (" + Map.Root + ")*>");
-            oText.AppendLine("<!ELEMENT " + Map.Root + " (" + string.Join(" | ", Map.Children.Select(c => c.Name)) + ")*>");
-            foreach (AcMap.Table oTable in new[] { new AcMap.Table { Name = Map.Root } }.Concat(Map.Children))
+            foreach (AcMap.Table oTable in Map.RootTable.All())
             {
-                if (oTable.Name != Map.Root) oText.AppendLine("<!ELEMENT " + oTable.Name + " EMPTY>");
+                var oElements = oTable.Children.Select(c => c.Name).Concat(oTable.Refs.Select(r => r.Table)).Distinct().ToList();
+                oText.AppendLine("<!ELEMENT " + oTable.Name + (oElements.Count == 0 ? " EMPTY>" : " (" + string.Join(" | ", oElements) + ")*>"));
                 foreach (string strColumn in Columns(oDatabase, oTable.Name))
                     oText.AppendLine("<!ATTLIST " + oTable.Name + " " + strColumn + " CDATA #IMPLIED>");
+            }
+            foreach (var oRef in Map.RootTable.All().SelectMany(t => t.Refs).GroupBy(r => r.Table).Select(g => g.First()))
+            {
+                oText.AppendLine("<!ELEMENT " + oRef.Table + " EMPTY>");
+                foreach (string strColumn in Columns(oDatabase, oRef.Table))
+                    oText.AppendLine("<!ATTLIST " + oRef.Table + " " + strColumn + " CDATA #IMPLIED>");
             }
             File.WriteAllText(strFile, oText.ToString());
         }
@@ -201,7 +207,7 @@ namespace Galtarix.DBCopy
             var oRoot = new XElement("BatchDefRights");
             foreach (string strName in oNames)
             {
-                KdoCommand oCommand = oDatabase.GetNewCommand("SELECT p.Name FROM ProfileRight r JOIN UserProfile p ON p.ProfileID = r.ProfileID WHERE r.TableType = @TableType AND r.RightID = @RightID", CommandType.kdoCmdSQLText);
+                KdoCommand oCommand = oDatabase.GetNewCommand("SELECT p.Name FROM ProfileRight r JOIN Profile p ON p.ProfilePrimaryKey = r.ProfilePrimaryKey WHERE r.TableType = @TableType AND r.RightID = @RightID", CommandType.kdoCmdSQLText);
                 oCommand.AddParameter("TableType", (int)AcAssigneeTypes.kAclAssigneeBatchClass, 0);
                 oCommand.AddParameter("RightID", strName, 32);
                 for (KdoRecordset oRecordset = oCommand.OpenRecordset(); !oRecordset.EOF; oRecordset.MoveNext())
@@ -218,7 +224,7 @@ namespace Galtarix.DBCopy
             foreach (BatchDefModifiedData oData in oModified.Values)
                 foreach (XElement oRight in oRoot.Elements("Right").Where(r => (string)r.Attribute("BatchDef") == oData.SourceName))
                 {
-                    KdoCommand oCommand = oDatabase.GetNewCommand("INSERT INTO ProfileRight (ProfileID, TableType, RightID) SELECT ProfileID, @TableType, @RightID FROM UserProfile p WHERE Name = @Profile AND NOT EXISTS (SELECT 1 FROM ProfileRight r WHERE r.ProfileID = p.ProfileID AND r.TableType = @TableType AND r.RightID = @RightID)", CommandType.kdoCmdSQLText);
+                    KdoCommand oCommand = oDatabase.GetNewCommand("INSERT OR IGNORE INTO ProfileRight (ProfilePrimaryKey, TableType, RightID) SELECT ProfilePrimaryKey, @TableType, @RightID FROM Profile WHERE Name = @Profile", CommandType.kdoCmdSQLText);
                     oCommand.AddParameter("TableType", (int)AcAssigneeTypes.kAclAssigneeBatchClass, 0);
                     oCommand.AddParameter("RightID", oData.DestName, 32);
                     oCommand.AddParameter("Profile", (string)oRight.Attribute("Profile"), 255);
@@ -243,12 +249,72 @@ namespace Galtarix.DBCopy
             }
             KdoRecordset oRecordset = Select(oMarked.Database, Map.Root, "Name", oMarked.Name);
             if (oRecordset.EOF) throw new ArgumentException("No batch class " + oMarked.Name);
-            XElement oRoot = RowElement(Map.Root, oRecordset);
-            int nID = oRecordset.get_FieldValueLong(Map.Key);
-            foreach (AcMap.Table oTable in Map.Children)
-                for (KdoRecordset oRows = Select(oMarked.Database, oTable.Name, oTable.Parent, nID); !oRows.EOF; oRows.MoveNext())
-                    oRoot.Add(RowElement(oTable.Name, oRows));
-            return oRoot;
+            return ReadRow(oMarked.Database, Map.RootTable, oRecordset);
+        }
+
+        /// <summary>The current row with the shared rows it points at and, nested, the rows that hang on it.</summary>
+        private static XElement ReadRow(IKdoDatabase oDatabase, AcMap.Table oTable, KdoRecordset oRecordset)
+        {
+            XElement oElement = RowElement(oTable.Name, oRecordset);
+            foreach (AcMap.Reference oRef in oTable.Refs)
+            {
+                object vValue = oRecordset.get_FieldValue(oRef.Column);
+                if (vValue == null || vValue is DBNull) continue;
+                KdoRecordset oShared = Select(oDatabase, oRef.Table, oRef.Key, vValue);
+                if (!oShared.EOF) oElement.Add(RowElement(oRef.Table, oShared));
+            }
+            if (oTable.Key != null)
+            {
+                object vKey = oRecordset.get_FieldValue(oTable.Key);
+                foreach (AcMap.Table oChild in oTable.Children)
+                    for (KdoRecordset oRows = Select(oDatabase, oChild.Name, oChild.Parent, vKey); !oRows.EOF; oRows.MoveNext())
+                        oElement.Add(ReadRow(oDatabase, oChild, oRows));
+            }
+            return oElement;
+        }
+
+        /// <summary>Inserts the row (without its key unless given), the shared rows it needs and the rows nested in it; returns its new key.</summary>
+        private static object InsertRow(IKdoDatabase oDatabase, AcMap.Table oTable, XElement oRow, Dictionary<string, object> oSet)
+        {
+            var oValues = oRow.Attributes().Where(a => a.Name.LocalName != oTable.Key).ToDictionary(a => a.Name.LocalName, a => (object)a.Value);
+            foreach (AcMap.Reference oRef in oTable.Refs)
+            {
+                XElement oShared = oRow.Element(oRef.Table);
+                if (oShared != null) oValues[oRef.Column] = SharedRow(oDatabase, oRef, oShared);
+            }
+            foreach (var oValue in oSet) oValues[oValue.Key] = oValue.Value;
+            Insert(oDatabase, oTable.Name, oValues);
+            if (oTable.Key == null) return null;
+            object vKey = oSet.ContainsKey(oTable.Key) ? oSet[oTable.Key] : LastKey(oDatabase, oTable.Name, oTable.Key);
+            foreach (AcMap.Table oChild in oTable.Children)
+                foreach (XElement oChildRow in oRow.Elements(oChild.Name))
+                    InsertRow(oDatabase, oChild, oChildRow, new Dictionary<string, object> { { oChild.Parent, vKey } });
+            return vKey;
+        }
+
+        /// <summary>The key of the shared row of that name in the database; a row it lacks is added.</summary>
+        private static object SharedRow(IKdoDatabase oDatabase, AcMap.Reference oRef, XElement oShared)
+        {
+            string strName = (string)oShared.Attribute(oRef.NameColumn);
+            KdoRecordset oRows = Select(oDatabase, oRef.Table, oRef.NameColumn, strName);
+            if (!oRows.EOF) return oRows.get_FieldValue(oRef.Key);
+            Insert(oDatabase, oRef.Table, oShared.Attributes().Where(a => a.Name.LocalName != oRef.Key).ToDictionary(a => a.Name.LocalName, a => (object)a.Value));
+            return LastKey(oDatabase, oRef.Table, oRef.Key);
+        }
+
+        /// <summary>Deletes the rows that hang on the row with the key, then the row.</summary>
+        private static void DeleteRow(IKdoDatabase oDatabase, AcMap.Table oTable, string strColumn, object vValue)
+        {
+            if (oTable.Key != null && oTable.Children.Count > 0)
+                for (KdoRecordset oRows = Select(oDatabase, oTable.Name, strColumn, vValue); !oRows.EOF; oRows.MoveNext())
+                    foreach (AcMap.Table oChild in oTable.Children)
+                        DeleteRow(oDatabase, oChild, oChild.Parent, oRows.get_FieldValue(oTable.Key));
+            Delete(oDatabase, oTable.Name, strColumn, vValue);
+        }
+
+        private static object LastKey(IKdoDatabase oDatabase, string strTable, string strKey)
+        {
+            return oDatabase.OpenRecordset("SELECT MAX([" + strKey + "]) FROM [" + strTable + "]").get_FieldValue(0);
         }
 
         private BatchDefModifiedData ImportBatchClass(IKdoDatabase oDatabase, XElement oElement)
@@ -275,27 +341,16 @@ namespace Galtarix.DBCopy
                         oData.DuplicateStatus = BatchDefModifiedData.BatchDefDuplicateStatus.DorvolinAcBatchClassDuplicateStatusRenamed;
                         break;
                     default:
-                        foreach (AcMap.Table oTable in Map.Children)
-                            Delete(oDatabase, oTable.Name, oTable.Parent, nExisting);
-                        Delete(oDatabase, Map.Root, Map.Key, nExisting);
+                        DeleteRow(oDatabase, Map.RootTable, Map.Key, nExisting);
                         nKeepID = nExisting;
                         oData.DuplicateStatus = BatchDefModifiedData.BatchDefDuplicateStatus.DorvolinAcBatchClassDuplicateStatusReplaceExisting;
                         break;
                 }
             }
-            var oValues = oElement.Attributes().Where(a => a.Name.LocalName != Map.Key).ToDictionary(a => a.Name.LocalName, a => (object)a.Value);
-            oValues["Name"] = oData.DestName;
-            if (nKeepID >= 0) oValues[Map.Key] = nKeepID;
-            Insert(oDatabase, Map.Root, oValues);
+            var oSet = new Dictionary<string, object> { { "Name", oData.DestName } };
+            if (nKeepID >= 0) oSet[Map.Key] = nKeepID;
+            InsertRow(oDatabase, Map.RootTable, oElement, oSet);
             oData.DestID = FindID(oDatabase, oData.DestName);
-            foreach (XElement oRow in oElement.Elements())
-            {
-                AcMap.Table oTable = Map.Children.FirstOrDefault(t => t.Name == oRow.Name.LocalName);
-                if (oTable == null) continue;
-                oValues = oRow.Attributes().Where(a => a.Name.LocalName != oTable.Key).ToDictionary(a => a.Name.LocalName, a => (object)a.Value);
-                oValues[oTable.Parent] = oData.DestID;
-                Insert(oDatabase, oTable.Name, oValues);
-            }
             return oData;
         }
 
@@ -385,32 +440,52 @@ namespace Galtarix.DBCopy
         }
     }
 
-    /// <summary>The mapping file: the root table of a batch class and the tables that hang on it.</summary>
+    /// <summary>The mapping file: the batch class table, the tables that hang on it and the shared rows they point at.</summary>
     internal class AcMap
     {
+        internal class Reference
+        {
+            public string Column;
+            public string Table;
+            public string Key;
+            public string NameColumn;
+        }
+
         internal class Table
         {
             public string Name;
             public string Key;
             public string Parent;
+            public List<Table> Children = new List<Table>();
+            public List<Reference> Refs = new List<Reference>();
+
+            public IEnumerable<Table> All()
+            {
+                return new[] { this }.Concat(Children.SelectMany(c => c.All()));
+            }
         }
 
-        public string Root;
-        public string Key;
-        public List<Table> Children = new List<Table>();
+        public Table RootTable;
+        public string Root { get { return RootTable.Name; } }
+        public string Key { get { return RootTable.Key; } }
 
         public static AcMap Load(string strFile)
         {
-            if (string.IsNullOrEmpty(strFile) || !File.Exists(strFile))
+            if (string.IsNullOrEmpty(strFile) || !File.Exists(strFile.Replace('\\', '/')))
                 strFile = Path.Combine(Path.GetDirectoryName(typeof(AcMap).Assembly.Location), "AcMap.xml");
-            var oMap = new AcMap();
-            foreach (XElement oTable in XDocument.Load(strFile).Root.Elements("Table"))
+            return new AcMap { RootTable = Read(XmlFile.Load(strFile).Root.Element("Table")) };
+        }
+
+        private static Table Read(XElement oTable)
+        {
+            return new Table
             {
-                var oEntry = new Table { Name = (string)oTable.Attribute("Name"), Key = (string)oTable.Attribute("Key"), Parent = (string)oTable.Attribute("Parent") };
-                if (oEntry.Parent == null) { oMap.Root = oEntry.Name; oMap.Key = oEntry.Key; }
-                else oMap.Children.Add(oEntry);
-            }
-            return oMap;
+                Name = (string)oTable.Attribute("Name"),
+                Key = (string)oTable.Attribute("Key"),
+                Parent = (string)oTable.Attribute("Parent"),
+                Children = oTable.Elements("Table").Select(Read).ToList(),
+                Refs = oTable.Elements("Ref").Select(r => new Reference { Column = (string)r.Attribute("Column"), Table = (string)r.Attribute("Table"), Key = (string)r.Attribute("Key"), NameColumn = (string)r.Attribute("Name") }).ToList()
+            };
         }
     }
 

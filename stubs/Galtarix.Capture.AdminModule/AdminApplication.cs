@@ -158,7 +158,7 @@ namespace Galtarix.Capture.AdminModule.InteropServices
 
     public class BatchClass : IDisposable
     {
-        private const int cm_nBatchClassRight = 1;
+        private const int cm_nBatchClassRight = 3;
         private readonly KdoDatabase m_oDatabase;
         private readonly int m_nID;
 
@@ -219,10 +219,10 @@ namespace Galtarix.Capture.AdminModule.InteropServices
         {
             foreach (object oName in oNames)
             {
-                string strProfileID = Profile("UserProfile", "ProfileID", (string)oName, " AND IsGroup = " + nIsGroup);
+                string strProfileID = Profile("Profile", "ProfilePrimaryKey", (string)oName, " AND IsGroup = " + nIsGroup);
                 KdoCommand oCommand = m_oDatabase.GetNewCommand(bAssign
-                    ? "INSERT INTO ProfileRight (ProfileID, TableType, RightID) SELECT @ProfileID, @TableType, @Name WHERE NOT EXISTS (SELECT 1 FROM ProfileRight WHERE ProfileID = @ProfileID AND TableType = @TableType AND RightID = @Name)"
-                    : "DELETE FROM ProfileRight WHERE ProfileID = @ProfileID AND TableType = @TableType AND RightID = @Name", CommandType.kdoCmdSQLText);
+                    ? "INSERT OR IGNORE INTO ProfileRight (ProfilePrimaryKey, TableType, RightID) VALUES (@ProfileID, @TableType, @Name)"
+                    : "DELETE FROM ProfileRight WHERE ProfilePrimaryKey = @ProfileID AND TableType = @TableType AND RightID = @Name", CommandType.kdoCmdSQLText);
                 oCommand.AddParameter("ProfileID", int.Parse(strProfileID), 0);
                 oCommand.AddParameter("TableType", cm_nBatchClassRight, 0);
                 oCommand.AddParameter("Name", Name, 32);

@@ -13,7 +13,6 @@ public class ImportExportComTests
         TestSite.Create();
         KdoDatabase db = new KdoDatabaseClass();
         db.Open();
-        db.GetNewCommand("INSERT INTO BatchDef (Name, ImageDir) VALUES ('Invoices', '/img')", CommandType.kdoCmdSQLText).Execute(false);
         string folder = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"));
         Directory.CreateDirectory(folder);
         string cab = Path.Combine(folder, "p.cab");
@@ -41,8 +40,8 @@ public class ImportExportComTests
         Assert.Equal(TransferMode.DuplicateIfExist, import.TransferMode);
         import.ImportExportBatchClassData = true;
         import.Transfer("");
-        Assert.Equal(2, import.GetNewBatchDefIDFromOldName("Invoices"));
-        Assert.Equal("Invoices (2)", db.OpenRecordset("SELECT Name FROM BatchDef WHERE BatchDefID = 2").get_FieldValueString(0));
+        Assert.Equal(3, import.GetNewBatchDefIDFromOldName("Invoices"));
+        Assert.Equal("Invoices (2)", db.OpenRecordset("SELECT Name FROM BatchDef WHERE BatchDefID = 3").get_FieldValueString(0));
         import.Dispose();
         db.Close();
     }

@@ -29,8 +29,6 @@ public class MigrationUtilTests
         TestSite.Create();
         KdoDatabase db = new KdoDatabaseClass();
         db.Open();
-        Sql(db, "INSERT INTO BatchDef (Name, ImageDir) VALUES ('Invoices', '/img')");
-        Sql(db, "INSERT INTO BatchDef (Name) VALUES ('Orders')");
         return db;
     }
 
@@ -63,7 +61,7 @@ public class MigrationUtilTests
         Assert.Contains("Export BatchClass completely", Run("-u:admin", "-p:x", "-e", "-path:" + cab, "-class:Invoices"));
         Assert.Contains("Parameter -transfermode: Invalid parameter value.", Run("-u:admin", "-p:x", "-i", "-path:" + cab, "-transfermode:Merge"));
         Assert.Contains("Import batch class completely", Run("-u:admin", "-p:x", "-i", "-path:" + cab, "-transfermode:Rename"));
-        Assert.Equal("Invoices,Invoices (2),Orders", Scalar(db, "SELECT group_concat(Name) FROM (SELECT Name FROM BatchDef ORDER BY Name)"));
+        Assert.Equal("Invoices,Invoices (2),Letters", Scalar(db, "SELECT group_concat(Name) FROM (SELECT Name FROM BatchDef ORDER BY Name)"));
         db.Close();
     }
 
@@ -72,12 +70,15 @@ public class MigrationUtilTests
     public void PublishReportsWarningsAndErrors()
     {
         KdoDatabase db = NewSite();
+        Sql(db, "UPDATE BatchDef SET ImageDir = '' WHERE Name = 'Letters'");
+        Sql(db, "DELETE FROM BatchDef_DocDef WHERE BatchDefID = 2");
         string output = Run("-u:admin", "-p:x", "-publish:invoices");
-        Assert.Contains(" - The batch class has no document classes.", output);
+        Assert.Contains("Warning Message: 0", output);
         Assert.Contains("Publishing successful: invoices", output);
-        output = Run("-u:admin", "-p:x", "-publish:Orders");
+        output = Run("-u:admin", "-p:x", "-publish:Letters");
+        Assert.Contains(" - The batch class has no document classes.", output);
         Assert.Contains(" - The batch class has no image folder.", output);
-        Assert.Contains("Publishing aborted: Orders", output);
+        Assert.Contains("Publishing aborted: Letters", output);
         Assert.Equal("Invoices", Scalar(db, "SELECT group_concat(Name) FROM PublishedBatchDef"));
         db.Close();
     }
@@ -87,15 +88,15 @@ public class MigrationUtilTests
     public void AssignsAndUnassignsUsersAndRemoteSiteProfiles()
     {
         KdoDatabase db = NewSite();
-        Sql(db, "INSERT INTO UserProfile (Name) VALUES ('jane')");
+        Sql(db, "INSERT INTO Profile (IsGroup, UserID, Name) VALUES (0, 'jane', 'jane')");
         Sql(db, "INSERT INTO RSProfile (Name) VALUES ('Branch1')");
-        Assert.Contains("Assign Users to batch class completely", Run("-u:admin", "-p:x", "-a:user", "-class:Invoices,Orders", "-values:jane"));
-        Assert.Contains("Assign Remote Site Profile to batch class completely", Run("-u:admin", "-p:x", "-a:RemoteProfile", "-class:Orders", "-values:Branch1"));
-        Assert.Equal("Invoices,Orders", Scalar(db, "SELECT group_concat(RightID) FROM (SELECT RightID FROM ProfileRight ORDER BY RightID)"));
+        Assert.Contains("Assign Users to batch class completely", Run("-u:admin", "-p:x", "-a:user", "-class:Invoices,Letters", "-values:jane"));
+        Assert.Contains("Assign Remote Site Profile to batch class completely", Run("-u:admin", "-p:x", "-a:RemoteProfile", "-class:Letters", "-values:Branch1"));
+        Assert.Equal("Invoices,Letters", Scalar(db, "SELECT group_concat(RightID) FROM (SELECT RightID FROM ProfileRight WHERE TableType = 3 ORDER BY RightID)"));
         Assert.Equal("1", Scalar(db, "SELECT COUNT(*) FROM BatchDef_RSProfile"));
-        Assert.Contains("Unassign Users to batch class completely", Run("-u:admin", "-p:x", "-ua:user", "-class:orders", "-values:jane"));
-        Assert.Equal("Invoices", Scalar(db, "SELECT group_concat(RightID) FROM ProfileRight"));
-        Assert.Contains("Not found any of batch classes name: Unknown", Run("-u:admin", "-p:x", "-a:group", "-class:Unknown", "-values:Administrators"));
+        Assert.Contains("Unassign Users to batch class completely", Run("-u:admin", "-p:x", "-ua:user", "-class:letters", "-values:jane"));
+        Assert.Equal("Invoices", Scalar(db, "SELECT group_concat(RightID) FROM ProfileRight WHERE TableType = 3"));
+        Assert.Contains("Not found any of batch classes name: Unknown", Run("-u:admin", "-p:x", "-a:group", "-class:Unknown", "-values:Everyone"));
         db.Close();
     }
 

@@ -32,13 +32,6 @@ Public Class ImportExportTests
         Return If(rs.EOF, Nothing, rs.FieldValueString(0))
     End Function
 
-    ''' <summary>A batch class with two batch fields.</summary>
-    Private Shared Sub AddBatchClass(ByVal db As KdoDatabase, ByVal name As String, ByVal relVersion As Integer)
-        Execute(db, "INSERT INTO BatchDef (Name, Description, ImageDir, RelVersion) VALUES (@p0, 'first', '/img', @p1)", name, relVersion)
-        Execute(db, "INSERT INTO UserFldDef (BatchDefID, Name) SELECT BatchDefID, 'Vendor' FROM BatchDef WHERE Name = @p0", name)
-        Execute(db, "INSERT INTO UserFldDef (BatchDefID, Name) SELECT BatchDefID, 'Total' FROM BatchDef WHERE Name = @p0", name)
-    End Sub
-
     ''' <summary>Exports the batch classes of the site into a new folder (its AdminDB holds admin.xml) and returns it.</summary>
     Private Shared Function Export(ByVal db As KdoDatabase, ParamArray names() As String) As Work
         Dim work As New Work()
@@ -54,16 +47,17 @@ Public Class ImportExportTests
         Return work
     End Function
 
-    ' 024a-d: a package made on one site lists and imports its batch class, fields and default-group right on another.
+    ' 024a-d: a package made on one site lists and imports its batch class (release setups, links, document
+    ' class, default-group right) on another, where 008 substitutes its paths.
     <Fact>
     Public Sub ExportThenImportRoundTripsABatchClassBetweenTwoSites()
         Dim siteA As KdoDatabase = OpenSite()
-        AddBatchClass(siteA, "Invoices", 3)
         Dim cab As String = Path.Combine(NewFolder(), "p.cab")
         Export(siteA, "Invoices").Pack(cab)
         siteA.Close()
 
         Dim siteB As KdoDatabase = OpenSite()
+        Execute(siteB, "DELETE FROM BatchDef WHERE Name = 'Invoices'")
         Dim work As New Work()
         work.SetDatabase(siteB)
         work.SourceDirectory = NewFolder()
@@ -76,17 +70,19 @@ Public Class ImportExportTests
         work.Transfer()
         Assert.Equal({"Invoices"}, work.TranferredBatchClassNames)
         Dim id As String = Scalar(siteB, "SELECT BatchDefID FROM BatchDef WHERE Name = 'Invoices'")
-        Assert.Equal("2", Scalar(siteB, "SELECT COUNT(*) FROM UserFldDef WHERE BatchDefID = " & id))
-        Assert.Equal("Administrators", Scalar(siteB, "SELECT p.Name FROM ProfileRight r JOIN UserProfile p ON p.ProfileID = r.ProfileID WHERE r.RightID = 'Invoices'"))
+        Assert.Equal("\\NEWSRV\Images\Invoices", Scalar(siteB, "SELECT ImageDir FROM BatchDef WHERE BatchDefID = " & id))
+        Assert.Equal("Database Export,Text Export", Scalar(siteB, "SELECT group_concat(Name) FROM (SELECT Name FROM ReleaseSetup WHERE BatchDefID = " & id & " ORDER BY Name)"))
+        Assert.Equal("2", Scalar(siteB, "SELECT COUNT(*) FROM ReleaseLink l JOIN ReleaseSetup s ON s.RelSetupID = l.RelSetupID WHERE s.BatchDefID = " & id))
+        Assert.Equal("Invoice", Scalar(siteB, "SELECT d.Name FROM BatchDef_DocDef b JOIN DocumentDef d ON d.DocDefID = b.DocDefID WHERE b.BatchDefID = " & id))
+        Assert.Equal("Everyone", Scalar(siteB, "SELECT p.Name FROM ProfileRight r JOIN Profile p ON p.ProfilePrimaryKey = r.ProfilePrimaryKey WHERE r.TableType = 3 AND r.RightID = 'Invoices'"))
     End Sub
 
     ' 024d: a class the site holds is kept, added under a new name, or replaced keeping its ID.
     <Fact>
     Public Sub ImportFollowsTheTransferMode()
         Dim db As KdoDatabase = OpenSite()
-        AddBatchClass(db, "Invoices", 3)
-        Dim package As String = Export(db, "Invoices").DestinationDirectory
-        Execute(db, "UPDATE BatchDef SET Description = 'changed'")
+        Dim package As String = Export(db, "Letters").DestinationDirectory
+        Execute(db, "UPDATE BatchDef SET ImageDir = 'changed' WHERE Name = 'Letters'")
         Dim messages As New List(Of String)
         Dim import = Function(mode As Work.TransferModes) As Work
                          Dim work As New Work()
@@ -102,17 +98,17 @@ Public Class ImportExportTests
                      End Function
 
         Assert.Empty(import(Work.TransferModes.CreateNewIfNotExist).TranferredBatchClassNames)
-        Assert.Contains(messages, Function(m) m.StartsWith("Warning") AndAlso m.Contains("Invoices"))
-        Assert.Equal("1", Scalar(db, "SELECT COUNT(*) FROM BatchDef"))
+        Assert.Contains(messages, Function(m) m.StartsWith("Warning") AndAlso m.Contains("Letters"))
+        Assert.Equal("2", Scalar(db, "SELECT COUNT(*) FROM BatchDef"))
 
         Dim duplicated As Work = import(Work.TransferModes.DuplicateIfExist)
-        Assert.Equal({"Invoices (2)"}, duplicated.TranferredBatchClassNames)
-        Assert.Equal(2, duplicated.GetNewBatchDefIDFromOldName("Invoices"))
+        Assert.Equal({"Letters (2)"}, duplicated.TranferredBatchClassNames)
+        Assert.Equal(3, duplicated.GetNewBatchDefIDFromOldName("Letters"))
 
         import(Work.TransferModes.UpdateIfExist)
-        Assert.Equal("first", Scalar(db, "SELECT Description FROM BatchDef WHERE BatchDefID = 1"))
-        Assert.Equal("2", Scalar(db, "SELECT COUNT(*) FROM UserFldDef WHERE BatchDefID = 1"))
-        Assert.Equal("2", Scalar(db, "SELECT COUNT(*) FROM BatchDef"))
+        Assert.Equal("C:\Images\Letters", Scalar(db, "SELECT ImageDir FROM BatchDef WHERE BatchDefID = 2"))
+        Assert.Equal("1", Scalar(db, "SELECT COUNT(*) FROM ReleaseSetup WHERE BatchDefID = 2"))
+        Assert.Equal("3", Scalar(db, "SELECT COUNT(*) FROM BatchDef"))
     End Sub
 
     ' 024e: a package holding an old admin.mdb offers its classes above release 2 and imports them.
@@ -122,8 +118,8 @@ Public Class ImportExportTests
         Dim folder As String = NewFolder()
         Dim old As New KdoDatabaseClass()
         old.OpenOldAdmin(Path.Combine(folder, "admin.mdb"), 0)
-        AddBatchClass(old, "Old", 2)
-        AddBatchClass(old, "Newer", 3)
+        Execute(old, "UPDATE BatchDef SET RelVersion = 2 WHERE Name = 'Letters'")
+        Execute(old, "UPDATE BatchDef SET Name = 'Old Invoices' WHERE Name = 'Invoices'")
         old.Close()
         Dim cab As String = Path.Combine(NewFolder(), "old.cab")
         Dim compress As New CabLib.Compress()
@@ -137,18 +133,16 @@ Public Class ImportExportTests
         Assert.EndsWith("admin.mdb", work.SourceFile)
         work.PopFromSrc()
         Assert.Equal(1, work.Count)
-        Assert.Equal("Newer", work.Item(0))
+        Assert.Equal("Old Invoices", work.Item(0))
         work.ImportExportBatchClassData = True
         work.Transfer()
-        Assert.Equal("Newer", Scalar(db, "SELECT group_concat(Name) FROM BatchDef"))
-        Assert.Equal("2", Scalar(db, "SELECT COUNT(*) FROM UserFldDef"))
+        Assert.Equal("2", Scalar(db, "SELECT COUNT(*) FROM ReleaseSetup s JOIN BatchDef b ON b.BatchDefID = s.BatchDefID WHERE b.Name = 'Old Invoices'"))
     End Sub
 
     ' 024f: the class a batch was published from goes to a read-only XML file.
     <Fact>
     Public Sub ExportsThePublishedClassOfABatch()
         Dim db As KdoDatabase = OpenSite()
-        AddBatchClass(db, "Invoices", 3)
         Execute(db, "INSERT INTO PublishedBatchDef (PubBatchDefID, BatchDefID, Name) VALUES (7, 1, 'Invoices')")
         Dim work As New Work()
         work.SetDatabase(db)
@@ -158,7 +152,7 @@ Public Class ImportExportTests
         work.XmlExportBatchClass(12, 7)
         Dim xml As String = File.ReadAllText(work.DestFile)
         Assert.Contains("<BatchDef BatchDefID=""1"" Name=""Invoices""", xml)
-        Assert.Contains("Name=""Vendor""", xml)
+        Assert.Contains("<ReleaseSetup RelSetupID=""2""", xml)
         Assert.True((File.GetAttributes(work.DestFile) And FileAttributes.ReadOnly) <> 0)
     End Sub
 
@@ -166,9 +160,8 @@ Public Class ImportExportTests
     <Fact>
     Public Sub ProgressWindowCancelStopsTheTransfer()
         Dim db As KdoDatabase = OpenSite()
-        AddBatchClass(db, "Invoices", 3)
-        Dim package As String = Export(db, "Invoices").DestinationDirectory
-        Execute(db, "DELETE FROM BatchDef")
+        Dim package As String = Export(db, "Letters").DestinationDirectory
+        Execute(db, "DELETE FROM BatchDef WHERE Name = 'Letters'")
         Dim work As New Work()
         work.SetDatabase(db)
         work.TransferType = Work.TransferDirection.ImportFromXml
@@ -191,6 +184,6 @@ Public Class ImportExportTests
         Assert.Equal(122, dialog.ErrNum)
         Assert.Contains("Transfer started", shown)
         Assert.DoesNotContain("Completed", shown)
-        Assert.Equal("0", Scalar(db, "SELECT COUNT(*) FROM BatchDef"))
+        Assert.Equal("Invoices", Scalar(db, "SELECT group_concat(Name) FROM BatchDef"))
     End Sub
 End Class
