@@ -43,10 +43,10 @@ public class UserInterfaceTests
     }
 
     /// <summary>Answers the message boxes that open while the dialog runs and keeps their texts.</summary>
-    static List<string> AnswerMessageBoxes()
+    static List<string> AnswerMessageBoxes(out Timer timer)
     {
         var texts = new List<string>();
-        var timer = new Timer { Interval = 50 };
+        timer = new Timer { Interval = 50 };
         timer.Tick += (s, e) =>
         {
             foreach (var box in Application.OpenForms.Cast<Form>().Where(f => f.GetType().Name == "MessageBoxForm").ToList())
@@ -133,19 +133,21 @@ public class UserInterfaceTests
     {
         File.WriteAllText(Path.Combine(VersionsFolder(), "PC-A.txt"), "Site1,PC-A,10.2,2026-02-01\r\n");
         List<string> messages = null;
+        Timer answer = null;
         DialogResult result;
         using (var dlg = new StationVersionDlg())
         {
             var menu = ((ListView)dlg.Controls["lstViewVersions"]).ContextMenuStrip.Items;
             Run(dlg, () => (DialogResult)dlg.ShowStationVersions(), () =>
             {
-                messages = AnswerMessageBoxes();
+                messages = AnswerMessageBoxes(out answer);
                 menu["pageSetupToolStripMenuItem"].PerformClick();
                 menu["printPreviewToolStripMenuItem"].PerformClick();
                 menu["printToolStripMenuItem"].PerformClick();
                 dlg.Close();
             }, out result);
         }
+        answer.Dispose();
         var noPrinter = Strings.GetString("strNoPrinterWereFound");
         Assert.Equal(new[] { noPrinter, noPrinter, noPrinter }, messages);
     }
