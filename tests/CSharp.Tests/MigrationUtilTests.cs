@@ -100,6 +100,41 @@ public class MigrationUtilTests
         db.Close();
     }
 
+    // 048e: without -p the password is asked for in the terminal and shown masked.
+    [Fact]
+    public void AsksForThePasswordMasked()
+    {
+        KdoDatabase db = NewSite();
+        string command = "mono '" + Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Galtarix.MigrationUtil.exe") + "' -u:admin -publish:Letters";
+        var info = new ProcessStartInfo("script", "-qec \"" + command + "\" /dev/null")
+        {
+            UseShellExecute = false,
+            RedirectStandardInput = true,
+            RedirectStandardOutput = true
+        };
+        var output = new System.Text.StringBuilder();
+        using (Process process = Process.Start(info))
+        {
+            var reader = new System.Threading.Thread(() => { int c; while ((c = process.StandardOutput.Read()) >= 0) lock (output) output.Append((char)c); });
+            reader.Start();
+            Func<string, bool> seen = text => { for (int i = 0; i < 200; i++) { lock (output) if (output.ToString().Contains(text)) return true; System.Threading.Thread.Sleep(50); } return false; };
+            Assert.True(seen("Please input password:"));
+            System.Threading.Thread.Sleep(500);
+            process.StandardInput.Write("pw\r");
+            process.StandardInput.Flush();
+            Assert.True(seen("Press any key"));
+            process.StandardInput.Write("x");
+            process.StandardInput.Close();
+            process.WaitForExit();
+            reader.Join();
+        }
+        string text = output.ToString();
+        Assert.Contains("**", text);
+        Assert.DoesNotContain("pw", text);
+        Assert.Contains("Publishing successful: Letters", text);
+        db.Close();
+    }
+
     // 048e: -? shows the help; two commands at once are a conflict.
     [Fact]
     public void HelpAndConflictingCommands()
