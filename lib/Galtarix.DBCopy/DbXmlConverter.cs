@@ -354,20 +354,14 @@ namespace Galtarix.DBCopy
             return oData;
         }
 
-        /// <summary>Copies the batch class's script and sample folders (named by its ID as 8 hex digits) as asked.</summary>
+        /// <summary>Copies the batch class's script folder (Scripts\&lt;its ID as 8 hex digits&gt;) when CopySblScripts is set.</summary>
         private void CopyExternalFiles(string strSourceID, string strDestID)
         {
-            if (string.IsNullOrEmpty(SourceExternalFilesPath) || string.IsNullOrEmpty(DestExternalFilesPath)) return;
-            var oFolders = new List<string>();
-            if (CopySblScripts) oFolders.Add("Scripts");
-            if (CopySamples) oFolders.Add("Samples");
-            foreach (string strFolder in oFolders)
-            {
-                string strSource = Path.Combine(Path.Combine(SourceExternalFilesPath, strFolder), int.Parse(strSourceID).ToString("X8"));
-                string strDest = Path.Combine(Path.Combine(DestExternalFilesPath, strFolder), int.Parse(strDestID).ToString("X8"));
-                if (Directory.Exists(strSource) && Path.GetFullPath(strSource) != Path.GetFullPath(strDest))
-                    CopyFolder(strSource, strDest);
-            }
+            if (!CopySblScripts || string.IsNullOrEmpty(SourceExternalFilesPath) || string.IsNullOrEmpty(DestExternalFilesPath)) return;
+            string strSource = Path.Combine(Path.Combine(SourceExternalFilesPath, "Scripts"), int.Parse(strSourceID).ToString("X8"));
+            string strDest = Path.Combine(Path.Combine(DestExternalFilesPath, "Scripts"), int.Parse(strDestID).ToString("X8"));
+            if (Directory.Exists(strSource) && Path.GetFullPath(strSource) != Path.GetFullPath(strDest))
+                CopyFolder(strSource, strDest);
         }
 
         internal static void CopyFolder(string strFrom, string strTo)

@@ -52,6 +52,9 @@ Public Class ImportExportTests
     <Fact>
     Public Sub ExportThenImportRoundTripsABatchClassBetweenTwoSites()
         Dim siteA As KdoDatabase = OpenSite()
+        Dim scripts As String = Path.Combine(Galtarix.RENLETEC.Configuration.AscentInfo.ServerPath, "AdminDB", "Scripts")
+        Directory.CreateDirectory(Path.Combine(scripts, "00000001"))
+        File.WriteAllText(Path.Combine(scripts, "00000001", "Invoices.vb"), "' script")
         Dim cab As String = Path.Combine(NewFolder(), "p.cab")
         Export(siteA, "Invoices").Pack(cab)
         siteA.Close()
@@ -74,6 +77,7 @@ Public Class ImportExportTests
         Assert.Equal("Database Export,Text Export", Scalar(siteB, "SELECT group_concat(Name) FROM (SELECT Name FROM ReleaseSetup WHERE BatchDefID = " & id & " ORDER BY Name)"))
         Assert.Equal("2", Scalar(siteB, "SELECT COUNT(*) FROM ReleaseLink l JOIN ReleaseSetup s ON s.RelSetupID = l.RelSetupID WHERE s.BatchDefID = " & id))
         Assert.Equal("Invoice", Scalar(siteB, "SELECT d.Name FROM BatchDef_DocDef b JOIN DocumentDef d ON d.DocDefID = b.DocDefID WHERE b.BatchDefID = " & id))
+        Assert.True(File.Exists(Path.Combine(Galtarix.RENLETEC.Configuration.AscentInfo.ServerPath, "AdminDB", "Scripts", CInt(id).ToString("X8"), "Invoices.vb")))
         Assert.Equal("Everyone", Scalar(siteB, "SELECT p.Name FROM ProfileRight r JOIN Profile p ON p.ProfilePrimaryKey = r.ProfilePrimaryKey WHERE r.TableType = 3 AND r.RightID = 'Invoices'"))
     End Sub
 
