@@ -1,5 +1,5 @@
 Imports KD = Galtarix.IKdoLib
-Imports DBC = Galtarix.DBCopy
+Imports DBC = Galtarix.CaptureDataObjects
 Imports Dorvolin = Galtarix.ConvertEngine
 Imports IKFX = Galtarix.IObroVia
 Imports OBROVIA = Galtarix.ObroVia
@@ -471,7 +471,7 @@ Module Application
 
     'T33381
     Private Sub ExportBatchCatalogXML()
-        Using oAcisDbXmlConverter As New DBC.AcisDbXmlConverter
+        Using oAcisDbXmlConverter As New Galtarix.DBCopy.AcisDbXmlConverter
             oAcisDbXmlConverter.SimpleExportCatalogToXml()
         End Using
     End Sub
@@ -594,7 +594,7 @@ Module Application
                 File.SetAttributes(strFileName, FileAttributes.Normal)
                 Dim strStartMsg As String = String.Format(My.Resources.strExportPubTypeXml, strFileName)
                 AddMessage(strStartMsg)
-                DbXmlConverter.ExportSetupToXml(oDatabase, strFileName, nPublishedBatchDefID, DBC.DbXmlConverter.DorvolinAcExportXmlType.DORVOLIN_AC_EXPORT_XML_THIS_PUBLISHED)
+                DbXmlConverter.ExportSetupToXml(oDatabase, strFileName, nPublishedBatchDefID, Galtarix.DBCopy.DbXmlConverter.DorvolinAcExportXmlType.DORVOLIN_AC_EXPORT_XML_THIS_PUBLISHED)
                 rs.MoveNext()
             End While
         Finally

@@ -284,7 +284,7 @@ Friend Class BatchesConvert
             strSelect = "SELECT BatchCatalog.*, Processes.UniqueID FROM BatchCatalog INNER JOIN Processes ON BatchCatalog.ProcessID = Processes.ProcessID WHERE BatchCatalog.ExternalBatchID = " & lExternalBatchID.ToString()
             oRS = oKdoDbACSystem.OpenRecordset(strSelect)
 
-            Using myRSDisposer = New Galtarix.RENLETEC.Interop.ComDisposer(oRS)
+            Using myRSDisposer = New Galtarix.AscentCapture.AdminDataSubstitution.ComDisposer(oRS)
 
                 If Not oRS.EOF Then
 

@@ -250,7 +250,15 @@ namespace Galtarix.IObroVia
         v9_0,
         v10_0,
         v10_1,
-        v10_2
+        v10_2,
+        // The names the conversion (043) uses.
+        acNone = Unknown,
+        acAscent7 = v7_0,
+        acAscent7_5 = v7_5,
+        acAscent8 = v8_0,
+        acAscent9 = v9_0,
+        acAscent10 = v10_0,
+        acAscent10_1 = v10_1
     }
 
     /// <summary>

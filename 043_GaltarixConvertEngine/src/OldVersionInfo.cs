@@ -187,7 +187,7 @@ namespace Galtarix.ConvertEngine
 
 		protected virtual void CleanupDatabase()
 		{
-			Marshal.ReleaseComObject(m_oDatabase);
+			if (Marshal.IsComObject(m_oDatabase)) Marshal.ReleaseComObject(m_oDatabase);
 		}
 
 		protected String LookupBackupFolder()

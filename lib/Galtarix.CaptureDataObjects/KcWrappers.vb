@@ -108,4 +108,12 @@ Namespace Galtarix.CaptureDataObjects
         End Sub
     End Class
 
+    Public Class KcDatabase
+        Inherits DorvolinKdoComDisposer(Of IKdoDatabase)
+
+        Public Sub New(ByRef oDatabase As KdoDatabase)
+            MyBase.New(CType(oDatabase, IKdoDatabase))
+        End Sub
+    End Class
+
 End Namespace

@@ -102,5 +102,21 @@ namespace Galtarix.DBCopy
         {
             Warning?.Invoke(ref strMessage);
         }
+    
+        /// <summary>Writes the batch catalog of the site's database to BatchDB/Catalog/BatchCat.xml in the site.</summary>
+        public void SimpleExportCatalogToXml()
+        {
+            KdoDatabase oDatabase = new KdoDatabaseClass();
+            oDatabase.Open();
+            try
+            {
+                string strServerPath = Path.GetDirectoryName(Path.GetDirectoryName(KdoDatabaseClass.DatabaseFile()));
+                ExportTable(oDatabase, "BatchCatalog", "BatchCatalog", Path.Combine(strServerPath, "BatchDB/Catalog/BatchCat.xml"));
+            }
+            finally
+            {
+                oDatabase.Close();
+            }
+        }
     }
 }

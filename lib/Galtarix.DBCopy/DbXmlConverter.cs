@@ -36,7 +36,7 @@ namespace Galtarix.DBCopy
         public BatchDefDuplicateStatus DuplicateStatus { get; set; }
     }
 
-    public class DbXmlConverter : IDisposable
+    public partial class DbXmlConverter : IDisposable
     {
         public enum DorvolinAcTransferModes
         {
@@ -500,6 +500,34 @@ namespace Galtarix.DBCopy
             string strPath = strFile.Replace('\\', '/');
             Directory.CreateDirectory(Path.GetDirectoryName(Path.GetFullPath(strPath)));
             oDocument.Save(strPath);
+        }
+    }
+
+    public partial class DbXmlConverter
+    {
+        /// <summary>The tables of a batch's runtime data (a batch database, db/batch/*.sql).</summary>
+        private static readonly string[] s_astrRuntimeTables = { "Batch", "Document", "BatchPage" };
+
+        /// <summary>
+        /// Copies a batch's runtime rows (those of the runtime tables with its BatchID) from the
+        /// source database into the destination, under the new batch ID and published batch class;
+        /// the destination's own rows of the batch are kept (the caller clears them first).
+        /// nSessionID names the conversion's session (not stored).
+        /// </summary>
+        public void ImportRuntimeFromDb2(IKdoDatabase oSource, IKdoDatabase oDest, int nSessionID, int nPubBatchDefID, int nBatchID)
+        {
+            foreach (string strTable in s_astrRuntimeTables)
+            {
+                KdoCommand oCommand = oSource.GetNewCommand("SELECT * FROM [" + strTable + "] WHERE BatchID = @BatchID", CommandType.kdoCmdSQLText);
+                oCommand.AddParameter("BatchID", nBatchID, 0);
+                for (KdoRecordset oRows = oCommand.OpenRecordset(); !oRows.EOF; oRows.MoveNext())
+                {
+                    var oValues = Enumerable.Range(0, oRows.FieldCount).ToDictionary(i => oRows.get_FieldName(i), i => oRows.get_FieldValue(i), StringComparer.OrdinalIgnoreCase);
+                    oValues["BatchID"] = nBatchID;
+                    if (oValues.ContainsKey("PublishedBatchDefID")) oValues["PublishedBatchDefID"] = nPubBatchDefID;
+                    Insert(oDest, strTable, oValues);
+                }
+            }
         }
     }
 }

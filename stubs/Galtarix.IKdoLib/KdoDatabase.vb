@@ -32,6 +32,16 @@ Namespace Galtarix.IKdoLib
         Function OpenTable(ByVal strTable As String) As KdoRecordset
         ReadOnly Property Schema As Object
         Function OpenCommandRecordset(ByVal oCommand As KdoCommand) As KdoRecordset
+        Sub SetUtilityMode(ByVal bUtilityMode As Boolean)
+        Property DisableBackgroundWorker As Boolean
+        Sub OpenAdmin()
+        Sub OpenOldBatchCat(ByVal strCaptureFolder As String)
+        Function ReadSchemaVersion() As Galtarix.ObroVia.DorvolinSchemaVersion
+        Sub CreateBatch(ByVal oSystemDatabase As KdoDatabase, ByVal lPubBatchDefID As Integer, ByVal lBatchID As Integer, ByVal strBatchName As String)
+        Sub DeleteBatch(ByVal lBatchID As Integer)
+        Sub OpenOldBatchMdb(ByVal strFile As String, ByVal nVersion As Integer)
+        Sub OpenOldBatch(ByVal oSystemDatabase As KdoDatabase, ByVal lBatchID As Integer)
+        Function SetPUtil(ByVal lPuType As Integer) As Boolean
     End Interface
 
     <CoClass(GetType(KdoDatabaseClass))>
@@ -253,6 +263,92 @@ Namespace Galtarix.IKdoLib
         Public Function OpenCommandRecordset(ByVal oCommand As KdoCommand) As KdoRecordset Implements IKdoDatabase.OpenCommandRecordset
             Return oCommand.OpenRecordset()
         End Function
+
+        ''' <summary>The engine's utility mode (no services, no background work): the stand-in has none, it keeps the setting.</summary>
+        Public Sub SetUtilityMode(ByVal bUtilityMode As Boolean) Implements IKdoDatabase.SetUtilityMode
+            m_bUtilityMode = bUtilityMode
+        End Sub
+
+        Private m_bUtilityMode As Boolean
+
+        Public Property DisableBackgroundWorker As Boolean Implements IKdoDatabase.DisableBackgroundWorker
+
+        ''' <summary>Opens the site's admin (system) database.</summary>
+        Public Sub OpenAdmin() Implements IKdoDatabase.OpenAdmin
+            Open()
+        End Sub
+
+        ''' <summary>Opens a 7.x batch catalog: BatchDB\Catalog\BatchCat.mdb in the capture folder.</summary>
+        Public Sub OpenOldBatchCat(ByVal strCaptureFolder As String) Implements IKdoDatabase.OpenOldBatchCat
+            OpenExistingFile(Path.Combine(strCaptureFolder.Replace("\", "/"), "BatchDB/Catalog/BatchCat.mdb"))
+        End Sub
+
+        ''' <summary>The version the database records in table DatabaseVars (row 1).</summary>
+        Public Function ReadSchemaVersion() As Galtarix.ObroVia.DorvolinSchemaVersion Implements IKdoDatabase.ReadSchemaVersion
+            Using oCommand As SqliteCommand = NewSqlCommand("SELECT SchemaVersion, MajorVersion, MinorVersion FROM DatabaseVars WHERE DatabaseID = 1")
+                Using oReader As SqliteDataReader = oCommand.ExecuteReader()
+                    If Not oReader.Read() Then Throw New InvalidOperationException("The database records no version.")
+                    Return New Galtarix.ObroVia.DorvolinSchemaVersion(Convert.ToInt32(oReader(0)), New Galtarix.ObroVia.DorvolinDatabaseVersion(Convert.ToInt32(oReader(1)), Convert.ToInt32(oReader(2))))
+                End Using
+            End Using
+        End Function
+
+        ''' <summary>
+        ''' Makes the batch's database file (BatchFile) from db/batch/*.sql and opens this object on it, with the
+        ''' batch's row in table Batch.
+        ''' </summary>
+        Public Sub CreateBatch(ByVal oSystemDatabase As KdoDatabase, ByVal lPubBatchDefID As Integer, ByVal lBatchID As Integer, ByVal strBatchName As String) Implements IKdoDatabase.CreateBatch
+            Dim strFile As String = BatchFile(lBatchID)
+            If File.Exists(strFile) Then Throw New IOException("The batch database " & strFile & " exists.")
+            Directory.CreateDirectory(Path.GetDirectoryName(strFile))
+            OpenExistingFile(strFile, True)
+            Dim astrFiles As String() = Directory.GetFiles(Path.Combine(Path.Combine(Path.GetDirectoryName(GetType(KdoDatabaseClass).Assembly.Location), "db"), "batch"), "*.sql")
+            Array.Sort(astrFiles, StringComparer.Ordinal)
+            For Each strSqlFile As String In astrFiles
+                Using oCommand As SqliteCommand = NewSqlCommand(File.ReadAllText(strSqlFile))
+                    oCommand.ExecuteNonQuery()
+                End Using
+            Next
+            Using oCommand As SqliteCommand = NewSqlCommand("INSERT INTO Batch (BatchID, PublishedBatchDefID, BatchName) VALUES (@BatchID, @PubBatchDefID, @BatchName)")
+                oCommand.Parameters.AddWithValue("@BatchID", lBatchID)
+                oCommand.Parameters.AddWithValue("@PubBatchDefID", lPubBatchDefID)
+                oCommand.Parameters.AddWithValue("@BatchName", strBatchName)
+                oCommand.ExecuteNonQuery()
+            End Using
+        End Sub
+
+        ''' <summary>Removes the batch's database file.</summary>
+        Public Sub DeleteBatch(ByVal lBatchID As Integer) Implements IKdoDatabase.DeleteBatch
+            Close()
+            File.Delete(BatchFile(lBatchID))
+        End Sub
+
+        ''' <summary>Opens a previous version's batch file (Access in the engine, a SQLite file here).</summary>
+        Public Sub OpenOldBatchMdb(ByVal strFile As String, ByVal nVersion As Integer) Implements IKdoDatabase.OpenOldBatchMdb
+            OpenExistingFile(strFile.Replace("\", "/"))
+        End Sub
+
+        ''' <summary>Opens a batch that the system database holds: its rows are in that database's file.</summary>
+        Public Sub OpenOldBatch(ByVal oSystemDatabase As KdoDatabase, ByVal lBatchID As Integer) Implements IKdoDatabase.OpenOldBatch
+            OpenExistingFile(DatabaseFile())
+        End Sub
+
+        ''' <summary>Stands in for the engine's page licensing step: a licence check, so it always refuses.</summary>
+        Public Function SetPUtil(ByVal lPuType As Integer) As Boolean Implements IKdoDatabase.SetPUtil
+            Return False
+        End Function
+
+        ''' <summary>The engine's file of a batch: BatchDB/&lt;ID as 8 hex digits&gt;.mdb in the site.</summary>
+        Public Shared Function BatchFile(ByVal lBatchID As Integer) As String
+            Return Path.Combine(Path.Combine(Path.GetDirectoryName(Path.GetDirectoryName(DatabaseFile())), "BatchDB"), lBatchID.ToString("x8") & ".mdb")
+        End Function
+
+        Private Sub OpenExistingFile(ByVal strFile As String, Optional ByVal bCreate As Boolean = False)
+            If m_oConnection IsNot Nothing Then Return
+            If Not bCreate AndAlso Not File.Exists(strFile) Then Throw New FileNotFoundException("No database file " & strFile, strFile)
+            m_oConnection = New SqliteConnection("Data Source=" & strFile & ";Version=3;Default Timeout=30")
+            m_oConnection.Open()
+        End Sub
     End Class
 
     Public Interface IDorvolinSchema

@@ -22,6 +22,7 @@ Namespace Galtarix.IKdoLib
         ReadOnly Property FieldName(ByVal nIndex As Integer) As String
         Sub MoveLast()
         ReadOnly Property RowCount As Integer
+        Sub Edit()
     End Interface
 
     Public Interface KdoRecordset
@@ -222,6 +223,11 @@ Namespace Galtarix.IKdoLib
                 Return m_oRows.Count
             End Get
         End Property
+
+        ''' <summary>Starts editing the current row: the columns set next are written by Update.</summary>
+        Public Sub Edit() Implements IKdoRecordset.Edit
+            m_oNewRow = Nothing
+        End Sub
     End Class
 
 End Namespace
