@@ -82,7 +82,7 @@ Module Application
                         oOldDatabase.Close()
                     End If
 
-                    Marshal.FinalReleaseComObject(oOldDatabase)
+                    If Marshal.IsComObject(oOldDatabase) Then Marshal.FinalReleaseComObject(oOldDatabase)
                 End If
             End Try
         Catch e As TimeoutException
@@ -323,7 +323,7 @@ Module Application
             Finally
                 ' The recordset is closed and released even when the read throws.
                 oRs.Close()
-                Marshal.FinalReleaseComObject(oRs)
+                If Marshal.IsComObject(oRs) Then Marshal.FinalReleaseComObject(oRs)
             End Try
 
             m_oBatchesConvert = New BatchesConvert
@@ -601,7 +601,7 @@ Module Application
             'finish the job
             If rs IsNot Nothing Then
                 rs.Close()
-                Marshal.FinalReleaseComObject(rs)
+                If Marshal.IsComObject(rs) Then Marshal.FinalReleaseComObject(rs)
             End If
         End Try
     End Sub

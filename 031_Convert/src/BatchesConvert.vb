@@ -203,12 +203,12 @@ Friend Class BatchesConvert
         Finally
             'Clean up
             oRS.Close()
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(oRS)
+            If System.Runtime.InteropServices.Marshal.IsComObject(oRS) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oRS)
 
             'Free the recordsets
             If Not oRSCustomStringStorage Is Nothing Then
                 oRSCustomStringStorage.Close()
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(oRSCustomStringStorage)
+                If System.Runtime.InteropServices.Marshal.IsComObject(oRSCustomStringStorage) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oRSCustomStringStorage)
             End If
         End Try
     End Sub
@@ -390,7 +390,7 @@ Friend Class BatchesConvert
                 oDB.Close()
             End If
 
-            Runtime.InteropServices.Marshal.ReleaseComObject(oDB)
+            If Runtime.InteropServices.Marshal.IsComObject(oDB) Then Runtime.InteropServices.Marshal.ReleaseComObject(oDB)
         End Try
     End Function
     ''' <summary>
@@ -477,7 +477,7 @@ Friend Class BatchesConvert
                         End If
                     Finally
                         oRS.Close()
-                        System.Runtime.InteropServices.Marshal.ReleaseComObject(oRS)
+                        If System.Runtime.InteropServices.Marshal.IsComObject(oRS) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oRS)
                     End Try
                 End If
             End If
@@ -507,7 +507,7 @@ Friend Class BatchesConvert
                     oACISSystemDB.Close()
                 End If
 
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(oACISSystemDB)
+                If System.Runtime.InteropServices.Marshal.IsComObject(oACISSystemDB) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oACISSystemDB)
             End If
 
             If m_oKdoDbACSystem.IsInTransaction Then
@@ -675,7 +675,7 @@ Friend Class BatchesConvert
             'Remove the batch database files
             oAppDB.DeleteBatch(lBatchID)
         Finally
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(oAppDB)
+            If System.Runtime.InteropServices.Marshal.IsComObject(oAppDB) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oAppDB)
         End Try
 
     End Sub

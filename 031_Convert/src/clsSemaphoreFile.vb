@@ -100,11 +100,19 @@ Friend Class clsSemaphoreFile
         Dim i As Short
         For i = nRetryCount To 0 Step -1
             Try
-                ' FileMode.Create truncates any existing file. Sharing only Read makes a second
-                ' opener get an IOException while other processes can still read the owner line.
+                ' Sharing only Read makes a second opener in this process get an IOException; the lock
+                ' on the file's first byte does so in another process. The file is emptied once it is
+                ' held, while other processes can still read the owner line.
                 Dim oFileStream As System.IO.FileStream = _
-                    New System.IO.FileStream(m_strFile, System.IO.FileMode.Create, System.IO.FileAccess.Write, _
+                    New System.IO.FileStream(m_strFile, System.IO.FileMode.OpenOrCreate, System.IO.FileAccess.Write, _
                                         System.IO.FileShare.Read)
+                Try
+                    oFileStream.Lock(0, 1)
+                Catch
+                    oFileStream.Dispose()
+                    Throw
+                End Try
+                oFileStream.SetLength(0)
 
                 m_oStreamWriter = New System.IO.StreamWriter(oFileStream)
                 m_oStreamWriter.WriteLine(m_strOwner)
@@ -114,7 +122,7 @@ Friend Class clsSemaphoreFile
             Catch ioException As System.IO.IOException
                 ' Only IOException is retried. Any other exception, such as an access denial, ends
                 ' the attempts at once.
-                Sleep(lRetryDelay)
+                System.Threading.Thread.Sleep(lRetryDelay)
             End Try
         Next i
 

@@ -7,3 +7,5 @@ CREATE TABLE Document (DocumentID INTEGER PRIMARY KEY, BatchID INTEGER NOT NULL,
 CREATE TABLE BatchPage (PageID INTEGER PRIMARY KEY, BatchID INTEGER NOT NULL, DocumentID INTEGER, ImageFile TEXT,
   PageSignature INTEGER NOT NULL DEFAULT 0);
 CREATE TABLE ImageDirCopy (ImageDir TEXT);
+-- The stand-in's named procedures and queries (none in a batch database).
+CREATE TABLE KdoProcedure (Name TEXT PRIMARY KEY COLLATE NOCASE, Body TEXT NOT NULL);

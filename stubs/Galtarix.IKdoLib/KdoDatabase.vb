@@ -345,6 +345,10 @@ Namespace Galtarix.IKdoLib
 
         Private Sub OpenExistingFile(ByVal strFile As String, Optional ByVal bCreate As Boolean = False)
             If m_oConnection IsNot Nothing Then Return
+            ' The engine's file names are not case-sensitive (e.g. BatchDB\0000001A.MDB for 0000001a.mdb).
+            If Not File.Exists(strFile) AndAlso Directory.Exists(Path.GetDirectoryName(strFile)) Then
+                strFile = If(Directory.GetFiles(Path.GetDirectoryName(strFile)).FirstOrDefault(Function(f) String.Equals(Path.GetFileName(f), Path.GetFileName(strFile), StringComparison.OrdinalIgnoreCase)), strFile)
+            End If
             If Not bCreate AndAlso Not File.Exists(strFile) Then Throw New FileNotFoundException("No database file " & strFile, strFile)
             m_oConnection = New SqliteConnection("Data Source=" & strFile & ";Version=3;Default Timeout=30")
             m_oConnection.Open()

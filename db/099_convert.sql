@@ -1,4 +1,5 @@
--- The conversion of a previous version's site (031 Convert, 043 ConvertEngine, lib/Galtarix.DatabaseMaintenance).
+-- The conversion of a previous version's site (031 Convert, 043 ConvertEngine, lib/Galtarix.DatabaseMaintenance); named to
+-- run after 054_wmi_provider.sql, whose tables it extends.
 -- The database's version: SchemaVersion (lib/Galtarix.DatabaseMaintenance Updater.CurrentSchemaVersion) and the
 -- product version whose database it is; ServicePackNum of that version.
 CREATE TABLE DatabaseVars (DatabaseID INTEGER PRIMARY KEY, SchemaVersion INTEGER NOT NULL, MajorVersion INTEGER NOT NULL,
