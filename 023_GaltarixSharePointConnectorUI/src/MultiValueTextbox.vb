@@ -147,6 +147,9 @@ Public Class MultiValueTextBox
     Valid
     Invalid
     Dirty
+    ' Names the validation form uses: a value not found is shown as invalid; a typed value is dirty.
+    NotFound = Invalid
+    Typed = Dirty
   End Enum
 
 
@@ -193,7 +196,7 @@ Public Class MultiValueTextBox
   Private _isListBoxAdded As Boolean = False
   Private _formerValue As String
   Private _items As New ItemCollection(Me)
-  Private _seperators() As Char
+  Private _seperators() As Char = {";"c}
   Private _isUpdateTextInProgress As Boolean = False
   Private _formerIndex As Integer = 0
   Private _prevItem As Item

@@ -339,7 +339,7 @@ Public Class SharePointTreeView
         parentNode.QueryState = ContainerTreeNode.QueryStateEnum.QueryCompleted
 
         If list IsNot Nothing Then
-            For Each container In list
+            For Each container As IBackendContainer In list
                 ' Return, not Exit For: reaching the limit ends the whole method.
                 If parentNode.MaxChildrenDisplayed Then Return
 
