@@ -18,9 +18,9 @@ Public Class SelectColumn
 
         spTreeView.IncludeHidden = False
         spTreeView.IncludeReadOnly = False
-        ' Only libraries and folders are browsed, and only the listed field types can be picked as
-        ' columns.
-        spTreeView.ContainerTypes = IBackendContainer.TypeEnum.Library Or IBackendContainer.TypeEnum.Folder
+        ' Sites (the tree's root is one), libraries and folders are browsed, and only the listed
+        ' field types can be picked as columns.
+        spTreeView.ContainerTypes = IBackendContainer.TypeEnum.Site Or IBackendContainer.TypeEnum.Library Or IBackendContainer.TypeEnum.Folder
 
         spTreeView.FieldTypes.Add(IBackendField.TypeEnum.MetadataTerm)
         spTreeView.FieldTypes.Add(IBackendField.TypeEnum.MetadataTermMulti)

@@ -42,7 +42,7 @@ Public Class SpExtFieldFactory
         If String.IsNullOrEmpty(Username) And Not Silent Then
             SpUtils.InteractiveLogin(spConnector, New System.Uri(siteUrl))
         Else
-            spConnector.Connect(Username, Password, New System.Uri(siteUrl), Domain, String.IsNullOrEmpty(Username), IsOffice365, Nothing, False)
+            spConnector.Connect(Username, Password, New System.Uri(siteUrl), Domain, String.IsNullOrEmpty(Username), If(IsOffice365, "Claim", Nothing), Nothing, False)
         End If
         Dim siteURI = New System.Uri(siteUrl)
         Dim libURI = New System.Uri(siteURI, library)

@@ -15,7 +15,7 @@ Friend Class SpUtils
         Try
             ' The first attempt connects without credentials. Only an UnauthorizedException moves
             ' on to the claims-based web login.
-            connector.Connect(Nothing, Nothing, url, Nothing, True, False, Nothing, True)
+            connector.Connect(Nothing, Nothing, url, Nothing, True, Nothing, Nothing, True)
         Catch oUnauthorizeException As Galtarix.SharePoint.Connector.UnauthorizedException
             Dim oLogin As New Galtarix.SharePoint.Connector.UI.Login
             Try
@@ -23,7 +23,7 @@ Friend Class SpUtils
                 If Not oClaimCookies Is Nothing Then
                     ' The outer Catch clauses do not cover code inside this Catch block. Failures
                     ' of this second Connect reach the caller without a message box.
-                    connector.Connect(Nothing, Nothing, url, Nothing, False, True, oClaimCookies, True)
+                    connector.Connect(Nothing, Nothing, url, Nothing, False, "Claim", oClaimCookies, True)
                 Else
                     MessageBox.Show(My.Resources.AccessDenied, My.Resources.MessageTitle, MessageBoxButtons.OK, MessageBoxIcon.Error)
                     ' Rethrows the UnauthorizedException caught above, so the caller still fails
