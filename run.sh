@@ -16,6 +16,14 @@ cat > "$key/values.xml" <<XML
 </values>
 XML
 mkdir -p "$run/site/Local"
+# Part 046 is set up as the SharePoint validation plug-in (008 loads its IFieldFactory from here).
+plugin="$run/registry/LocalMachine/software/galtarix image products/validation plugins/sharepoint"
+mkdir -p "$plugin"
+cat > "$plugin/values.xml" <<XML
+<values>
+<value name="Assembly" type="string">$root/bin/Galtarix.SharePoint.Validation.dll</value>
+</values>
+XML
 export MONO_IOMAP=all MONO_REGISTRY_PATH="$run/registry"
 if [ -z "$DISPLAY" ]; then exec xvfb-run -a mono "$root/bin/$name.exe" "$@"; fi
 exec mono "$root/bin/$name.exe" "$@"

@@ -31,6 +31,9 @@ public static class TestSite
             key.SetValue("LocalPath", Path.Combine(site, "Local"));
             key.SetValue("ExePath", AppDomain.CurrentDomain.BaseDirectory.TrimEnd('/'));
         }
+        // Part 046 set up as the SharePoint validation plug-in.
+        using (var key = Registry.LocalMachine.CreateSubKey(@"Software\Galtarix Image Products\Validation Plugins\SharePoint"))
+            key.SetValue("Assembly", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Galtarix.SharePoint.Validation.dll"));
         return site;
     }
 
