@@ -228,7 +228,7 @@ Public Class SharePointTreeView
                                                    isMatch As Func(Of IBackendContainer, Boolean)) _
                                                    As ContainerTreeNode
 
-        Dim node = (From n As ContainerTreeNode In nodeCollection _
+        Dim node = (From n In nodeCollection.OfType(Of ContainerTreeNode)() _
                     Where n.Container.ContainerType = containerType AndAlso isMatch(n.Container) _
                     Select n).FirstOrDefault
 

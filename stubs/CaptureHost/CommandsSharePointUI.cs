@@ -17,6 +17,16 @@ namespace CaptureHost
 {
     public static partial class Program
     {
+        /// <summary>
+        /// Mono: a synchronous web-service call on a thread with the Windows Forms synchronization context can
+        /// wait for a reply posted to that same (blocked) thread. The host keeps the context off.
+        /// </summary>
+        static void NoFormsContext()
+        {
+            WindowsFormsSynchronizationContext.AutoInstall = false;
+            System.Threading.SynchronizationContext.SetSynchronizationContext(null);
+        }
+
         /// <summary>Value of "--name value" in args (removed from args), or the default.</summary>
         static string Option(ref string[] args, string name, string otherwise = null)
         {
@@ -72,6 +82,7 @@ namespace CaptureHost
                             "[--library L] [--folders A/B] [--column ID]: 023a tree dialog, every node expanded, then Selected walked back")]
         static int SharePointTree(string[] args)
         {
+            NoFormsContext();
             return SharePointRun(() =>
             {
                 string containers = Option(ref args, "--containers"), baseTypes = Option(ref args, "--library-types"),
@@ -177,6 +188,7 @@ namespace CaptureHost
         [Command("sp-field-dialog", "<site url> <library> <column>: 046a create dialog, column picked in the tree")]
         static int SharePointFieldDialog(string[] args)
         {
+            NoFormsContext();
             return SharePointRun(() =>
             {
                 var factory = SharePointFieldFactory();
@@ -243,6 +255,7 @@ namespace CaptureHost
         [Command("sp-field-properties", "<xml file> <drop-down limit> <max suggestions> [--update]: 046e properties dialog set and OK'd")]
         static int SharePointFieldProperties(string[] args)
         {
+            NoFormsContext();
             return SharePointRun(() =>
             {
                 bool update = Flag(ref args, "--update");
