@@ -278,5 +278,35 @@ namespace CaptureHost
                 return 0;
             });
         }
+        [Command("sp-field-store", "<batch class id> <field id> <field name> <xml file>: the administration module stores a SharePoint field " +
+                                   "(as sp-field-create prints it) on a batch class; 'substitute' then runs it through the plug-in (046d)")]
+        static int SharePointFieldStore(string[] args)
+        {
+            string assembly;
+            using (var key = Registry.LocalMachine.OpenSubKey(@"Software\Galtarix Image Products\Validation Plugins\SharePoint"))
+                assembly = (string)key.GetValue("Assembly");
+            Galtarix.IKdoLib.IKdoDatabase db = new Galtarix.IKdoLib.KdoDatabaseClass();
+            db.Open();
+            try
+            {
+                foreach (var row in new[] {
+                    new[] { "INSERT INTO FieldDef (FieldDefID, Name) VALUES (@f, @v)", args[2] },
+                    new[] { "INSERT INTO UserFldDef (FieldDefID, BatchDefID) VALUES (@f, @v)", args[0] },
+                    new[] { "INSERT INTO FieldDefCustomStringStorage VALUES (@f, 'Galtarix.ExternalField.Data', @v)", System.IO.File.ReadAllText(args[3]).Trim() },
+                    new[] { "INSERT INTO FieldDefCustomStringStorage VALUES (@f, 'Galtarix.ExternalField.Assembly', @v)", assembly } })
+                {
+                    var command = db.GetNewCommand(row[0], Galtarix.IKdoLib.CommandType.kdoCmdSQLText);
+                    command.AddParameter("f", int.Parse(args[1]), 0);
+                    command.AddParameter("v", row[1], 0);
+                    command.Execute(false);
+                }
+                Console.WriteLine("stored field " + args[1] + " " + args[2] + " on batch class " + args[0]);
+                return 0;
+            }
+            finally
+            {
+                db.Close();
+            }
+        }
     }
 }
