@@ -185,7 +185,7 @@ namespace CaptureHost
             Find<Button>(dialog, "btnOk").PerformClick();
         }
 
-        [Command("sp-field-dialog", "<site url> <library> <column>: 046a create dialog, column picked in the tree")]
+        [Command("sp-field-dialog", "<site url> <library> <column>: 046a create dialog, column picked in the tree; prints the field and its XML")]
         static int SharePointFieldDialog(string[] args)
         {
             NoFormsContext();
@@ -195,6 +195,7 @@ namespace CaptureHost
                 WhenShown("SelectColumn", dialog => PickColumn(dialog, args[0], args[1], args[2]));
                 var field = factory.ShowCreateDialog();
                 PrintField(field);
+                if (field != null) Console.WriteLine(field.ToXml());
                 return field == null ? 1 : 0;
             });
         }
