@@ -48,13 +48,14 @@ Public Class ImportExportTests
     End Function
 
     ' 024a-d: a package made on one site lists and imports its batch class (release setups, links, document
-    ' class, default-group right) on another, where 008 substitutes its paths.
+    ' class, script folder, default-group right and the rights it had) on another, where 008 substitutes its paths.
     <Fact>
     Public Sub ExportThenImportRoundTripsABatchClassBetweenTwoSites()
         Dim siteA As KdoDatabase = OpenSite()
         Dim scripts As String = Path.Combine(Galtarix.RENLETEC.Configuration.AscentInfo.ServerPath, "AdminDB", "Scripts")
         Directory.CreateDirectory(Path.Combine(scripts, "00000001"))
         File.WriteAllText(Path.Combine(scripts, "00000001", "Invoices.vb"), "' script")
+        Execute(siteA, "INSERT INTO ProfileRight (ProfilePrimaryKey, TableType, RightID) VALUES (3, 3, 'Invoices')")
         Dim cab As String = Path.Combine(NewFolder(), "p.cab")
         Export(siteA, "Invoices").Pack(cab)
         siteA.Close()
@@ -70,6 +71,7 @@ Public Class ImportExportTests
         Assert.Equal(1, work.Count)
         Assert.Equal("Invoices", work.Item(0))
         work.ImportExportBatchClassData = True
+        work.ImportBatchClassAssignmentData = True
         work.Transfer()
         Assert.Equal({"Invoices"}, work.TranferredBatchClassNames)
         Dim id As String = Scalar(siteB, "SELECT BatchDefID FROM BatchDef WHERE Name = 'Invoices'")
@@ -78,7 +80,7 @@ Public Class ImportExportTests
         Assert.Equal("2", Scalar(siteB, "SELECT COUNT(*) FROM ReleaseLink l JOIN ReleaseSetup s ON s.RelSetupID = l.RelSetupID WHERE s.BatchDefID = " & id))
         Assert.Equal("Invoice", Scalar(siteB, "SELECT d.Name FROM BatchDef_DocDef b JOIN DocumentDef d ON d.DocDefID = b.DocDefID WHERE b.BatchDefID = " & id))
         Assert.True(File.Exists(Path.Combine(Galtarix.RENLETEC.Configuration.AscentInfo.ServerPath, "AdminDB", "Scripts", CInt(id).ToString("X8"), "Invoices.vb")))
-        Assert.Equal("Everyone", Scalar(siteB, "SELECT p.Name FROM ProfileRight r JOIN Profile p ON p.ProfilePrimaryKey = r.ProfilePrimaryKey WHERE r.TableType = 3 AND r.RightID = 'Invoices'"))
+        Assert.Equal("Everyone,None", Scalar(siteB, "SELECT group_concat(Name) FROM (SELECT p.Name FROM ProfileRight r JOIN Profile p ON p.ProfilePrimaryKey = r.ProfilePrimaryKey WHERE r.TableType = 3 AND r.RightID = 'Invoices' ORDER BY p.Name)"))
     End Sub
 
     ' 024d: a class the site holds is kept, added under a new name, or replaced keeping its ID.
