@@ -48,7 +48,8 @@ Public Class ImportExportTests
     End Function
 
     ' 024a-d: a package made on one site lists and imports its batch class (release setups, links, document
-    ' class, script folder, default-group right and the rights it had) on another, where 008 substitutes its paths.
+    ' class, script folder, default-group right and the rights it had), user and site profiles on another, where 008
+    ' substitutes its paths; a site profile without batch classes is a warning.
     <Fact>
     Public Sub ExportThenImportRoundTripsABatchClassBetweenTwoSites()
         Dim siteA As KdoDatabase = OpenSite()
@@ -56,8 +57,15 @@ Public Class ImportExportTests
         Directory.CreateDirectory(Path.Combine(scripts, "00000001"))
         File.WriteAllText(Path.Combine(scripts, "00000001", "Invoices.vb"), "' script")
         Execute(siteA, "INSERT INTO ProfileRight (ProfilePrimaryKey, TableType, RightID) VALUES (3, 3, 'Invoices')")
+        Execute(siteA, "INSERT INTO Profile (IsGroup, UserID, Name) VALUES (0, 'jane', 'Jane Doe')")
+        Execute(siteA, "INSERT INTO RSProfile (Name) VALUES ('Branch1')")
         Dim cab As String = Path.Combine(NewFolder(), "p.cab")
-        Export(siteA, "Invoices").Pack(cab)
+        Dim exported As Work = Export(siteA, "Invoices")
+        exported.ImportExportBatchClassData = False
+        exported.ImportExportUserProfile = True
+        exported.ImportExportKCNSProfile = True
+        exported.Transfer()
+        exported.Pack(cab)
         siteA.Close()
 
         Dim siteB As KdoDatabase = OpenSite()
@@ -72,7 +80,13 @@ Public Class ImportExportTests
         Assert.Equal("Invoices", work.Item(0))
         work.ImportExportBatchClassData = True
         work.ImportBatchClassAssignmentData = True
+        work.ImportExportUserProfile = True
+        work.ImportExportKCNSProfile = True
+        Dim messages As New List(Of String)
+        AddHandler work.Message, Sub(ByRef msg As String) messages.Add(msg)
         work.Transfer()
+        Assert.Equal({"Jane Doe"}, work.TranferredUserProfileNames)
+        Assert.Contains(messages, Function(m) m.StartsWith("Warning") AndAlso m.EndsWith("Checking profiles"))
         Assert.Equal({"Invoices"}, work.TranferredBatchClassNames)
         Dim id As String = Scalar(siteB, "SELECT BatchDefID FROM BatchDef WHERE Name = 'Invoices'")
         Assert.Equal("\\NEWSRV\Images\Invoices", Scalar(siteB, "SELECT ImageDir FROM BatchDef WHERE BatchDefID = " & id))
@@ -80,6 +94,7 @@ Public Class ImportExportTests
         Assert.Equal("2", Scalar(siteB, "SELECT COUNT(*) FROM ReleaseLink l JOIN ReleaseSetup s ON s.RelSetupID = l.RelSetupID WHERE s.BatchDefID = " & id))
         Assert.Equal("Invoice", Scalar(siteB, "SELECT d.Name FROM BatchDef_DocDef b JOIN DocumentDef d ON d.DocDefID = b.DocDefID WHERE b.BatchDefID = " & id))
         Assert.True(File.Exists(Path.Combine(Galtarix.RENLETEC.Configuration.AscentInfo.ServerPath, "AdminDB", "Scripts", CInt(id).ToString("X8"), "Invoices.vb")))
+        Assert.Equal("Branch1", Scalar(siteB, "SELECT group_concat(Name) FROM RSProfile"))
         Assert.Equal("Everyone,None", Scalar(siteB, "SELECT group_concat(Name) FROM (SELECT p.Name FROM ProfileRight r JOIN Profile p ON p.ProfilePrimaryKey = r.ProfilePrimaryKey WHERE r.TableType = 3 AND r.RightID = 'Invoices' ORDER BY p.Name)"))
     End Sub
 
