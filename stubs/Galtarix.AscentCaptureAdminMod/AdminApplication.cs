@@ -64,9 +64,9 @@ namespace Galtarix.AscentCaptureAdminMod
 
         public FieldTypes FieldTypes => new FieldTypes(Read("SELECT Name FROM FieldType ORDER BY Name", o => new FieldType(o.get_FieldValueString("Name"))));
 
-        public Users Users => new Users(Read("SELECT Name FROM UserProfile ORDER BY Name", o => new User(o.get_FieldValueString("Name"))));
+        public Users Users => new Users(Read("SELECT UserID AS Name FROM Profile WHERE IsGroup = 0 ORDER BY UserID", o => new User(o.get_FieldValueString("Name"))));
 
-        public Groups Groups => new Groups(Read("SELECT Name FROM UserGroup ORDER BY Name", o => new Group(o.get_FieldValueString("Name"))));
+        public Groups Groups => new Groups(Read("SELECT UserID AS Name FROM Profile WHERE IsGroup = 1 ORDER BY UserID", o => new Group(o.get_FieldValueString("Name"))));
 
         public RemoteSites RemoteSites => new RemoteSites(Read("SELECT Name, GUID FROM RemoteSite ORDER BY Name", o => new RemoteSite(o.get_FieldValueString("Name"), o.get_FieldValueString("GUID"))));
 

@@ -19,7 +19,7 @@ Public Class SampleSetUpTests
                 CType(control.Controls("cmdRefresh" & name), Button).PerformClick()
                 lists.Add(control.Controls("txt" & name).Text.Replace(vbCrLf, "|"))
             Next
-            Assert.Equal({"Invoices|Letters|", "Invoice|Letter|", "Amount|Date|Name|", "Customer|", "admin|operator|", "Administrators|Operators|",
+            Assert.Equal({"Invoices|Letters|", "Invoice|Letter|", "Amount|Date|Name|", "Customer|", "Admin|", "Everyone|None|",
                           "North ({0F3C2A77-91B4-4D2E-8C5A-7E1B9D4F6A23})|Site1 ({6B1D7E52-0C4A-4F7B-9D1E-3A2F5C8B9E01})|"}, lists.ToArray())
         End Using
     End Sub
