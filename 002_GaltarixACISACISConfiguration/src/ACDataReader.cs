@@ -253,14 +253,14 @@ namespace Galtarix.ACIS.ACISConfiguration
 						oYieldRecordset.Close () ;
 						// The COM recordsets are released in this block even when the load throws,
 						// so the admin database is not left with open cursors.
-						Marshal.ReleaseComObject ( oYieldRecordset ) ;
+						if (Marshal.IsComObject(oYieldRecordset)) Marshal.ReleaseComObject(oYieldRecordset);
 						oYieldRecordset = null ;
 					}
 
 					if ( oQueueRecordset != null )
 					{
 						oQueueRecordset.Close () ;
-						Marshal.ReleaseComObject ( oQueueRecordset ) ;
+						if (Marshal.IsComObject(oQueueRecordset)) Marshal.ReleaseComObject(oQueueRecordset);
 						oQueueRecordset = null ;
 					}
 				}

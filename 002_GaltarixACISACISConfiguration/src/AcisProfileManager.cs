@@ -433,7 +433,7 @@ namespace Galtarix.ACIS.ACISConfiguration
           if (oRecordset != null)
           {
             oRecordset.Close();
-            Marshal.ReleaseComObject(oRecordset);
+            if (Marshal.IsComObject(oRecordset)) Marshal.ReleaseComObject(oRecordset);
             oRecordset = null;
           }
         }
@@ -474,7 +474,7 @@ namespace Galtarix.ACIS.ACISConfiguration
         if (oRecordset != null)
         {
           oRecordset.Close();
-          Marshal.ReleaseComObject(oRecordset);
+          if (Marshal.IsComObject(oRecordset)) Marshal.ReleaseComObject(oRecordset);
           oRecordset = null;
         }
       }
@@ -710,6 +710,7 @@ namespace Galtarix.ACIS.ACISConfiguration
 
         using (new KcCommand(ref oCommand))
         {
+          oCommand.AddParameter("lBatchID", nBatchID, 0, ParameterType.kdoParamInput);
           KdoParameter oSiteGuidParameter = oCommand.AddParameter("strCentralSiteGUID", m_oCentralSiteInfo.SiteGuidString, 38, ParameterType.kdoParamInput);
           using (new KcParameter(ref oSiteGuidParameter))
           {
@@ -975,7 +976,7 @@ namespace Galtarix.ACIS.ACISConfiguration
       {
         if (oCommand != null)
         {
-          Marshal.ReleaseComObject(oCommand);
+          if (Marshal.IsComObject(oCommand)) Marshal.ReleaseComObject(oCommand);
           oCommand = null;
         }
       }
@@ -1073,7 +1074,7 @@ namespace Galtarix.ACIS.ACISConfiguration
           if (oRecordset != null)
           {
             oRecordset.Close();
-            Marshal.ReleaseComObject(oRecordset);
+            if (Marshal.IsComObject(oRecordset)) Marshal.ReleaseComObject(oRecordset);
             oRecordset = null;
           }
         }
@@ -1225,7 +1226,7 @@ namespace Galtarix.ACIS.ACISConfiguration
           if (oRecordset != null)
           {
             oRecordset.Close();
-            Marshal.ReleaseComObject(oRecordset);
+            if (Marshal.IsComObject(oRecordset)) Marshal.ReleaseComObject(oRecordset);
             oRecordset = null;
           }
         }
@@ -2056,14 +2057,14 @@ namespace Galtarix.ACIS.ACISConfiguration
         {
           m_oGlobalSemaphore.Relinquish();
         }
-        Marshal.ReleaseComObject(m_oGlobalSemaphore);
+        if (Marshal.IsComObject(m_oGlobalSemaphore)) Marshal.ReleaseComObject(m_oGlobalSemaphore);
         m_oGlobalSemaphore = null;
       }
 
       if (m_oDatabase != null)
       {
         m_oDatabase.Close();
-        Marshal.ReleaseComObject(m_oDatabase);
+        if (Marshal.IsComObject(m_oDatabase)) Marshal.ReleaseComObject(m_oDatabase);
         m_oDatabase = null;
       }
 
@@ -2108,7 +2109,7 @@ namespace Galtarix.ACIS.ACISConfiguration
         if (oRecordset != null)
         {
           oRecordset.Close();
-          Marshal.ReleaseComObject(oRecordset);
+          if (Marshal.IsComObject(oRecordset)) Marshal.ReleaseComObject(oRecordset);
           oRecordset = null;
         }
       }
@@ -2232,7 +2233,7 @@ namespace Galtarix.ACIS.ACISConfiguration
           if (oRecordset != null)
           {
             oRecordset.Close();
-            Marshal.ReleaseComObject(oRecordset);
+            if (Marshal.IsComObject(oRecordset)) Marshal.ReleaseComObject(oRecordset);
             oRecordset = null;
           }
         }
@@ -2604,7 +2605,7 @@ namespace Galtarix.ACIS.ACISConfiguration
           if (oRecordset != null)
           {
             oRecordset.Close();
-            Marshal.ReleaseComObject(oRecordset);
+            if (Marshal.IsComObject(oRecordset)) Marshal.ReleaseComObject(oRecordset);
             oRecordset = null;
           }
         }
@@ -2667,7 +2668,7 @@ namespace Galtarix.ACIS.ACISConfiguration
         if (oRecordset != null)
         {
           oRecordset.Close();
-          Marshal.ReleaseComObject(oRecordset);
+          if (Marshal.IsComObject(oRecordset)) Marshal.ReleaseComObject(oRecordset);
           oRecordset = null;
         }
       }
@@ -2722,7 +2723,7 @@ namespace Galtarix.ACIS.ACISConfiguration
         finally
         {
           oRecordset.Close();
-          Marshal.ReleaseComObject(oRecordset);
+          if (Marshal.IsComObject(oRecordset)) Marshal.ReleaseComObject(oRecordset);
         }
 
         // expensive unless when profile are actually being changed.
@@ -2866,7 +2867,8 @@ namespace Galtarix.ACIS.ACISConfiguration
               // This means whoever created this recordset doesn't know what they are doing
               if (oBatchClass.BatchClassID == 0)
               {
-                break;  // get out
+                oRecordsetBatchClass.MoveNext();  // skip the row
+                continue;
               }
               while (!oRecordsetADCParentClass.EOF)
               {
@@ -2930,43 +2932,43 @@ namespace Galtarix.ACIS.ACISConfiguration
           if (oRecordset != null)
           {
             oRecordset.Close();
-            Marshal.ReleaseComObject(oRecordset);
+            if (Marshal.IsComObject(oRecordset)) Marshal.ReleaseComObject(oRecordset);
             oRecordset = null;
           }
           if (oRecordsetLic != null)
           {
             oRecordsetLic.Close();
-            Marshal.ReleaseComObject(oRecordsetLic);
+            if (Marshal.IsComObject(oRecordsetLic)) Marshal.ReleaseComObject(oRecordsetLic);
             oRecordsetLic = null;
           }
           if (oRecordsetBatchClass != null)
           {
             oRecordsetBatchClass.Close();
-            Marshal.ReleaseComObject(oRecordsetBatchClass);
+            if (Marshal.IsComObject(oRecordsetBatchClass)) Marshal.ReleaseComObject(oRecordsetBatchClass);
             oRecordsetBatchClass = null;
           }
           if (oRecordsetOPC != null)
           {
             oRecordsetOPC.Close();
-            Marshal.ReleaseComObject(oRecordsetOPC);
+            if (Marshal.IsComObject(oRecordsetOPC)) Marshal.ReleaseComObject(oRecordsetOPC);
             oRecordsetOPC = null;
           }
           if (oRecordsetVol != null)
           {
             oRecordsetVol.Close();
-            Marshal.ReleaseComObject(oRecordsetVol);
+            if (Marshal.IsComObject(oRecordsetVol)) Marshal.ReleaseComObject(oRecordsetVol);
             oRecordsetVol = null;
           }
           if (oRecordsetPRI != null)
           {
             oRecordsetPRI.Close();
-            Marshal.ReleaseComObject(oRecordsetPRI);
+            if (Marshal.IsComObject(oRecordsetPRI)) Marshal.ReleaseComObject(oRecordsetPRI);
             oRecordsetPRI = null;
           }
           if (oRecordsetADCParentClass != null)
           {
             oRecordsetADCParentClass.Close();
-            Marshal.ReleaseComObject(oRecordsetADCParentClass);
+            if (Marshal.IsComObject(oRecordsetADCParentClass)) Marshal.ReleaseComObject(oRecordsetADCParentClass);
             oRecordsetADCParentClass = null;
           }
         }
@@ -3086,31 +3088,31 @@ namespace Galtarix.ACIS.ACISConfiguration
         if (oRsProcess != null)
         {
           oRsProcess.Close();
-          Marshal.ReleaseComObject(oRsProcess);
+          if (Marshal.IsComObject(oRsProcess)) Marshal.ReleaseComObject(oRsProcess);
           oRsProcess = null;
         }
         if (oRsBatchClass != null)
         {
           oRsBatchClass.Close();
-          Marshal.ReleaseComObject(oRsBatchClass);
+          if (Marshal.IsComObject(oRsBatchClass)) Marshal.ReleaseComObject(oRsBatchClass);
           oRsBatchClass = null;
         }
         if (oRsLicense != null)
         {
           oRsLicense.Close();
-          Marshal.ReleaseComObject(oRsLicense);
+          if (Marshal.IsComObject(oRsLicense)) Marshal.ReleaseComObject(oRsLicense);
           oRsLicense = null;
         }
         if (oRsVol != null)
         {
           oRsVol.Close();
-          Marshal.ReleaseComObject(oRsVol);
+          if (Marshal.IsComObject(oRsVol)) Marshal.ReleaseComObject(oRsVol);
           oRsVol = null;
         }
         if (oRsPri != null)
         {
           oRsPri.Close();
-          Marshal.ReleaseComObject(oRsPri);
+          if (Marshal.IsComObject(oRsPri)) Marshal.ReleaseComObject(oRsPri);
           oRsPri = null;
         }
       }
@@ -3160,7 +3162,7 @@ namespace Galtarix.ACIS.ACISConfiguration
         if (oRecordset != null)
         {
           oRecordset.Close();
-          Marshal.ReleaseComObject(oRecordset);
+          if (Marshal.IsComObject(oRecordset)) Marshal.ReleaseComObject(oRecordset);
           oRecordset = null;
         }
       }
@@ -3380,12 +3382,12 @@ namespace Galtarix.ACIS.ACISConfiguration
         if (oRecordset != null)
         {
           oRecordset.Close();
-          Marshal.ReleaseComObject(oRecordset);
+          if (Marshal.IsComObject(oRecordset)) Marshal.ReleaseComObject(oRecordset);
           oRecordset = null;
         }
         if (oCommand != null)
         {
-          Marshal.ReleaseComObject(oCommand);
+          if (Marshal.IsComObject(oCommand)) Marshal.ReleaseComObject(oCommand);
           oCommand = null;
         }
       }
@@ -3559,7 +3561,7 @@ namespace Galtarix.ACIS.ACISConfiguration
           if (oRecordset != null)
           {
             oRecordset.Close();
-            Marshal.ReleaseComObject(oRecordset);
+            if (Marshal.IsComObject(oRecordset)) Marshal.ReleaseComObject(oRecordset);
             oRecordset = null;
           }
         }

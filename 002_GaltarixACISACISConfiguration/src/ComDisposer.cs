@@ -25,7 +25,7 @@ namespace Galtarix.ACIS.ACISConfiguration
         {
             // Null is allowed, so a wrapper built around no object disposes without error. The
             // field is not cleared here, so a second Dispose releases the object again.
-            if (comObject != null)
+            if (comObject != null && Marshal.IsComObject(comObject))
             {
                 // Decrements the runtime callable wrapper's reference count once, not necessarily
                 // to zero.

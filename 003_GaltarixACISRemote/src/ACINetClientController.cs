@@ -1013,7 +1013,7 @@ namespace Galtarix.ACIS.Remote
                         m_oACSysDB.Close();
                     }
 
-                    Marshal.ReleaseComObject(m_oACSysDB);
+                    if (Marshal.IsComObject(m_oACSysDB)) Marshal.ReleaseComObject(m_oACSysDB);
                 }
 
 	            m_bAlreadyDisposed = true;

@@ -1,6 +1,6 @@
 // Stand-in for the admin database's object layer (Galtarix.AbsDB): the login object.
 // It works on the site's database through the IKdoLib stand-in. The plain site has no user
-// security, so Login checks only that the database opens.
+// security, so Login checks only that the database opens; the site's row is read without it.
 using System;
 using Galtarix.IKdoLib;
 
@@ -29,13 +29,12 @@ namespace Galtarix.AbsDB
         {
             get
             {
-                if (!m_bLoggedIn) throw new InvalidOperationException("Not logged in.");
                 IKdoDatabase oDatabase = new KdoDatabaseClass();
                 oDatabase.Open();
                 try
                 {
                     IKdoRecordset oRecordset = oDatabase.GetNewCommand("procGetSiteInfo", CommandType.kdoCmdStoredProcedure).OpenRecordset();
-                    return new AbsSiteInfoClass(oRecordset.get_FieldValueLong("SiteID"), oRecordset.get_FieldValueString("SiteName"));
+                    return new AbsSiteInfoClass(oRecordset.get_FieldValueLong("SiteID"), oRecordset.get_FieldValueString("SiteName")) { SiteGUID = oRecordset.get_FieldValueString("SiteGuid") };
                 }
                 finally
                 {
@@ -49,6 +48,7 @@ namespace Galtarix.AbsDB
     {
         int SiteID { get; }
         string SiteName { get; }
+        string SiteGUID { get; }
     }
 
     public class AbsSiteInfoClass : AbsSiteInfo
@@ -61,5 +61,6 @@ namespace Galtarix.AbsDB
 
         public int SiteID { get; }
         public string SiteName { get; }
+        public string SiteGUID { get; internal set; }
     }
 }
