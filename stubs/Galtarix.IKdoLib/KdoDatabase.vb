@@ -21,7 +21,7 @@ Namespace Galtarix.IKdoLib
         Function OpenRecordset(ByVal strSQL As String) As KdoRecordset
         Function OpenTableForInsert(ByVal strTable As String) As KdoRecordset
         Function GetSemaphore(ByVal eType As SemaphoreType, ByVal strName As String) As IKdoSemaphore
-        Function FormatCommandValue(ByVal strTable As String, ByVal strColumn As String, ByVal vValue As Object, ByVal oCommand As KdoCommand) As String
+        Function FormatCommandValue(ByVal strTable As String, ByVal strColumn As String, ByVal vValue As Object, ByVal oCommand As IKdoCommand) As String
         Sub OpenOldAdmin(ByVal strFile As String, ByVal nFlags As Integer)
         Function FormatValue(ByVal strTable As String, ByVal strColumn As String, ByVal vValue As Object) As String
         Sub OpenWithName(ByVal strName As String)
@@ -31,6 +31,7 @@ Namespace Galtarix.IKdoLib
         Sub ExecuteCommand(ByVal oCommand As KdoCommand, ByVal bFlag As Boolean)
         Function OpenTable(ByVal strTable As String) As KdoRecordset
         ReadOnly Property Schema As Object
+        Function OpenCommandRecordset(ByVal oCommand As KdoCommand) As KdoRecordset
     End Interface
 
     <CoClass(GetType(KdoDatabaseClass))>
@@ -183,7 +184,7 @@ Namespace Galtarix.IKdoLib
         ''' The value of a column for the text of oCommand: it becomes a parameter of the command, and
         ''' the text takes the parameter's name.
         ''' </summary>
-        Public Function FormatCommandValue(ByVal strTable As String, ByVal strColumn As String, ByVal vValue As Object, ByVal oCommand As KdoCommand) As String Implements IKdoDatabase.FormatCommandValue
+        Public Function FormatCommandValue(ByVal strTable As String, ByVal strColumn As String, ByVal vValue As Object, ByVal oCommand As IKdoCommand) As String Implements IKdoDatabase.FormatCommandValue
             Dim strName As String = "v" & Guid.NewGuid().ToString("N")
             oCommand.AddParameter(strName, vValue, 0)
             Return "@" & strName
@@ -246,6 +247,11 @@ Namespace Galtarix.IKdoLib
             Dim oMatch As Text.RegularExpressions.Match = Text.RegularExpressions.Regex.Match(strSQL,
                 "^\s*SELECT\s+\*\s+FROM\s+\[?(\w+)\]?\s*($|WHERE\b|ORDER\b)", Text.RegularExpressions.RegexOptions.IgnoreCase)
             Return If(oMatch.Success, oMatch.Groups(1).Value, Nothing)
+        End Function
+
+        ''' <summary>The rows of a command made by GetNewCommand.</summary>
+        Public Function OpenCommandRecordset(ByVal oCommand As KdoCommand) As KdoRecordset Implements IKdoDatabase.OpenCommandRecordset
+            Return oCommand.OpenRecordset()
         End Function
     End Class
 
