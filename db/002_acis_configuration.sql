@@ -46,8 +46,8 @@ INSERT INTO AcisCProfile (ProfileID, Name, System) VALUES ('{0E3C6F7A-5B1D-4C2E-
 INSERT INTO AcisCProfile (ProfileID, Name, System) VALUES ('{F5B31A9F-1511-49e5-AE47-D0C91C3AD2B3}', 'Central', 3);
 
 -- The batch catalog: processes (modules), batch classes with their queues, batches' queue routing.
-CREATE TABLE IF NOT EXISTS BatchDef (BatchDefID INTEGER PRIMARY KEY AUTOINCREMENT, Name TEXT NOT NULL, Description TEXT, ImageDir TEXT,
-  RelVersion INTEGER NOT NULL DEFAULT 3, PublishedBatchDefID INTEGER NOT NULL DEFAULT 0, OriginalBatchDefID INTEGER NOT NULL DEFAULT 0);
+CREATE TABLE IF NOT EXISTS BatchDef (BatchDefID INTEGER PRIMARY KEY, Name TEXT NOT NULL, ImageDir TEXT, Description TEXT,
+  PublishedBatchDefID INTEGER NOT NULL DEFAULT 0, OriginalBatchDefID INTEGER NOT NULL DEFAULT 0);
 CREATE TABLE Processes (ProcessID INTEGER PRIMARY KEY, UniqueID TEXT NOT NULL COLLATE NOCASE, Name TEXT NOT NULL,
   Description TEXT NOT NULL DEFAULT '', Deleted INTEGER NOT NULL DEFAULT 0, PublishedBatchDefID INTEGER NOT NULL DEFAULT 0);
 CREATE TABLE Queue (QueueID INTEGER NOT NULL, BatchDefID INTEGER NOT NULL, ProcessID INTEGER NOT NULL,
@@ -66,12 +66,12 @@ CREATE TABLE ACGroupMember (GroupPrimaryKey INTEGER NOT NULL, MemberPrimaryKey I
 INSERT INTO Processes (ProcessID, UniqueID, Name, Description) VALUES
   (1, 'scan.exe', 'Scan', 'Scanning'), (2, 'qc.exe', 'Quality Control', 'Quality control'),
   (3, 'index.exe', 'Validation', 'Validation'), (4, 'release.exe', 'Export', 'Export');
-INSERT INTO BatchDef (BatchDefID, Name, Description) VALUES (101, 'Orders', 'Order forms'), (102, 'Claims', 'Insurance claims');
-INSERT INTO Queue (QueueID, BatchDefID, ProcessID) VALUES (1, 101, 1), (2, 101, 3), (3, 101, 4), (1, 102, 1), (2, 102, 4);
+-- The queues of the sample batch classes Invoices (1) and Letters (2) of db/008_admin_data_substitution.sql.
+INSERT INTO Queue (QueueID, BatchDefID, ProcessID) VALUES (1, 1, 1), (2, 1, 3), (3, 1, 4), (1, 2, 1), (2, 2, 4);
 INSERT INTO ACUser (ProfilePrimaryKey, UserID, Name, Description, IsGroup) VALUES
   (1, 'admin', 'Administrator', 'Site administrator', 0), (2, 'operator', 'Operator', 'Scan operator', 0),
   (3, 'scanners', 'Scanners', 'Scanning staff', 1);
-INSERT INTO ACUserRight (ProfilePrimaryKey, RightType, RightID) VALUES (2, 1, '1'), (2, 2, 'Orders'), (3, 1, '4'), (3, 2, 'Claims');
+INSERT INTO ACUserRight (ProfilePrimaryKey, RightType, RightID) VALUES (2, 1, '1'), (2, 2, 'Invoices'), (3, 1, '4'), (3, 2, 'Letters');
 INSERT INTO ACGroupMember (GroupPrimaryKey, MemberPrimaryKey) VALUES (3, 2);
 -- Two batches whose first queue is routed to a remote site.
 INSERT INTO BatchQueue (BatchID, QueueID, SiteGUID, SiteName) VALUES

@@ -38,13 +38,13 @@ public class ACISConfigurationTests
         using (var manager = Manager())
         {
             AddProfile(manager, "East");
-            manager.AddBatchClassToProfile("East", 101);
+            manager.AddBatchClassToProfile("East", 1);
         }
         using (var manager = Manager())
         {
             var profile = manager.GetProfileByName("East");
             Assert.False(profile.AllBatchClasses);
-            Assert.Equal("Orders", ((AcisProfileBatchClass)profile.BatchClassList.Cast<object>().Single()).BatchClassName);
+            Assert.Equal("Invoices", ((AcisProfileBatchClass)profile.BatchClassList.Cast<object>().Single()).BatchClassName);
             Assert.Same(profile, manager.GetProfileByID(profile.ProfileID));
             manager.RemoveProfile("East");
             Assert.Null(manager.GetProfileByName("East"));
@@ -152,9 +152,9 @@ public class ACISConfigurationTests
         using (var manager = Manager())
         {
             Assert.Equal(4, manager.GetACModuleList().Count);
-            Assert.Equal(3, manager.GetACBatchClassList().Cast<ACBatchClass>().Single(b => b.BatchClassName == "Orders").ModuleList.Count);
+            Assert.Equal(3, manager.GetACBatchClassList().Cast<ACBatchClass>().Single(b => b.BatchClassName == "Invoices").ModuleList.Count);
             Assert.Equal(new[] { "release.exe", "scan.exe" }, manager.GetACModulesByUser(2).Cast<ACModule>().Select(m => m.UniqueID).OrderBy(s => s));
-            Assert.Equal(new[] { "Claims", "Orders" }, manager.GetACBatchClassesByUser(2).Cast<ACBatchClass>().Select(b => b.BatchClassName).OrderBy(s => s));
+            Assert.Equal(new[] { "Invoices", "Letters" }, manager.GetACBatchClassesByUser(2).Cast<ACBatchClass>().Select(b => b.BatchClassName).OrderBy(s => s));
             manager.DeleteUser(2);
             Assert.Equal(new[] { 1 }, manager.GetUsers().Cast<AcisUser>().Select(u => u.PrimaryKey));
         }
@@ -190,10 +190,10 @@ public class ACISConfigurationTests
             later = late.ProfileID;
             var database = Database();
             database.Execute("INSERT INTO AcisCBatchClass (AcisCBatchClassID, ProfileID, BatchClassID) VALUES ('{0}', '" + early.ProfileID + "', 0)", false);
-            database.Execute("INSERT INTO AcisCBatchClass (AcisCBatchClassID, ProfileID, BatchClassID) VALUES ('{z}', '" + later + "', 102)", false);
+            database.Execute("INSERT INTO AcisCBatchClass (AcisCBatchClassID, ProfileID, BatchClassID) VALUES ('{z}', '" + later + "', 2)", false);
             database.Close();
         }
         using (var manager = Manager())
-            Assert.Contains(102, manager.GetProfileByID(later).BatchClassList.Cast<AcisProfileBatchClass>().Select(b => b.BatchClassID));
+            Assert.Contains(2, manager.GetProfileByID(later).BatchClassList.Cast<AcisProfileBatchClass>().Select(b => b.BatchClassID));
     }
 }
