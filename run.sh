@@ -18,5 +18,5 @@ grep -qs ">$run/site<" "$key/values.xml" || cat > "$key/values.xml" <<XML
 XML
 mkdir -p "$run/site/Local"
 export MONO_IOMAP=all MONO_REGISTRY_PATH="$run/registry"
-if [ -z "$DISPLAY" ]; then exec xvfb-run -a mono "$root/bin/$name.exe" "$@"; fi
+if [ -z "$DISPLAY" ]; then exec xvfb-run -a -n $((100 + $$ % 800)) mono "$root/bin/$name.exe" "$@"; fi
 exec mono "$root/bin/$name.exe" "$@"

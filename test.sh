@@ -9,7 +9,7 @@ scratch=$(mktemp -d)
 export MONO_IOMAP=all MONO_REGISTRY_PATH="$scratch/registry" HOME="$scratch/home" REPO_ROOT="$root"
 passed=0; failed=0
 for t in tests/CSharp.Tests/bin/CSharp.Tests.dll tests/VisualBasic.Tests/bin/VisualBasic.Tests.dll; do
-  xvfb-run -a mono "$runner" "$t" -noshadow -parallel none > "$scratch/out.txt" 2>&1
+  xvfb-run -a -n $((100 + $$ % 800)) mono "$runner" "$t" -noshadow -parallel none > "$scratch/out.txt" 2>&1
   cat "$scratch/out.txt"
   line=$(grep -E 'Total: [0-9]+, Errors' "$scratch/out.txt" | tail -1)
   if [ -z "$line" ]; then failed=$((failed + 1)); continue; fi
