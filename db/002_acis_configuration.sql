@@ -1,7 +1,8 @@
 -- Distributed capture (ACIS), parts 002 and 003: the central site's configuration (AcisC*: remote
 -- sites, site profiles and their modules, batch classes, licences and site priorities, options,
 -- failover central sites), the remote site's list of central sites (AcisR*), and the batch catalog
--- that both read (processes, batch classes and their queues, users and rights; BCDBCom stand-in).
+-- that both read (processes, batch classes and their queues; BCDBCom stand-in, whose users and rights
+-- are the user profiles of 050_profiles.sql).
 ALTER TABLE SiteInfo ADD COLUMN VersionNumber INTEGER NOT NULL DEFAULT 10;
 CREATE TABLE DatabaseVersion (Version INTEGER NOT NULL, ServicePackNum TEXT NOT NULL);
 INSERT INTO DatabaseVersion (Version, ServicePackNum) VALUES (10, '0');
@@ -54,25 +55,11 @@ CREATE TABLE Queue (QueueID INTEGER NOT NULL, BatchDefID INTEGER NOT NULL, Proce
   PublishedBatchDefID INTEGER NOT NULL DEFAULT 0, PRIMARY KEY (BatchDefID, QueueID));
 CREATE TABLE BatchQueue (BatchID INTEGER NOT NULL, QueueID INTEGER NOT NULL, SiteGUID TEXT COLLATE NOCASE, SiteName TEXT,
   PRIMARY KEY (BatchID, QueueID));
--- Users and groups (IsGroup 1) of the batch catalog, their rights (RightType 1: a module's
--- ProcessID, 2: a batch class's name) and group members.
-CREATE TABLE ACUser (ProfilePrimaryKey INTEGER PRIMARY KEY, UserID TEXT NOT NULL COLLATE NOCASE, Name TEXT NOT NULL,
-  Description TEXT NOT NULL DEFAULT '', Linked INTEGER NOT NULL DEFAULT 0, IsGroup INTEGER NOT NULL DEFAULT 0);
-CREATE TABLE ACUserRight (ProfilePrimaryKey INTEGER NOT NULL, RightType INTEGER NOT NULL, RightID TEXT NOT NULL,
-  Deleted INTEGER NOT NULL DEFAULT 0, PRIMARY KEY (ProfilePrimaryKey, RightType, RightID));
-CREATE TABLE ACGroupMember (GroupPrimaryKey INTEGER NOT NULL, MemberPrimaryKey INTEGER NOT NULL,
-  PRIMARY KEY (GroupPrimaryKey, MemberPrimaryKey));
-
 INSERT INTO Processes (ProcessID, UniqueID, Name, Description) VALUES
   (1, 'scan.exe', 'Scan', 'Scanning'), (2, 'qc.exe', 'Quality Control', 'Quality control'),
   (3, 'index.exe', 'Validation', 'Validation'), (4, 'release.exe', 'Export', 'Export');
 -- The queues of the sample batch classes Invoices (1) and Letters (2) of db/008_admin_data_substitution.sql.
 INSERT INTO Queue (QueueID, BatchDefID, ProcessID) VALUES (1, 1, 1), (2, 1, 3), (3, 1, 4), (1, 2, 1), (2, 2, 4);
-INSERT INTO ACUser (ProfilePrimaryKey, UserID, Name, Description, IsGroup) VALUES
-  (1, 'admin', 'Administrator', 'Site administrator', 0), (2, 'operator', 'Operator', 'Scan operator', 0),
-  (3, 'scanners', 'Scanners', 'Scanning staff', 1);
-INSERT INTO ACUserRight (ProfilePrimaryKey, RightType, RightID) VALUES (2, 1, '1'), (2, 2, 'Invoices'), (3, 1, '4'), (3, 2, 'Letters');
-INSERT INTO ACGroupMember (GroupPrimaryKey, MemberPrimaryKey) VALUES (3, 2);
 -- Two batches whose first queue is routed to a remote site.
 INSERT INTO BatchQueue (BatchID, QueueID, SiteGUID, SiteName) VALUES
   (1, 1, '{2D0C4B8A-7E6F-4A1B-8C3D-5E9F0A1B2C3D}', 'Remote1'), (2, 1, '{2D0C4B8A-7E6F-4A1B-8C3D-5E9F0A1B2C3D}', 'Remote1');

@@ -1,17 +1,18 @@
 // Stand-in for the capture engine's batch-catalog client (BCDBCom): the catalog's processes
 // (modules), users and groups and their rights, read from the site's database through the IKdoLib
-// stand-in (tables Processes, ACUser, ACUserRight, ACGroupMember of db/002_acis_configuration.sql).
+// stand-in (table Processes of db/002_acis_configuration.sql; the users, groups, memberships and
+// rights are the user-profile tables Profile, ProfileMember, ProfileRight of db/050_profiles.sql).
 using System;
 using System.Collections.Generic;
 using Galtarix.IKdoLib;
 
 namespace BCDBCom
 {
-	/// <summary>Kinds of rights a user or group holds.</summary>
+	/// <summary>Kinds of rights a user or group holds (ProfileRight.TableType).</summary>
 	public enum RightType
 	{
-		Modules = 1,
-		BatchClasses = 2
+		Modules = 2,
+		BatchClasses = 3
 	}
 
 	/// <summary>A process (module) of the batch catalog.</summary>
@@ -97,7 +98,7 @@ namespace BCDBCom
 		public Array GetUsersArr()
 		{
 			List<UserRow> oRows = new List<UserRow>();
-			IKdoRecordset oRs = Query("SELECT * FROM ACUser WHERE IsGroup = 0 ORDER BY ProfilePrimaryKey");
+			IKdoRecordset oRs = Query("SELECT * FROM Profile WHERE IsGroup = 0 ORDER BY ProfilePrimaryKey");
 			for (; !oRs.EOF; oRs.MoveNext())
 			{
 				oRows.Add(new UserRow
@@ -115,7 +116,7 @@ namespace BCDBCom
 		public Array GetAssignedRightsArr(int nProfilePrimaryKey, RightType eType)
 		{
 			List<RightsRow> oRows = new List<RightsRow>();
-			IKdoRecordset oRs = Query("SELECT RightID, Deleted FROM ACUserRight WHERE ProfilePrimaryKey = @nKey AND RightType = @nType",
+			IKdoRecordset oRs = Query("SELECT r.RightID, COALESCE(i.Deleted, 0) AS Deleted FROM ProfileRight r LEFT JOIN ProfileRightItem i ON i.TableType = r.TableType AND i.RightID = r.RightID WHERE r.ProfilePrimaryKey = @nKey AND r.TableType = @nType",
 				"nKey", nProfilePrimaryKey, "nType", (int)eType);
 			for (; !oRs.EOF; oRs.MoveNext())
 			{
@@ -124,10 +125,11 @@ namespace BCDBCom
 			return oRows.ToArray();
 		}
 
+		/// <summary>The user's groups: those it is a member of, and Everyone (key 2), whose rights every user holds.</summary>
 		public Array GetMemberGroupsArr(int nProfilePrimaryKey)
 		{
 			List<GroupRow> oRows = new List<GroupRow>();
-			IKdoRecordset oRs = Query("SELECT g.ProfilePrimaryKey, g.Name FROM ACGroupMember m INNER JOIN ACUser g ON g.ProfilePrimaryKey = m.GroupPrimaryKey WHERE m.MemberPrimaryKey = @nKey",
+			IKdoRecordset oRs = Query("SELECT ProfilePrimaryKey, Name FROM Profile WHERE IsGroup = 1 AND (ProfilePrimaryKey IN (SELECT GroupKey FROM ProfileMember WHERE UserKey = @nKey) OR ProfilePrimaryKey = 2)",
 				"nKey", nProfilePrimaryKey);
 			for (; !oRs.EOF; oRs.MoveNext())
 			{
@@ -140,9 +142,9 @@ namespace BCDBCom
 		public void DeleteUser(int nProfilePrimaryKey)
 		{
 			foreach (string strSQL in new[] {
-				"DELETE FROM ACUserRight WHERE ProfilePrimaryKey = @nKey",
-				"DELETE FROM ACGroupMember WHERE MemberPrimaryKey = @nKey",
-				"DELETE FROM ACUser WHERE ProfilePrimaryKey = @nKey" })
+				"DELETE FROM ProfileRight WHERE ProfilePrimaryKey = @nKey",
+				"DELETE FROM ProfileMember WHERE UserKey = @nKey",
+				"DELETE FROM Profile WHERE ProfilePrimaryKey = @nKey" })
 			{
 				IKdoCommand oCommand = Database.GetNewCommand(strSQL, CommandType.kdoCmdSQLText);
 				oCommand.AddParameter("nKey", nProfilePrimaryKey, 0);

@@ -144,18 +144,29 @@ public class ACISConfigurationTests
         }
     }
 
-    // 002f: modules, batch classes, users and their rights (own and through a group), user deletion.
+    // 002f: modules, batch classes, users and their rights (own, through a group and through Everyone) from
+    // the user profiles (051), user deletion.
     [Fact]
     public void AdminDataListsUsersAndRights()
     {
         TestSite.Create();
+        var profiles = new Galtarix.PrivateProfileDataCom.ProfileData();
+        profiles.InitProfileData();
+        int user = (int)profiles.AddUser("operator", "pw", "Operator", "", false, 0, "", false, 0).ProfilePrimaryKey;
+        int group = (int)profiles.AddGroup("Scanners", "", false, 0, "", 0).ProfilePrimaryKey;
+        profiles.AddUserGroupRelationship(user, group);
+        profiles.AddProfileRight(user, 2, "1");
+        profiles.AddProfileRight(user, 3, "Invoices");
+        profiles.AddProfileRight(group, 2, "4");
+        profiles.AddProfileRight(2, 3, "Letters");
+        profiles.Dispose();
         using (var manager = Manager())
         {
             Assert.Equal(4, manager.GetACModuleList().Count);
             Assert.Equal(3, manager.GetACBatchClassList().Cast<ACBatchClass>().Single(b => b.BatchClassName == "Invoices").ModuleList.Count);
-            Assert.Equal(new[] { "release.exe", "scan.exe" }, manager.GetACModulesByUser(2).Cast<ACModule>().Select(m => m.UniqueID).OrderBy(s => s));
-            Assert.Equal(new[] { "Invoices", "Letters" }, manager.GetACBatchClassesByUser(2).Cast<ACBatchClass>().Select(b => b.BatchClassName).OrderBy(s => s));
-            manager.DeleteUser(2);
+            Assert.Equal(new[] { "release.exe", "scan.exe" }, manager.GetACModulesByUser(user).Cast<ACModule>().Select(m => m.UniqueID).OrderBy(s => s));
+            Assert.Equal(new[] { "Invoices", "Letters" }, manager.GetACBatchClassesByUser(user).Cast<ACBatchClass>().Select(b => b.BatchClassName).OrderBy(s => s));
+            manager.DeleteUser(user);
             Assert.Equal(new[] { 1 }, manager.GetUsers().Cast<AcisUser>().Select(u => u.PrimaryKey));
         }
     }
