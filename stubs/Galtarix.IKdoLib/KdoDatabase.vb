@@ -31,6 +31,7 @@ Namespace Galtarix.IKdoLib
         Sub ExecuteCommand(ByVal oCommand As KdoCommand, ByVal bFlag As Boolean)
         Function OpenTable(ByVal strTable As String) As KdoRecordset
         ReadOnly Property Schema As Object
+        Function OpenCommandRecordset(ByVal oCommand As KdoCommand) As KdoRecordset
     End Interface
 
     <CoClass(GetType(KdoDatabaseClass))>
@@ -246,6 +247,11 @@ Namespace Galtarix.IKdoLib
             Dim oMatch As Text.RegularExpressions.Match = Text.RegularExpressions.Regex.Match(strSQL,
                 "^\s*SELECT\s+\*\s+FROM\s+\[?(\w+)\]?\s*($|WHERE\b|ORDER\b)", Text.RegularExpressions.RegexOptions.IgnoreCase)
             Return If(oMatch.Success, oMatch.Groups(1).Value, Nothing)
+        End Function
+
+        ''' <summary>The rows of a command made by GetNewCommand.</summary>
+        Public Function OpenCommandRecordset(ByVal oCommand As KdoCommand) As KdoRecordset Implements IKdoDatabase.OpenCommandRecordset
+            Return oCommand.OpenRecordset()
         End Function
     End Class
 
