@@ -1,6 +1,6 @@
 #!/usr/bin/env python3
 """Makes a site as the previous version (9.0, SQL Server, batches in Access files) left it, for 031 Convert:
-./031_Convert/previous_site.py SITE (a site made from site/, e.g. .run/site). Its database is made from db/*.sql
+./031_Convert/previous_site.py SITE (a new site copied from site/, with no database yet). Its database is made from db/*.sql
 as the IKdoLib stand-in makes it, then given the previous version's data: schema 900, batch catalog and batch
 files (BatchDB/<ID as 8 hex digits>.MDB), a published batch class with its XML, batch class filters."""
 import os, sqlite3, sys
@@ -24,12 +24,12 @@ db.execute('CREATE TABLE KdoDbFile (Name TEXT PRIMARY KEY)')
 run_sql(db, os.path.join(root, 'db'))
 db.executescript("""
 UPDATE DatabaseVars SET SchemaVersion = 900, MajorVersion = 9, MinorVersion = 0, ServicePackNum = 2;
-INSERT INTO Process (ProcessID, Name, Description, Program, UniqueID) VALUES (4, 'KTM Server', 'Transformation server', 'KTMServer.exe', 'KTM.Server');
+INSERT INTO Processes (ProcessID, UniqueID, Name, Description) VALUES (5, 'KTM.Server', 'KTM Server', 'Transformation server');
 INSERT INTO PublishedBatchDef (PubBatchDefID, BatchDefID, Name, LastPublished) VALUES (7, 1, 'Invoices', '2025-03-01 10:00:00');
 DELETE FROM BatchCatalog;
 INSERT INTO BatchCatalog (BatchID, ProcessID, State, ExternalBatchID, BatchDefID, BatchName, ClassName, BatchGUID)
   VALUES (1, 2, 2, 26, 7, 'March invoices', 'Invoices', '{6F1D2A3B-0000-4000-8000-00000000001A}'),
-         (2, 4, 2, 27, 7, 'April invoices', 'Invoices', '{6F1D2A3B-0000-4000-8000-00000000001B}');
+         (2, 5, 2, 27, 7, 'April invoices', 'Invoices', '{6F1D2A3B-0000-4000-8000-00000000001B}');
 INSERT INTO BatchClassFilter (UserID, BatchClassName, ProcessID) VALUES ('anna', 'Invoices', 2), ('anna', 'Letters', 2), ('ben', 'Letters', 3);
 """)
 db.commit()

@@ -15,10 +15,6 @@ ALTER TABLE BatchCatalog ADD COLUMN BatchGUID TEXT;
 ALTER TABLE BatchCatalog ADD COLUMN ValProfileKey INTEGER NOT NULL DEFAULT 0;
 ALTER TABLE BatchCatalog ADD COLUMN FilterFlags INTEGER NOT NULL DEFAULT 0;
 CREATE TABLE BatchCatCustomStringStorage (ExternalBatchID INTEGER NOT NULL, Name TEXT NOT NULL, Value TEXT);
--- The modules (054_wmi_provider.sql) under their unique IDs; the KTM ones are named KTM...
-ALTER TABLE Process ADD COLUMN UniqueID TEXT;
-UPDATE Process SET UniqueID = Name;
-CREATE VIEW Processes AS SELECT ProcessID, UniqueID, Name, Description FROM Process;
 -- Batch classes as published: the latest publication of each, when it was made, deleted classes.
 ALTER TABLE BatchDef ADD COLUMN Deleted INTEGER NOT NULL DEFAULT 0;
 ALTER TABLE PublishedBatchDef ADD COLUMN LastPublished TEXT;
@@ -32,6 +28,7 @@ CREATE TABLE BatchFilter (UserID TEXT NOT NULL, ProcessID INTEGER NOT NULL, Filt
   PRIMARY KEY (UserID, ProcessID, FilterID));
 INSERT INTO KdoProcedure (Name, Body) VALUES ('procAddBatchFilter',
 'INSERT OR REPLACE INTO BatchFilter (UserID, ProcessID, FilterID, BatchFilter) VALUES (@UserID, @ProcessID, @FilterID, @BatchFilter)');
+-- Batches in a KTM module (Processes of 002_acis_configuration.sql whose UniqueID begins with KTM) get FilterFlags 1.
 INSERT INTO KdoProcedure (Name, Body) VALUES ('procUpgradeFilterFlags',
 'UPDATE BatchCatalog SET FilterFlags = 1 WHERE FilterFlags = 0 AND ProcessID IN (SELECT ProcessID FROM Processes WHERE UniqueID LIKE ''KTM%'')');
 -- The schema upgrade from an earlier version's schema: the tables are current already, the version is recorded.
