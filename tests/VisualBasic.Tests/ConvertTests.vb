@@ -81,4 +81,21 @@ Public Class ConvertTests
         Assert.Equal("900", Rows(oSystem, "SELECT SchemaVersion FROM DatabaseVars"))
         oSystem.Close()
     End Sub
+    <Fact>
+    Public Sub ASecondConversionWaitsWhileTheAdminLockIsHeldElsewhere()
+        Dim strSite As String = PreviousSite()
+        Dim oLock As New FileStream(Path.Combine(strSite, "AdminDB", "AdminLK.sem"), FileMode.OpenOrCreate, FileAccess.Write, FileShare.Read)
+        oLock.Lock(0, 1)
+        Using oProcess As Process = Process.Start(New ProcessStartInfo("/usr/bin/mono", """" & Path.Combine(TestSite.RepoRoot, "bin", "Convert.exe") & """ /s") With {.UseShellExecute = False})
+            Try
+                Assert.False(oProcess.WaitForExit(4000))
+                Assert.False(File.Exists(Path.Combine(strSite, "Logs", "Convert.log")))
+                oLock.Dispose()
+                Assert.True(oProcess.WaitForExit(60000))
+            Finally
+                If Not oProcess.HasExited Then oProcess.Kill()
+            End Try
+        End Using
+        Assert.Contains("Conversion completed: successful", File.ReadAllText(Path.Combine(strSite, "Logs", "Convert.log")))
+    End Sub
 End Class
