@@ -9,7 +9,11 @@ Friend Module UnsafeNativeMethods
     ''' the thread has no active window.
     ''' </summary>
     Public Function GetActiveWindow() As System.Windows.Forms.IWin32Window
-        Return New WindowWrapper(NativeGetActiveWindow())
+        Try
+            Return New WindowWrapper(NativeGetActiveWindow())
+        Catch ex As Exception When TypeOf ex Is DllNotFoundException OrElse TypeOf ex Is EntryPointNotFoundException
+            Return Nothing ' no user32 (Mono): the dialog gets no owner
+        End Try
     End Function
 
     ''' <summary>

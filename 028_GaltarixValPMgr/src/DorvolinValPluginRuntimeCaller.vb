@@ -18,4 +18,8 @@ Public Enum DorvolinValPluginRuntimeCaller
     DorvolinValPlugRuntimeCallerUnknownSequential = 1010                 ' DorvolinValPlugRuntimeCallerUnknown + DorvolinValPlugRuntimeCallerValidation
     DorvolinValPlugRuntimeCallerUnknownRandom = 1020                  ' DorvolinValPlugRuntimeCallerUnknown + DorvolinValPlugRuntimeCallerVerification
 
+    ' The names plug-ins written for another version use.
+    DorvolinValPluginCallerValidation = DorvolinValPlugRuntimeCallerValidation
+    DorvolinValPluginCallerVerification = DorvolinValPlugRuntimeCallerVerification
+
 End Enum

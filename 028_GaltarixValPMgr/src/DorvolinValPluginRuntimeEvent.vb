@@ -22,4 +22,15 @@ Public Enum DorvolinValPluginRuntimeEvent
     ' All events
     DorvolinValPlugRuntimeEventAll = &HFFFFFFFF
 
+    ' The names plug-ins written for another version use; Edit and RuntimeScript are events of
+    ' their own.
+    DorvolinValPluginEventLoadValidation = DorvolinValPlugRuntimeEventLoadValidation
+    DorvolinValPluginEventDataPreProcess = DorvolinValPlugRuntimeEventDocPreProcess
+    DorvolinValPluginEventFieldPreProcess = DorvolinValPlugRuntimeEventPreField
+    DorvolinValPluginEventFieldPostProcess = DorvolinValPlugRuntimeEventPostField
+    DorvolinValPluginEventDataPostProcess = DorvolinValPlugRuntimeEventDocPostProcess
+    DorvolinValPluginEventUnloadValidation = DorvolinValPlugRuntimeEventUnloadValidation
+    DorvolinValPluginEventEdit = &H80
+    DorvolinValPluginEventRuntimeScript = &H100
+
 End Enum

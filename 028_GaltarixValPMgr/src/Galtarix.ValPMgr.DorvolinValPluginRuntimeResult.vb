@@ -13,4 +13,8 @@ Public Enum DorvolinValPluginRuntimeResult
     ''' </summary>
     DorvolinValPlugRuntimeCallerValidationError = -2
 
+    ' The names plug-ins written for another version use.
+    DorvolinValPluginRuntimeSuccess = DorvolinValPlugRuntimeResultSuccess
+    DorvolinValPluginRuntimeFailure = DorvolinValPlugRuntimeCallerValidationError
+
 End Enum

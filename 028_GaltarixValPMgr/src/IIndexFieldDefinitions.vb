@@ -12,5 +12,6 @@ Public Interface IIndexFieldDefinitions
     ''' GetEnumerator lets clients iterate the definitions, with Count giving their number.
     ''' </summary>
     Function GetEnumerator() As System.Collections.IEnumerator
+    Default ReadOnly Property Item(ByVal vntIndexKey As Object) As IIndexFieldDefinition
 
 End Interface

@@ -13,5 +13,6 @@ Public Interface IIndexFields
     ''' Changed is writable, so callers can set or clear it.
     ''' </summary>
     Property Changed() As Boolean
+    Default ReadOnly Property Item(ByVal strIndexKey As String) As IIndexField
 
 End Interface

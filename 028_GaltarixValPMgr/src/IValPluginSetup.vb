@@ -15,6 +15,11 @@ Public Enum DorvolinValPluginSetupEvent
     ' Unknown
     DorvolinValPlugRuntimeEventUnknown = &H10000000
 
+    ' The names plug-ins written for another version use.
+    DorvolinValPluginSetupShowProperties = DorvolinValPlugSetupEventProperties
+    DorvolinValPluginSetupPublish = DorvolinValPlugSetupEventPublishWarnings
+    DorvolinValPluginSetupOnApply = DorvolinValPlugSetupEventPublishErrors
+
 End Enum
 
 ''' <summary>

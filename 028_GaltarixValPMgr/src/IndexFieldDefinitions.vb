@@ -53,7 +53,7 @@ Public Class IndexFieldDefinitions
   ''' that text, not used as a position.
   ''' </summary>
   Default Public ReadOnly Property Item( _
-      ByVal vntIndexKey As Object) As IIndexFieldDefinition
+      ByVal vntIndexKey As Object) As IIndexFieldDefinition Implements IIndexFieldDefinitions.Item
     Get
       Item = Me.Item(CStr(vntIndexKey))
     End Get

@@ -37,8 +37,8 @@ Public Class IndexFields
 
   End Sub
 
-  Public ReadOnly Property Item( _
-      ByVal strIndexKey As String) As IIndexField
+  Default Public ReadOnly Property Item( _
+      ByVal strIndexKey As String) As IIndexField Implements IIndexFields.Item
     Get
       ' The lookup is case-sensitive, and an unknown name throws KeyNotFoundException.
       Item = m_oCollection(strIndexKey)

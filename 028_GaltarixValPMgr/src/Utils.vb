@@ -10,7 +10,7 @@ Friend Class ComDisposer
   End Sub
   Sub Dispose() Implements IDisposable.Dispose
     ' Release comObject
-    If comObject IsNot Nothing Then
+    If comObject IsNot Nothing AndAlso System.Runtime.InteropServices.Marshal.IsComObject(comObject) Then
       System.Runtime.InteropServices.Marshal.FinalReleaseComObject(comObject)
       comObject = Nothing
     End If
@@ -34,10 +34,10 @@ Friend Class ComEnumerator : Implements IEnumerator, IDisposable
     enumerator.Reset()
   End Sub
   ''' <summary>
-  ''' The wrapped enumerator must come from a COM collection. A managed enumerator fails the
-  ''' ICustomAdapter cast and throws here.
+  ''' Releases the COM collection behind the wrapped enumerator; a managed enumerator has none.
   ''' </summary>
   Sub Dispose() Implements IDisposable.Dispose
+    If Not TypeOf enumerator Is System.Runtime.InteropServices.ICustomAdapter Then Return
     Dim adapter As System.Runtime.InteropServices.ICustomAdapter = _
       DirectCast(enumerator, System.Runtime.InteropServices.ICustomAdapter)
     System.Runtime.InteropServices.Marshal.FinalReleaseComObject(adapter.GetUnderlyingObject())

@@ -193,7 +193,7 @@ Public Class ValPluginRuntimeController
   Protected Overridable Sub Dispose(ByVal disposing As Boolean)
     If Not Me.disposedValue Then
       If disposing Then
-        If m_oAbsOpsSession IsNot Nothing Then
+        If m_oAbsOpsSession IsNot Nothing AndAlso System.Runtime.InteropServices.Marshal.IsComObject(m_oAbsOpsSession) Then
           ' Final release drops every runtime reference to this session's wrapper, so other
           ' holders of the same wrapper can no longer use it.
           System.Runtime.InteropServices.Marshal.FinalReleaseComObject(m_oAbsOpsSession)

@@ -63,7 +63,7 @@ Imports System.ComponentModel
     End Get
   End Property
 
-  Public ReadOnly Property CustomStorageString() As String
+  Public ReadOnly Property CustomStorageString() As String Implements IValPluginData.CustomStorageString
     Get
       CustomStorageString = m_strCustomStorageString
     End Get

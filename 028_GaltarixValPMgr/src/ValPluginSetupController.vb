@@ -146,10 +146,10 @@ Public Class ValPluginSetupController
     ''' the same Session or association object, including plugins, can no longer use it.
     ''' </summary>
     Public Sub Dispose() Implements IDisposable.Dispose
-        If Not m_oAssociation Is Nothing Then
+        If Not m_oAssociation Is Nothing AndAlso IsComObject(m_oAssociation) Then
             FinalReleaseComObject(m_oAssociation)
         End If
-        If Not m_oAbsSession Is Nothing Then
+        If Not m_oAbsSession Is Nothing AndAlso IsComObject(m_oAbsSession) Then
             FinalReleaseComObject(m_oAbsSession)
         End If
     End Sub

@@ -8,6 +8,9 @@ namespace Galtarix.AbsDB
     public interface AbsAdminSession
     {
         IKdoDatabase GetKdoDatabase(string strActivate);
+        void BeginTransaction();
+        void EndTransaction();
+        void CancelTransaction();
     }
 
     public class AbsAdminSessionClass : AbsAdminSession
@@ -19,6 +22,37 @@ namespace Galtarix.AbsDB
             oDatabase.ActivatePassword = strActivate;
             oDatabase.Open();
             return oDatabase;
+        }
+
+        private IKdoDatabase m_oDatabase;
+
+        /// <summary>The session's own open database, where its edits are written.</summary>
+        internal IKdoDatabase Database
+        {
+            get
+            {
+                if (m_oDatabase == null)
+                {
+                    m_oDatabase = new KdoDatabaseClass();
+                    m_oDatabase.Open();
+                }
+                return m_oDatabase;
+            }
+        }
+
+        public void BeginTransaction() { Database.BeginTransaction(); }
+        public void EndTransaction() { Database.CommitTransaction(); }
+        public void CancelTransaction() { Database.RollbackTransaction(); }
+
+        /// <summary>The host's pick: the association of that name on that document class.</summary>
+        public AbsValidationPlugInAssoc GetValidationPlugInAssoc(string strDocumentDef, string strName)
+        {
+            KdoCommand oCommand = Database.GetNewCommand("qryValPlugInAssoc_FromName", CommandType.kdoCmdStoredProcedure);
+            oCommand.AddParameter("DocDefName", strDocumentDef, 0);
+            oCommand.AddParameter("Name", strName, 0);
+            KdoRecordset oRecordset = oCommand.OpenRecordset();
+            if (oRecordset.EOF) throw new ArgumentException("No validation plug-in " + strName + " on document class " + strDocumentDef);
+            return new AbsValidationPlugInAssocClass(Database, oRecordset);
         }
     }
 }

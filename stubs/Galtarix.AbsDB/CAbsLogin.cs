@@ -6,10 +6,16 @@ using Galtarix.IKdoLib;
 
 namespace Galtarix.AbsDB
 {
-    public interface CAbsLogin
+    [System.Runtime.InteropServices.CoClass(typeof(CAbsLoginClass))]
+    public interface CAbsLogin : AbsLogin
     {
         void Login(string strUserName, string strPassword);
         AbsSiteInfo SiteInfo { get; }
+    }
+
+    public interface AbsLogin
+    {
+        void LogError(int nSource, string strModule, int nLine, int nErrorType, int nErr1, int nErr2, int nErr3, string strMessage, string strExtra1, string strExtra2);
     }
 
     public class CAbsLoginClass : CAbsLogin
@@ -42,6 +48,15 @@ namespace Galtarix.AbsDB
                     oDatabase.Close();
                 }
             }
+        }
+
+        /// <summary>Appends the error to the site's log (ServerPath\Logs\ERR_yyMM.txt).</summary>
+        public void LogError(int nSource, string strModule, int nLine, int nErrorType, int nErr1, int nErr2, int nErr3, string strMessage, string strExtra1, string strExtra2)
+        {
+            string strLogs = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(System.IO.Path.GetDirectoryName(KdoDatabaseClass.DatabaseFile())), "Logs");
+            System.IO.Directory.CreateDirectory(strLogs);
+            System.IO.File.AppendAllText(System.IO.Path.Combine(strLogs, "ERR_" + DateTime.Now.ToString("yyMM") + ".txt"),
+                string.Join("\t", DateTime.Now.ToString("s"), nSource, strModule, nLine, nErr1, nErr2, nErr3, strMessage) + Environment.NewLine);
         }
     }
 
