@@ -59,7 +59,7 @@ Friend Class DbValConnection
                     End If
                 End If
             Case Else
-                factory = OdbcFactory.Instance
+                factory = OdbcCatalog.OdbcCatalogFactory.Instance ' System.Data.Odbc with the schema collections Mono lacks
                 ' For Name "Sales", UserName "u1" and no password this gives
                 ' "DSN=Sales;uid=u1".
                 csm_strConnectionString = "DSN=" & config.Name
@@ -589,25 +589,13 @@ Friend Class DbValConnection
 
 #Region "IsNumeric"
     ''' <summary>
-    ''' Compares the value's ToString with .NET type names such as "System.Int32".
+    ''' True for the ODBC SQL type codes of numbers (the Columns schema's DATA_TYPE): bit,
+    ''' tinyint, bigint, numeric, decimal, integer, smallint, float, real and double.
     ''' </summary>
     Public Function IsNumeric(ByVal dataType As Object) As Boolean
 
-        Select Case dataType.ToString()
-            Case GetType(Byte).ToString(), _
-                 GetType(Byte()).ToString(), _
-                 GetType(Decimal).ToString(), _
-                 GetType(Double).ToString(), _
-                 GetType(System.Runtime.InteropServices.ExternalException).ToString(), _
-                 GetType(Int16).ToString(), _
-                 GetType(Int32).ToString(), _
-                 GetType(Int64).ToString(), _
-                 GetType(Single).ToString(), _
-                 GetType(SByte).ToString(), _
-                 GetType(UInt16).ToString(), _
-                 GetType(UInt32).ToString(), _
-                 GetType(UInt64).ToString()
-
+        Select Case Convert.ToInt32(dataType)
+            Case -7, -6, -5, 2, 3, 4, 5, 6, 7, 8
                 Return True
             Case Else
                 Return False
@@ -618,10 +606,10 @@ Friend Class DbValConnection
 
 #Region "IsDate"
     ''' <summary>
-    ''' True only when the value itself is a Date instance.
+    ''' True for the ODBC SQL type codes of dates and times (date, time, timestamp).
     ''' </summary>
     Public Function IsDate(ByVal dataType As Object) As Boolean
-        Return TypeOf dataType Is Date
+        Return {9, 10, 11, 91, 92, 93}.Contains(Convert.ToInt32(dataType))
     End Function
 #End Region
 End Class

@@ -17,13 +17,13 @@ namespace ADODB
 
     public class Connection
     {
-        private OdbcConnection m_oConnection;
+        private OdbcCatalog.OdbcCatalogConnection m_oConnection;
 
         public string ConnectionString { get; set; }
 
         public void Open()
         {
-            m_oConnection = new OdbcConnection(ConnectionString);
+            m_oConnection = new OdbcCatalog.OdbcCatalogConnection { ConnectionString = ConnectionString };
             m_oConnection.Open();
         }
 
