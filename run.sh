@@ -25,6 +25,10 @@ cat > "$plugin/values.xml" <<XML
 <value name="Assembly" type="string">$root/bin/Galtarix.SharePoint.Validation.dll</value>
 </values>
 XML
+# ODBC data source "DbvLookup" (part 016's lookups): the SQLite database made from site/Lookup.
+[ -f "$run/site/Lookup/Lookup.db" ] || python3 -c 'import sqlite3,sys; sqlite3.connect(sys.argv[1]).executescript(open(sys.argv[2]).read())' "$run/site/Lookup/Lookup.db" "$run/site/Lookup/Customers.sql"
+printf '[DbvLookup]\nDriver=SQLite3\nDatabase=%s\n' "$run/site/Lookup/Lookup.db" > "$run/odbc.ini"
+export ODBCINI="$run/odbc.ini"
 export MONO_IOMAP=all MONO_REGISTRY_PATH="$run/registry"
 if [ -z "$DISPLAY" ]; then exec xvfb-run -a mono "$root/bin/$name.exe" "$@"; fi
 exec mono "$root/bin/$name.exe" "$@"

@@ -481,11 +481,11 @@ Friend Class DbValConnection
         Catch ex As System.Runtime.InteropServices.COMException
 
         Finally
-            If Not Tables Is Nothing Then
+            If Not Tables Is Nothing AndAlso System.Runtime.InteropServices.Marshal.IsComObject(Tables) Then
                 System.Runtime.InteropServices.Marshal.ReleaseComObject(Tables)
             End If
 
-            If Not TablesAlias Is Nothing Then
+            If Not TablesAlias Is Nothing AndAlso System.Runtime.InteropServices.Marshal.IsComObject(TablesAlias) Then
                 System.Runtime.InteropServices.Marshal.ReleaseComObject(TablesAlias)
             End If
 
@@ -493,7 +493,7 @@ Friend Class DbValConnection
                 conn.Close()
             End If
 
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(conn)
+            If System.Runtime.InteropServices.Marshal.IsComObject(conn) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(conn)
 
         End Try
     End Sub
