@@ -331,7 +331,7 @@ Public Class DbValPluginRuntime
 
       Case ObroViaValMultipleMatch.ObroViaValMultipleMatchRemainOnField
         m_oRuntimeData.ErrorMessage = _
-           String.Format(My.Resources.Resources.strMultipleMatch, Me.m_strMatchColumn)
+           String.Format(My.Resources.Resources.strMultipleMatch, m_oValidation.LookupTable.MatchColumn)
 
         Return False
       Case ObroViaValMultipleMatch.ObroViaValMultipleMatchContinue

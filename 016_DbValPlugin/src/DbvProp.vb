@@ -714,9 +714,10 @@ Friend Class DbvProp
         Me.m_oSetupData.CustomStorageString = m_oValidation.Store
         Select Case m_oValidation.Trigger
             Case ObroViaValTrigger.ObroViaValDocumentPreProcess
-                ' Each automatic trigger stores its own fixed RuntimeEventsCaught value.
-                ' Script-driven and any other trigger store 0. Keep this table in step with the
-                ' trigger options whenever a trigger is added or renamed.
+                ' Each trigger stores its own fixed RuntimeEventsCaught value; script-driven
+                ' catches load and unload only (so the script call finds the settings loaded),
+                ' any other trigger stores 0. Keep this table in step with the trigger options
+                ' whenever a trigger is added or renamed.
                 Me.m_oSetupData.RuntimeEventsCaught = 35
             Case ObroViaValTrigger.ObroViaValDocumentPostProcess
                 Me.m_oSetupData.RuntimeEventsCaught = 49
@@ -724,6 +725,8 @@ Friend Class DbvProp
                 Me.m_oSetupData.RuntimeEventsCaught = 37
             Case ObroViaValTrigger.ObroViaValFieldPostProcess
                 Me.m_oSetupData.RuntimeEventsCaught = 41
+            Case ObroViaValTrigger.ObroViaValTriggerNone
+                Me.m_oSetupData.RuntimeEventsCaught = 33
             Case Else
                 Me.m_oSetupData.RuntimeEventsCaught = 0
         End Select

@@ -101,18 +101,19 @@ namespace CaptureHost
             SendEvent(controller, DorvolinValPluginRuntimeEvent.DorvolinValPlugRuntimeEventLoadValidation);
             controller.IndexField = args[1];
             SendEvent(controller, (DorvolinValPluginRuntimeEvent)Enum.Parse(typeof(DorvolinValPluginRuntimeEvent), "DorvolinValPlugRuntimeEvent" + e));
-            SendEvent(controller, DorvolinValPluginRuntimeEvent.DorvolinValPlugRuntimeEventUnloadValidation);
             Console.WriteLine("IndexesChanged: " + controller.IndexesChanged);
+            SendEvent(controller, DorvolinValPluginRuntimeEvent.DorvolinValPlugRuntimeEventUnloadValidation);
             foreach (var name in new[] { "CustomerNo", "CustomerName", "City" })
                 Console.WriteLine(name + " = " + controller.get_IndexFieldValue(name));
             return 0;
         }
 
-        [Command("valpm-script", "<document class> <association> [param xml] [field=value ...]: 028c/016d script call; prints the lookup XML")]
+        [Command("valpm-script", "<document class> <association> [field=value ...] [--param xml]: 028c/016d load, then the script call; prints the lookup XML")]
         static int ValidationScript(string[] args)
         {
-            string param = args.Length > 2 && !args[2].Contains("=\"") && args[2].Contains("=") ? "" : (args.Length > 2 ? args[2] : "");
-            var controller = PrepareRuntime(args[0], args.Skip(param.Length > 0 ? 3 : 2).ToArray());
+            string param = Option(ref args, "--param", "");
+            var controller = PrepareRuntime(args[0], args.Skip(2).ToArray());
+            SendEvent(controller, DorvolinValPluginRuntimeEvent.DorvolinValPlugRuntimeEventLoadValidation);
             Console.WriteLine(controller.RuntimeScriptEvent(args[1], param));
             return 0;
         }
