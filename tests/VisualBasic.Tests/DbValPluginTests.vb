@@ -4,6 +4,7 @@ Imports System.Windows.Forms
 Imports System.Xml.Linq
 Imports Galtarix.AbsDB
 Imports Galtarix.ValPMgr
+Imports SharePointServer
 Imports Xunit
 
 ' Parts 028 (validation plug-in manager) and 016 (database lookup plug-in) as the administration and
@@ -121,10 +122,10 @@ Public Class DbValPluginTests
         Assert.Empty(SetupController().SetupEvent(DorvolinValPluginSetupEvent.DorvolinValPluginSetupShowProperties))
 
         Dim stored = New AbsAdminSessionClass().GetValidationPlugInAssoc(Doc, "CustomerLookup")
-        Dim settings As XElement = XElement.Parse(stored.CustomStorageString)
-        Assert.Equal({"DbvLookup", "Customers", "CustNo", "0"}, {settings.@Connection, settings.@Table, settings.@MatchColumn, settings.@Trigger})
-        Assert.Equal("true", settings.<Column>.First(Function(c) c.@Name = "CustNo").@IsNumeric)
-        Assert.Equal("true", settings.<Column>.First(Function(c) c.@Name = "Since").@IsDate)
+        Dim xml As XElement = XElement.Parse(stored.CustomStorageString)
+        Assert.Equal({"DbvLookup", "Customers", "CustNo", "0"}, {xml.@Connection, xml.@Table, xml.@MatchColumn, xml.@Trigger})
+        Assert.Equal("true", xml.<Column>.First(Function(c) c.@Name = "CustNo").@IsNumeric)
+        Assert.Equal("true", xml.<Column>.First(Function(c) c.@Name = "Since").@IsDate)
         ' Script-driven: the host loads the plug-in (and nothing else) so the script finds its settings.
         Assert.Equal(33, stored.RuntimeEventsCaught)
 
@@ -198,5 +199,29 @@ Public Class DbValPluginTests
             End Select
             Unload(host)
         Next
+    End Sub
+    <Fact>
+    Public Sub SharePointListLookupFillsTheFieldsThroughTheServer()
+        Dim model As SiteModel = SiteModel.Load(Path.Combine(TestSite.RepoRoot, "stubs", "SharePointServer", "SharePointSiteModel.xml"))
+        Dim probe As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        probe.Start()
+        Dim port As Integer = CType(probe.LocalEndpoint, Net.IPEndPoint).Port
+        probe.Stop()
+        Using server As New Server(model, port)
+            Dim stored As XElement = XElement.Parse(Settings(server.Url & "/", "Customers", "Title", "CustomerName", 3, 1, "Title=City"))
+            stored.@DatabaseType = "3"
+            stored.<Column>.First().@InternalName = "Title"
+            _assoc.CustomStorageString = stored.ToString()
+            _assoc.RuntimeEventsCaught = 41
+            Assert.Empty(SetupController().SetupEvent(DorvolinValPluginSetupEvent.DorvolinValPluginSetupOnApply))
+
+            Dim host As ValPluginRuntimeController = Prepare("CustomerName=Globex")
+            Assert.Equal(DorvolinValPluginRuntimeResult.DorvolinValPluginRuntimeSuccess, Leave(host, "CustomerName"))
+            Assert.Equal("Globex", host.IndexFieldValue("City"))
+            host.IndexFieldValue("CustomerName") = "Umbrella"
+            Assert.Equal(DorvolinValPluginRuntimeResult.DorvolinValPluginRuntimeFailure, Leave(host, "CustomerName"))
+            Assert.Equal("More than one record matches the value of ""Title"".", host.ErrorMessage)
+            Unload(host)
+        End Using
     End Sub
 End Class
