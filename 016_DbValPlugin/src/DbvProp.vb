@@ -1022,10 +1022,11 @@ Friend Class DbvProp
 
     Private Sub databaseColumnDataGridView_CellEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles databaseColumnDataGridView.CellEnter
         Const IndexColumnIndex As Integer = 1
-        If IndexColumnIndex <> e.ColumnIndex Then
+        If IndexColumnIndex <> e.ColumnIndex AndAlso Me.IsHandleCreated Then
             ' Setting CurrentCell from inside CellEnter is a reentrant call the DataGridView
             ' rejects. The move to the index value column is therefore posted to run after the
-            ' event finishes.
+            ' event finishes (once the form has a window: binding before it is shown enters a cell
+            ' on Mono).
             Me.BeginInvoke(New MethodInvoker(AddressOf MoveToIndexValueColumn))
         End If
     End Sub

@@ -14,18 +14,19 @@ namespace CaptureHost
 {
     public static partial class Program
     {
-        [Command("valpm-setup", "<document class> <association> <dsn> <table> <match column> <index field> [column=index field ...] " +
-                                "[--trigger 0-4] [--nomatch 1|2] [--multiple 1-3]: 028a/016a properties dialog filled in as a user would, then OK")]
+        [Command("valpm-setup", "<document class> <association> <dsn or site url> <table or list> <match column> <index field> [column=index field ...] " +
+                                "[--sharepoint] [--trigger 0-4] [--nomatch 1|2] [--multiple 1-3]: 028a/016a properties dialog filled in as a user would, then OK")]
         static int ValidationSetup(string[] args)
         {
             string trigger = Option(ref args, "--trigger"), noMatch = Option(ref args, "--nomatch"), multiple = Option(ref args, "--multiple");
+            bool sharePoint = Flag(ref args, "--sharepoint");
             var session = new AbsAdminSessionClass();
             var controller = (ValPluginSetupController)Interaction.CreateObject("ValPMgr.ValPluginSetupController");
             controller.Session = session;
             controller.Association = session.GetValidationPlugInAssoc(args[0], args[1]);
             WhenShown("DbvProp", form =>
             {
-                Find<ComboBox>(form, "cboDatabaseTypes").SelectedIndex = 1;
+                Find<ComboBox>(form, "cboDatabaseTypes").SelectedIndex = sharePoint ? 2 : 1;
                 Find<TextBox>(form, "txtConnection").Text = args[2];
                 Find<TabControl>(form, "tabDatabase").SelectedIndex = 1;
                 Find<ComboBox>(form, "cboIndexFields").Text = args[5];

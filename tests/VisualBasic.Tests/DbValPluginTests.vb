@@ -128,6 +128,14 @@ Public Class DbValPluginTests
         Assert.Equal("true", xml.<Column>.First(Function(c) c.@Name = "Since").@IsDate)
         ' Script-driven: the host loads the plug-in (and nothing else) so the script finds its settings.
         Assert.Equal(33, stored.RuntimeEventsCaught)
+        ' Opened again, the dialog shows the stored lookup.
+        Dim shown As String = Nothing
+        WhenShown("DbvProp", Sub(form)
+                                 shown = Find(Of ComboBox)(form, "cboTables").Text & "." & Find(Of ComboBox)(form, "cboColumns").Text
+                                 Find(Of Button)(form, "cmdCancel").PerformClick()
+                             End Sub)
+        SetupController().SetupEvent(DorvolinValPluginSetupEvent.DorvolinValPluginSetupShowProperties)
+        Assert.Equal("Customers.CustNo", shown)
 
         Dim host As ValPluginRuntimeController = Prepare("CustomerNo=1001")
         Assert.False(host.CatchesRuntimeEvent(DorvolinValPluginRuntimeEvent.DorvolinValPlugRuntimeEventPostField))
