@@ -24,6 +24,8 @@ namespace CaptureHost
             var controller = (ValPluginSetupController)Interaction.CreateObject("ValPMgr.ValPluginSetupController");
             controller.Session = session;
             controller.Association = session.GetValidationPlugInAssoc(args[0], args[1]);
+            // Replacing a stored setup of another database type asks first: the user answers Yes.
+            WhenShown("MessageBoxForm", box => box.DialogResult = DialogResult.Yes);
             WhenShown("DbvProp", form =>
             {
                 Find<ComboBox>(form, "cboDatabaseTypes").SelectedIndex = sharePoint ? 2 : 1;
