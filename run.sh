@@ -30,5 +30,5 @@ XML
 printf '[DbvLookup]\nDriver=SQLite3\nDatabase=%s\n' "$run/site/Lookup/Lookup.db" > "$run/odbc.ini"
 export ODBCINI="$run/odbc.ini"
 export MONO_IOMAP=all MONO_REGISTRY_PATH="$run/registry"
-if [ -z "$DISPLAY" ]; then exec xvfb-run -a mono "$root/bin/$name.exe" "$@"; fi
+if [ -z "$DISPLAY" ]; then exec xvfb-run -a -n $((100 + $$ % 800)) mono "$root/bin/$name.exe" "$@"; fi
 exec mono "$root/bin/$name.exe" "$@"

@@ -17,6 +17,16 @@ namespace CaptureHost
 {
     public static partial class Program
     {
+        /// <summary>
+        /// Mono: a synchronous web-service call on a thread with the Windows Forms synchronization context can
+        /// wait for a reply posted to that same (blocked) thread. The host keeps the context off.
+        /// </summary>
+        static void NoFormsContext()
+        {
+            WindowsFormsSynchronizationContext.AutoInstall = false;
+            System.Threading.SynchronizationContext.SetSynchronizationContext(null);
+        }
+
         /// <summary>Value of "--name value" in args (removed from args), or the default.</summary>
         static string Option(ref string[] args, string name, string otherwise = null)
         {
@@ -72,6 +82,7 @@ namespace CaptureHost
                             "[--library L] [--folders A/B] [--column ID]: 023a tree dialog, every node expanded, then Selected walked back")]
         static int SharePointTree(string[] args)
         {
+            NoFormsContext();
             return SharePointRun(() =>
             {
                 string containers = Option(ref args, "--containers"), baseTypes = Option(ref args, "--library-types"),
@@ -174,15 +185,17 @@ namespace CaptureHost
             Find<Button>(dialog, "btnOk").PerformClick();
         }
 
-        [Command("sp-field-dialog", "<site url> <library> <column>: 046a create dialog, column picked in the tree")]
+        [Command("sp-field-dialog", "<site url> <library> <column>: 046a create dialog, column picked in the tree; prints the field and its XML")]
         static int SharePointFieldDialog(string[] args)
         {
+            NoFormsContext();
             return SharePointRun(() =>
             {
                 var factory = SharePointFieldFactory();
                 WhenShown("SelectColumn", dialog => PickColumn(dialog, args[0], args[1], args[2]));
                 var field = factory.ShowCreateDialog();
                 PrintField(field);
+                if (field != null) Console.WriteLine(field.ToXml());
                 return field == null ? 1 : 0;
             });
         }
@@ -243,6 +256,7 @@ namespace CaptureHost
         [Command("sp-field-properties", "<xml file> <drop-down limit> <max suggestions> [--update]: 046e properties dialog set and OK'd")]
         static int SharePointFieldProperties(string[] args)
         {
+            NoFormsContext();
             return SharePointRun(() =>
             {
                 bool update = Flag(ref args, "--update");
@@ -264,6 +278,36 @@ namespace CaptureHost
                 Console.WriteLine(field.ToXml());
                 return 0;
             });
+        }
+        [Command("sp-field-store", "<batch class id> <field id> <field name> <xml file>: the administration module stores a SharePoint field " +
+                                   "(as sp-field-create prints it) on a batch class; 'substitute' then runs it through the plug-in (046d)")]
+        static int SharePointFieldStore(string[] args)
+        {
+            string assembly;
+            using (var key = Registry.LocalMachine.OpenSubKey(@"Software\Galtarix Image Products\Validation Plugins\SharePoint"))
+                assembly = (string)key.GetValue("Assembly");
+            Galtarix.IKdoLib.IKdoDatabase db = new Galtarix.IKdoLib.KdoDatabaseClass();
+            db.Open();
+            try
+            {
+                foreach (var row in new[] {
+                    new[] { "INSERT INTO FieldDef (FieldDefID, Name) VALUES (@f, @v)", args[2] },
+                    new[] { "INSERT INTO UserFldDef (FieldDefID, BatchDefID) VALUES (@f, @v)", args[0] },
+                    new[] { "INSERT INTO FieldDefCustomStringStorage VALUES (@f, 'Galtarix.ExternalField.Data', @v)", System.IO.File.ReadAllText(args[3]).Trim() },
+                    new[] { "INSERT INTO FieldDefCustomStringStorage VALUES (@f, 'Galtarix.ExternalField.Assembly', @v)", assembly } })
+                {
+                    var command = db.GetNewCommand(row[0], Galtarix.IKdoLib.CommandType.kdoCmdSQLText);
+                    command.AddParameter("f", int.Parse(args[1]), 0);
+                    command.AddParameter("v", row[1], 0);
+                    command.Execute(false);
+                }
+                Console.WriteLine("stored field " + args[1] + " " + args[2] + " on batch class " + args[0]);
+                return 0;
+            }
+            finally
+            {
+                db.Close();
+            }
         }
     }
 }
