@@ -141,6 +141,10 @@ Public Class DbValPluginTests
         Assert.False(host.CatchesRuntimeEvent(DorvolinValPluginRuntimeEvent.DorvolinValPlugRuntimeEventPostField))
         Dim rows As XElement = XElement.Parse(host.RuntimeScriptEvent("customerlookup", ""))
         Assert.Equal({"1001", "Acme Tools", "Berlin"}, rows...<Column>.Take(3).Select(Function(c) c.Value))
+        ' The script's parameter sets settings in place of the stored ones.
+        host.IndexFieldValue("CustomerNo") = "Bolt Supplies"
+        rows = XElement.Parse(host.RuntimeScriptEvent("CustomerLookup", "<DbValidation MatchColumn=""Name""/>"))
+        Assert.Equal("1002", rows...<Column>.First().Value)
         Unload(host)
     End Sub
 
@@ -178,6 +182,15 @@ Public Class DbValPluginTests
         Assert.Equal(DorvolinValPluginRuntimeResult.DorvolinValPluginRuntimeFailure, Leave(host, "CustomerNo"))
         Assert.Equal("No record matches the value of ""CustNo"".", host.ErrorMessage)
         Assert.Equal("Paris", host.IndexFieldValue("City"))
+        ' A value that is no number for the numeric match column: the error box, then the field stays.
+        Dim errorShown As Boolean
+        WhenShown("DbvError", Sub(form)
+                                  errorShown = True
+                                  form.DialogResult = DialogResult.Cancel
+                              End Sub)
+        host.IndexFieldValue("CustomerNo") = "abc"
+        Assert.Equal(DorvolinValPluginRuntimeResult.DorvolinValPluginRuntimeFailure, Leave(host, "CustomerNo"))
+        Assert.True(errorShown)
         Assert.Throws(Of ApplicationException)(Function() host.RuntimeScriptEvent("Other", ""))
         Unload(host)
     End Sub
