@@ -193,6 +193,14 @@ Public Class DbValPluginTests
         Assert.True(errorShown)
         Assert.Throws(Of ApplicationException)(Function() host.RuntimeScriptEvent("Other", ""))
         Unload(host)
+        ' A plug-in limited to one index field catches events only while that field is current.
+        _assoc.ProcessOnlyIndexFieldName = "City"
+        host = CType(CreateObject("ValPMgr.ValPluginRuntimeController"), ValPluginRuntimeController)
+        host.PrepareDocumentClass(New AbsOpsSessionClass().GetDocumentDef(Doc))
+        host.IndexField = "CustomerNo"
+        Assert.False(host.CatchesRuntimeEvent(DorvolinValPluginRuntimeEvent.DorvolinValPlugRuntimeEventPostField))
+        host.IndexField = "City"
+        Assert.True(host.CatchesRuntimeEvent(DorvolinValPluginRuntimeEvent.DorvolinValPlugRuntimeEventPostField))
     End Sub
 
     <Fact>
