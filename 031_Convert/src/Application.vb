@@ -1,5 +1,5 @@
 Imports KD = Galtarix.IKdoLib
-Imports DBC = Galtarix.DBCopy
+Imports DBC = Galtarix.CaptureDataObjects
 Imports Dorvolin = Galtarix.ConvertEngine
 Imports IKFX = Galtarix.IObroVia
 Imports OBROVIA = Galtarix.ObroVia
@@ -82,7 +82,7 @@ Module Application
                         oOldDatabase.Close()
                     End If
 
-                    Marshal.FinalReleaseComObject(oOldDatabase)
+                    If Marshal.IsComObject(oOldDatabase) Then Marshal.FinalReleaseComObject(oOldDatabase)
                 End If
             End Try
         Catch e As TimeoutException
@@ -323,7 +323,7 @@ Module Application
             Finally
                 ' The recordset is closed and released even when the read throws.
                 oRs.Close()
-                Marshal.FinalReleaseComObject(oRs)
+                If Marshal.IsComObject(oRs) Then Marshal.FinalReleaseComObject(oRs)
             End Try
 
             m_oBatchesConvert = New BatchesConvert
@@ -471,7 +471,7 @@ Module Application
 
     'T33381
     Private Sub ExportBatchCatalogXML()
-        Using oAcisDbXmlConverter As New DBC.AcisDbXmlConverter
+        Using oAcisDbXmlConverter As New Galtarix.DBCopy.AcisDbXmlConverter
             oAcisDbXmlConverter.SimpleExportCatalogToXml()
         End Using
     End Sub
@@ -594,14 +594,14 @@ Module Application
                 File.SetAttributes(strFileName, FileAttributes.Normal)
                 Dim strStartMsg As String = String.Format(My.Resources.strExportPubTypeXml, strFileName)
                 AddMessage(strStartMsg)
-                DbXmlConverter.ExportSetupToXml(oDatabase, strFileName, nPublishedBatchDefID, DBC.DbXmlConverter.DorvolinAcExportXmlType.DORVOLIN_AC_EXPORT_XML_THIS_PUBLISHED)
+                DbXmlConverter.ExportSetupToXml(oDatabase, strFileName, nPublishedBatchDefID, Galtarix.DBCopy.DbXmlConverter.DorvolinAcExportXmlType.DORVOLIN_AC_EXPORT_XML_THIS_PUBLISHED)
                 rs.MoveNext()
             End While
         Finally
             'finish the job
             If rs IsNot Nothing Then
                 rs.Close()
-                Marshal.FinalReleaseComObject(rs)
+                If Marshal.IsComObject(rs) Then Marshal.FinalReleaseComObject(rs)
             End If
         End Try
     End Sub
