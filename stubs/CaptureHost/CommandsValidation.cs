@@ -29,7 +29,18 @@ namespace CaptureHost
             WhenShown("DbvProp", form =>
             {
                 Find<ComboBox>(form, "cboDatabaseTypes").SelectedIndex = sharePoint ? 2 : 1;
-                Find<TextBox>(form, "txtConnection").Text = args[2];
+                if (sharePoint)
+                    Find<TextBox>(form, "txtConnection").Text = args[2];
+                else
+                {
+                    // The data source is picked in the ODBC picker that Browse opens.
+                    WhenShown("ODBC", picker =>
+                    {
+                        Find<ListBox>(picker, "lstDataSources").SelectedItem = args[2];
+                        picker.DialogResult = DialogResult.OK;
+                    });
+                    Find<Button>(form, "cmdConnectionBrowse").PerformClick();
+                }
                 Find<TabControl>(form, "tabDatabase").SelectedIndex = 1;
                 Find<ComboBox>(form, "cboIndexFields").Text = args[5];
                 Find<ComboBox>(form, "cboTables").SelectedItem = args[3];

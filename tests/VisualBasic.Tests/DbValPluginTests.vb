@@ -109,7 +109,11 @@ Public Class DbValPluginTests
     Public Sub PropertiesDialogStoresAScriptDrivenLookupThatTheScriptCallRuns()
         WhenShown("DbvProp", Sub(form)
                                  Find(Of ComboBox)(form, "cboDatabaseTypes").SelectedIndex = 1
-                                 Find(Of TextBox)(form, "txtConnection").Text = "DbvLookup"
+                                 WhenShown("ODBC", Sub(picker)
+                                                       Find(Of ListBox)(picker, "lstDataSources").SelectedItem = "DbvLookup"
+                                                       picker.DialogResult = DialogResult.OK
+                                                   End Sub)
+                                 Find(Of Button)(form, "cmdConnectionBrowse").PerformClick()
                                  Find(Of TabControl)(form, "tabDatabase").SelectedIndex = 1
                                  Find(Of ComboBox)(form, "cboIndexFields").Text = "CustomerNo"
                                  Find(Of ComboBox)(form, "cboTables").SelectedItem = "Customers"
