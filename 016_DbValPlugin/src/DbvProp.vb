@@ -714,9 +714,10 @@ Friend Class DbvProp
         Me.m_oSetupData.CustomStorageString = m_oValidation.Store
         Select Case m_oValidation.Trigger
             Case ObroViaValTrigger.ObroViaValDocumentPreProcess
-                ' Each automatic trigger stores its own fixed RuntimeEventsCaught value.
-                ' Script-driven and any other trigger store 0. Keep this table in step with the
-                ' trigger options whenever a trigger is added or renamed.
+                ' Each trigger stores its own fixed RuntimeEventsCaught value; script-driven
+                ' catches load and unload only (so the script call finds the settings loaded),
+                ' any other trigger stores 0. Keep this table in step with the trigger options
+                ' whenever a trigger is added or renamed.
                 Me.m_oSetupData.RuntimeEventsCaught = 35
             Case ObroViaValTrigger.ObroViaValDocumentPostProcess
                 Me.m_oSetupData.RuntimeEventsCaught = 49
@@ -724,6 +725,8 @@ Friend Class DbvProp
                 Me.m_oSetupData.RuntimeEventsCaught = 37
             Case ObroViaValTrigger.ObroViaValFieldPostProcess
                 Me.m_oSetupData.RuntimeEventsCaught = 41
+            Case ObroViaValTrigger.ObroViaValTriggerNone
+                Me.m_oSetupData.RuntimeEventsCaught = 33
             Case Else
                 Me.m_oSetupData.RuntimeEventsCaught = 0
         End Select
@@ -1019,10 +1022,11 @@ Friend Class DbvProp
 
     Private Sub databaseColumnDataGridView_CellEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles databaseColumnDataGridView.CellEnter
         Const IndexColumnIndex As Integer = 1
-        If IndexColumnIndex <> e.ColumnIndex Then
+        If IndexColumnIndex <> e.ColumnIndex AndAlso Me.IsHandleCreated Then
             ' Setting CurrentCell from inside CellEnter is a reentrant call the DataGridView
             ' rejects. The move to the index value column is therefore posted to run after the
-            ' event finishes.
+            ' event finishes (once the form has a window: binding before it is shown enters a cell
+            ' on Mono).
             Me.BeginInvoke(New MethodInvoker(AddressOf MoveToIndexValueColumn))
         End If
     End Sub
