@@ -18,6 +18,7 @@ namespace AcisCentralSite
 				args.Length > 3 ? new Guid(args[3]) : Guid.NewGuid(), args.Length > 2 ? args[2] : "Central",
 				args.Length > 5 ? args[4] : null, args.Length > 5 ? args[5] : null))
 			{
+				oServer.OpenSyncDatabase(Environment.GetEnvironmentVariable("ACIS_CENTRAL_DB") ?? "AcisCentralSite.db");
 				Console.WriteLine("central site {0} {1} at {2}", oServer.SiteName, oServer.SiteGuid.ToString("B"), oServer.Url);
 				ManualResetEvent oStop = new ManualResetEvent(false);
 				Console.CancelKeyPress += (s, e) => { e.Cancel = true; oStop.Set(); };
