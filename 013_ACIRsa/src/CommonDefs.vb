@@ -10,7 +10,9 @@ Public Const absErrorRunRSAOnCentralSite As Integer = 20000 + 3
 
 End Module
 Friend Class clsAscentMsg
-    Private Declare Unicode Sub PostMessage Lib "user32" (ByVal hwnd As Integer, ByVal msg As Integer, ByVal wp As Integer, ByVal lp As Integer)
+    Private Sub PostMessage(ByVal hwnd As Integer, ByVal msg As Integer, ByVal wp As Integer, ByVal lp As Integer)
+        WindowMessaging.User32.PostMessage(New IntPtr(hwnd), msg, New IntPtr(wp), New IntPtr(lp))
+    End Sub
     Private m_lWindowHandle As Integer
     Private m_lMessageNum As Integer
     Public ReadOnly Property WindowHandle() As Integer

@@ -164,13 +164,12 @@ Module Globals_Renamed
     Public Const ERROR_INSUFFICIENT_BUFFER As Short = 122
     Public Const ERROR_TIMEOUT As Short = 1460
 
-    <System.Runtime.InteropServices.DllImport("user32.dll", SetLastError:=True)> _
     Public Function SendMessage(ByVal hWnd As IntPtr, ByVal Msg As Int32, ByVal wParam As IntPtr, ByVal lParam As IntPtr) As IntPtr
+        Return WindowMessaging.User32.SendMessage(hWnd, Msg, wParam, lParam)
     End Function
     ''' <summary>
     ''' Returns zero on failure or timeout. After a timeout the last error is ERROR_TIMEOUT (1460).
     ''' </summary>
-    <System.Runtime.InteropServices.DllImport("user32.dll", SetLastError:=True)> _
     Public Function SendMessageTimeout( _
         ByVal hWnd As IntPtr, _
         ByVal Msg As Int32, _
@@ -180,18 +179,21 @@ Module Globals_Renamed
         ByVal uTimeout As UInteger, _
         ByRef lpMsgResult As UIntPtr _
     ) As IntPtr
+        Return WindowMessaging.User32.SendMessageTimeout(hWnd, Msg, wParam, lParam, fuFlags, uTimeout, lpMsgResult)
     End Function
-    <System.Runtime.InteropServices.DllImport("user32.dll", CharSet:=System.Runtime.InteropServices.CharSet.Auto, SetLastError:=True)> _
     Public Function RegisterWindowMessage(ByVal strMsg As String) As Integer
+        Return WindowMessaging.User32.RegisterWindowMessage(strMsg)
     End Function
-    <System.Runtime.InteropServices.DllImport("user32.dll", SetLastError:=True)> _
     Public Function PostMessage(ByVal hWnd As IntPtr, ByVal Msg As Int32, ByVal wParam As IntPtr, ByVal lParam As IntPtr) As IntPtr
+        Return WindowMessaging.User32.PostMessage(hWnd, Msg, wParam, lParam)
     End Function
     <System.Runtime.InteropServices.DllImport("kernel32.dll", SetLastError:=True)> _
     Public Sub SetLastError(ByVal errorCode As Int32)
     End Sub
 
-    Public Declare Function SetForegroundWindow Lib "user32" (ByVal hwnd As IntPtr) As Integer
+    Public Function SetForegroundWindow(ByVal hwnd As IntPtr) As Integer
+        Return WindowMessaging.User32.SetForegroundWindow(hwnd)
+    End Function
 #End Region
 
 

@@ -14,7 +14,7 @@ Friend Class ServerConnect
     ''' <summary>
     ''' Read once per instance; only the exact value "1" turns it on.
     ''' </summary>
-    Private m_bThrowOnFirstSynchError As Boolean = (AscentInfo.GetRegistrySetting("RsaThrowOnFirstSynchError") = "1")
+    Private m_bThrowOnFirstSynchError As Boolean = (CStr(AscentInfo.GetRegistrySetting("RsaThrowOnFirstSynchError")) = "1")
     Private m_lStatusCheckInterval As Integer = 300
     Private m_lInteractiveInterval As Integer = 10
     Private m_bShowAuthDialogOnAuthError As Boolean
@@ -459,7 +459,7 @@ Friend Class ServerConnect
             Else
                 ' Declined credentials return False while setting Check Later, which makes
                 ' SendBatch2 leave its wait loop with a True result.
-                frmMain.g_bCheckLater = True
+                frmMain.g_oMainForm.g_bCheckLater = True
             End If
         End Try
     End Function

@@ -753,8 +753,8 @@ Friend Class frmMain
 
     Private Sub UpdateControls()
         ' bConnected needs all three process handles. bControlOn needs any one of them.
-        Dim bConnected As Boolean = m_oACITaskMgr.Handle(ACITaskType.MainProcess) And m_oACITaskMgr.Handle(ACITaskType.DownloadingProcess) And m_oACITaskMgr.Handle(ACITaskType.UploadingProcess)
-        Dim bControlOn As Boolean = (m_oACITaskMgr.Handle(ACITaskType.MainProcess) Or m_oACITaskMgr.Handle(ACITaskType.DownloadingProcess) Or m_oACITaskMgr.Handle(ACITaskType.UploadingProcess))
+        Dim bConnected As Boolean = m_oACITaskMgr.Handle(ACITaskType.MainProcess) <> IntPtr.Zero And m_oACITaskMgr.Handle(ACITaskType.DownloadingProcess) <> IntPtr.Zero And m_oACITaskMgr.Handle(ACITaskType.UploadingProcess) <> IntPtr.Zero
+        Dim bControlOn As Boolean = (m_oACITaskMgr.Handle(ACITaskType.MainProcess) <> IntPtr.Zero Or m_oACITaskMgr.Handle(ACITaskType.DownloadingProcess) <> IntPtr.Zero Or m_oACITaskMgr.Handle(ACITaskType.UploadingProcess) <> IntPtr.Zero)
 
         If bConnected Then
             SetIconIdle()
@@ -768,9 +768,9 @@ Friend Class frmMain
         End If
 
         tmrStatusCheck.Enabled = bControlOn
-        btnSend.Enabled = (bControlOn And m_oACITaskMgr.Handle(ACITaskType.DownloadingProcess))
-        btnGetBatchClasses.Enabled = (m_oACITaskMgr.Handle(ACITaskType.MainProcess) And m_oACITaskMgr.Handle(ACITaskType.DownloadingProcess))
-        btnDownloadBatches.Enabled = (m_oACITaskMgr.Handle(ACITaskType.DownloadingProcess) And m_oACITaskMgr.Handle(ACITaskType.MainProcess))
+        btnSend.Enabled = (bControlOn And m_oACITaskMgr.Handle(ACITaskType.DownloadingProcess) <> IntPtr.Zero)
+        btnGetBatchClasses.Enabled = (m_oACITaskMgr.Handle(ACITaskType.MainProcess) <> IntPtr.Zero And m_oACITaskMgr.Handle(ACITaskType.DownloadingProcess) <> IntPtr.Zero)
+        btnDownloadBatches.Enabled = (m_oACITaskMgr.Handle(ACITaskType.DownloadingProcess) <> IntPtr.Zero And m_oACITaskMgr.Handle(ACITaskType.MainProcess) <> IntPtr.Zero)
         btnCredentials.Enabled = bConnected
     End Sub
 
@@ -855,9 +855,9 @@ Friend Class frmMain
         ' handles are all known.
         If m_bTimerStarted = False AndAlso _
             SyncTimerNeeded AndAlso _
-            m_oACITaskMgr.Handle(ACITaskType.MainProcess) AndAlso _
-            m_oACITaskMgr.Handle(ACITaskType.DownloadingProcess) AndAlso _
-            m_oACITaskMgr.Handle(ACITaskType.UploadingProcess) Then
+            m_oACITaskMgr.Handle(ACITaskType.MainProcess) <> IntPtr.Zero AndAlso _
+            m_oACITaskMgr.Handle(ACITaskType.DownloadingProcess) <> IntPtr.Zero AndAlso _
+            m_oACITaskMgr.Handle(ACITaskType.UploadingProcess) <> IntPtr.Zero Then
             tmrStatusCheck.Enabled = True
             tmrStatusCheck.Start()
             m_bTimerStarted = True

@@ -13,8 +13,8 @@ Partial Class MyApplication
     Const SHUT_DOWN_TRIGGER_FILE As String = "RSAShutD.txt"
 
     Private Shared m_oProfile As PFCaptureCom.ProfileCapture
-    <DllImport("kernel32", CharSet:=CharSet.Unicode)>
     Private Shared Function LoadLibraryEx(ByVal lpLibFileName As String, ByVal hFile As Integer, ByVal dwFlags As Integer) As Integer
+        Return WindowMessaging.Kernel32.LoadLibraryEx(lpLibFileName, hFile, dwFlags)
     End Function
     Private Shared scannerConfig As Integer = LoadLibraryEx("ScannerConfig.dll", 0, 0)
 
