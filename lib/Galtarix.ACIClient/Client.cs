@@ -191,7 +191,8 @@ namespace Galtarix.ACIClient
 					return false;
 				}
 				Execute("procRsaSaveDownloadedBatch", "strName", oBatch.GetAttribute("Name"),
-					"nBatchClassID", int.Parse(oBatch.GetAttribute("BatchClassID")), "nCentralSiteID", int.Parse(oBatch.GetAttribute("SiteID")));
+					"nBatchClassID", int.Parse(oBatch.GetAttribute("BatchClassID")), "nCentralSiteID", int.Parse(oBatch.GetAttribute("SiteID")),
+					"strBatchGUID", oBatch.GetAttribute("BatchGUID"));
 				Ask("downloaded", "batch", oBatch.GetAttribute("BatchGUID"));
 				nCount++;
 			}
