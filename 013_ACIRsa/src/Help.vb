@@ -6,7 +6,7 @@ Module Help
     Sub Show(ByVal contextId As Integer)
         Dim objHelpFinder As Galtarix.KHelpFinder.KChmHlp = New Galtarix.KHelpFinder.KChmHlpClass
         objHelpFinder.ShowHelp(System.Reflection.Assembly.GetExecutingAssembly.Location, contextId)
-        System.Runtime.InteropServices.Marshal.FinalReleaseComObject(objHelpFinder)
+        If System.Runtime.InteropServices.Marshal.IsComObject(objHelpFinder) Then System.Runtime.InteropServices.Marshal.FinalReleaseComObject(objHelpFinder)
     End Sub
 
     ReadOnly Property ServicePack() As String

@@ -228,6 +228,10 @@ namespace WindowMessaging
 					oWriter.Write(nResult);
 					oWriter.Flush();
 				}
+				catch (ThreadAbortException)
+				{
+					// The program ends.
+				}
 				catch (Exception oException)
 				{
 					Console.Error.WriteLine("WindowMessaging: " + oException.Message);
