@@ -1,0 +1,205 @@
+Imports System.IO
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Windows.Forms
+Imports AcisCentralSite
+Imports Galtarix.IKdoLib
+Imports ServiceControlManager
+Imports Xunit
+
+Public Class ACIRsaTests
+    Private Const RemoteSiteGuid As String = "{6B1D7E52-0C4A-4F7B-9D1E-3A2F5C8B9E01}"
+    Private Const ServiceName As String = "ACIS Remote Synchronization Agent"
+
+    ''' <summary>A central site on a free port with its own database, and the scratch remote site pointing at it.</summary>
+    Private Shared Function StartCentralSite(Optional ByVal strUser As String = Nothing, Optional ByVal strPassword As String = Nothing) As CentralSiteServer
+        Dim oProbe As New TcpListener(IPAddress.Loopback, 0)
+        oProbe.Start()
+        Dim nPort As Integer = CType(oProbe.LocalEndpoint, IPEndPoint).Port
+        oProbe.Stop()
+        Dim oServer As New CentralSiteServer(nPort, "acis", Guid.NewGuid(), "Central", strUser, strPassword)
+        oServer.OpenSyncDatabase(Path.Combine(Path.GetTempPath(), "central-" & Guid.NewGuid().ToString("N") & ".db"))
+        Remote("INSERT INTO AcisRCentralSite (SiteGUID, SiteURL, SiteName, PrimarySite) VALUES (@g, @u, 'Central', 1)", "g", oServer.SiteGuid.ToString("B"), "u", oServer.Url)
+        Return oServer
+    End Function
+
+    ''' <summary>Runs SQL on the remote site's database; the first column of the first row comes back.</summary>
+    Private Shared Function Remote(ByVal strSQL As String, ParamArray aoArgs() As Object) As Object
+        Dim oDb As New KdoDatabaseClass
+        oDb.Open()
+        Try
+            Dim oCmd As KdoCommand = oDb.GetNewCommand(strSQL, Galtarix.IKdoLib.CommandType.cmdText)
+            For i As Integer = 0 To aoArgs.Length - 1 Step 2
+                oCmd.AddParameter(CStr(aoArgs(i)), aoArgs(i + 1), 0)
+            Next
+            Dim oRs As KdoRecordset = oCmd.OpenRecordset()
+            Dim oValue As Object = If(oRs.EOF, Nothing, oRs.FieldValue(0))
+            oRs.Close()
+            Return oValue
+        Finally
+            oDb.Close()
+        End Try
+    End Function
+
+    Private Shared Function Start(ByVal strArguments As String, Optional ByVal strEventLog As String = Nothing) As Process
+        Dim oStart As New ProcessStartInfo("mono", """" & Path.Combine(TestSite.RepoRoot, "bin", "ACIRsa.exe") & """ " & strArguments) With {.UseShellExecute = False}
+        If strEventLog IsNot Nothing Then oStart.EnvironmentVariables("MONO_EVENTLOG_TYPE") = "local:" & strEventLog
+        Return Process.Start(oStart)
+    End Function
+
+    Private Shared Sub Run(ByVal strArguments As String, Optional ByVal strEventLog As String = Nothing)
+        Using oProcess As Process = Start(strArguments, strEventLog)
+            Assert.True(oProcess.WaitForExit(60000))
+        End Using
+    End Sub
+
+    Private Shared Function WaitFor(ByVal oCondition As Func(Of Boolean), ByVal nSeconds As Integer) As Boolean
+        Dim dtEnd As Date = Date.Now.AddSeconds(nSeconds)
+        Do Until oCondition()
+            If Date.Now > dtEnd Then Return False
+            Threading.Thread.Sleep(250)
+        Loop
+        Return True
+    End Function
+
+    ''' <summary>Processes started with -task: (the agent's workers).</summary>
+    Private Shared Function Workers() As Integer
+        Return Directory.GetDirectories("/proc").Where(Function(d) File.Exists(Path.Combine(d, "cmdline"))).Count(
+            Function(d)
+                Try
+                    Return File.ReadAllText(Path.Combine(d, "cmdline")).Contains("ACIRsa.exe" & ChrW(0) & "-task:")
+                Catch ex As IOException
+                    Return False
+                End Try
+            End Function)
+    End Function
+
+    <Fact>
+    Public Sub ScheduledSyncRunsThroughTheWorkersWhichEndWithTheMainProcess()
+        TestSite.Create()
+        Using oCentral As CentralSiteServer = StartCentralSite()
+            oCentral.Scalar("INSERT INTO CBatch (BatchGUID, Name, BatchClassID, ForSite) VALUES ('{AAAAAAAA-0000-0000-0000-000000000001}', 'For remote', 102, @site)", "site", RemoteSiteGuid)
+            oCentral.Scalar("UPDATE CAdmin SET Value = '60' WHERE Name = 'RSAPollingInterval'")
+            Remote("INSERT INTO Batch (BatchID, Name, BatchClassID, BatchType, Recalled, CreationSiteID, SiteID) VALUES (500, 'Scanned here', 1, 0, 0, 1, 1)")
+            ' The schedule the last admin synchronization left: every minute.
+            Remote("INSERT INTO AcisRProperty (Name, Value) VALUES ('RSAPollingStart', '2020-01-01T00:00:00'), ('RSAPollingInterval', '60')")
+            Using oAgent As Process = Start("")
+                Assert.True(WaitFor(Function() CInt(oCentral.Scalar("SELECT COUNT(*) FROM CBatch WHERE Name = 'Scanned here' OR Downloaded = 1")) = 2, 60))
+                Assert.Equal(2, Workers())
+                oAgent.Kill()
+            End Using
+            Assert.NotNull(Remote("SELECT Value FROM BatchCustomStorage WHERE BatchID = 500 AND Name = 'AcisBatchGUID'"))
+            Assert.Equal("102", CStr(Remote("SELECT BatchClassID FROM Batch WHERE Name = 'For remote'")))
+            Assert.Equal("Claims", Remote("SELECT Name FROM BatchClass WHERE BatchClassID = 102"))
+            Assert.Equal("1", Remote("SELECT Value FROM AcisRProperty WHERE Name = 'ACISAdminRevision'"))
+            ' Without the main process's window the workers end at their next check.
+            Assert.True(WaitFor(Function() Workers() = 0, 20))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ButtonsAndMenuAskForCredentialsGetClassesSynchronizeAndShowTheStatus()
+        Dim strSite As String = TestSite.Create()
+        Using oCentral As CentralSiteServer = StartCentralSite("rsa", "secret")
+            oCentral.Scalar("INSERT INTO CBatchClass (BatchClassID, Name) VALUES (900, 'Receipts')")
+            Dim oForm As ACIRsa.frmMain = ACIRsa.My.MyProject.Forms.frmMain
+            Dim aoCredentials As New List(Of String) From {"rsa", "secret"}
+            Dim oAnswer As New Timer() With {.Interval = 200}
+            AddHandler oAnswer.Tick, Sub()
+                                         For Each oDialog As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Visible AndAlso f.Modal).ToList()
+                                             If TypeOf oDialog Is Galtarix.ACIClient.CredentialsForm AndAlso aoCredentials.Count > 0 Then
+                                                 oDialog.Controls("txtUserName").Text = aoCredentials(0)
+                                                 oDialog.Controls("txtPassword").Text = aoCredentials(1)
+                                                 aoCredentials.Clear()
+                                                 CType(oDialog.Controls("btnOK"), Button).PerformClick()
+                                             Else
+                                                 oDialog.Close()
+                                             End If
+                                         Next
+                                     End Sub
+            oAnswer.Start()
+            Try
+                oForm.Show()
+                oForm.Show()
+                ' The central site refuses the stored (no) credentials: the dialog asks, then the classes come.
+                oForm.btnGetBatchClasses.PerformClick()
+                Assert.Equal("Receipts", Remote("SELECT Name FROM BatchClass WHERE BatchClassID = 900"))
+                Assert.Equal("rsa", Remote("SELECT UserID FROM AcisRCentralSite"))
+                oForm.btnSend.PerformClick()
+                Assert.Equal("1", Remote("SELECT Value FROM AcisRProperty WHERE Name = 'ACISAdminRevision'"))
+                ' Cancelled this time: nothing changes.
+                oForm.btnCredentials.PerformClick()
+                oForm.statusToolStripMenuItem.PerformClick()
+                Assert.Contains("batch classes received from Central", oForm.txtStatus.Text)
+                oForm.aboutToolStripMenuItem.PerformClick()
+                oForm.cmdHelpRSA.PerformClick()
+                oForm.btnHide.PerformClick()
+                Assert.False(oForm.Visible)
+            Finally
+                oAnswer.Dispose()
+                oForm.Dispose()
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SendOneBatchOnRequestThenExit()
+        TestSite.Create()
+        Using oCentral As CentralSiteServer = StartCentralSite()
+            Remote("INSERT INTO Batch (BatchID, Name, BatchClassID, BatchType, Recalled, CreationSiteID, SiteID) VALUES (77, 'Urgent', 1, 0, 0, 1, 1)")
+            Using oAgent As Process = Start("/b:77")
+                Assert.True(oAgent.WaitForExit(60000))
+            End Using
+            Dim strGuid As String = CStr(Remote("SELECT Value FROM BatchCustomStorage WHERE BatchID = 77 AND Name = 'AcisBatchGUID'"))
+            Assert.Equal("Urgent", oCentral.Scalar("SELECT Name FROM CBatch WHERE BatchGUID = @g", "g", strGuid))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub InstallStopAndUninstallGoThroughTheServiceManager()
+        TestSite.Create()
+        Run("/uninstall /all")
+        Run("/install")
+        Using oService As New ServiceControlManager.ServiceController(ServiceName)
+            Assert.EndsWith("ACIRsa.exe"" /SERVICE", oService.ImagePath)
+        End Using
+        Run("/stop")
+        Run("/uninstall")
+        Assert.False(ServiceRegistry.IsInstalled(ServiceName))
+    End Sub
+
+    <Fact>
+    Public Sub ServiceModeStopsAtTheLicenceRefusal()
+        TestSite.Create()
+        Dim strEventLog As String = Path.Combine(Path.GetTempPath(), "eventlog-" & Guid.NewGuid().ToString("N"))
+        Run("/SERVICE", strEventLog)
+        Dim strEntries As String = String.Join("", Directory.GetFiles(strEventLog, "*.log", SearchOption.AllDirectories).Select(AddressOf File.ReadAllText))
+        Assert.Contains("Source: " & ServiceName, strEntries)
+        Assert.Contains("The licence server holds no licence for ACIS Remote Synchronization Agent", strEntries)
+    End Sub
+
+    <Fact>
+    Public Sub TheShutdownFileEndsTheAgent()
+        Dim strSite As String = TestSite.Create()
+        Using oCentral As CentralSiteServer = StartCentralSite()
+            Using oAgent As Process = Start("")
+                ' Running once its window has asked the central site.
+                Assert.True(WaitFor(Function() oCentral.Requests > 0, 60))
+                File.WriteAllText(Path.Combine(strSite, "Local", "RSAShutD.txt"), "")
+                Assert.True(oAgent.WaitForExit(30000))
+            End Using
+            Assert.True(WaitFor(Function() Workers() = 0, 20))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub OnACentralSiteItRefusesToStart()
+        Dim strSite As String = TestSite.Create()
+        Dim strConfig As String = Path.Combine(strSite, "Config", "ACConfig.xml")
+        File.WriteAllText(strConfig, File.ReadAllText(strConfig).Replace("</ACConfig>", "<ACIServer><Cache /></ACIServer></ACConfig>"))
+        Using oAgent As Process = Start("/s")
+            Assert.True(oAgent.WaitForExit(60000))
+        End Using
+        Assert.Contains(" 20003 ACIS Remote Synchronization Agent cannot be closed.", File.ReadAllText(Path.Combine(strSite, "Logs", "RSALog.txt")))
+    End Sub
+End Class
