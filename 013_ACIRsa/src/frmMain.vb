@@ -247,7 +247,7 @@ Friend Class frmMain
         Dim affiliate As Process = Process.GetCurrentProcess
         ' The executable path must be set here, before Init runs below, because Init passes it to
         ' InitMasterTask.
-        m_sAciFileName = System.Reflection.Assembly.GetEntryAssembly().Location
+        m_sAciFileName = System.Reflection.Assembly.GetExecutingAssembly().Location
 
         'run booster in Main Process/UI
         m_SecurityBoost = New Galtarix.ACSBST.CBstClass

@@ -19,7 +19,8 @@ namespace Galtarix.ACIClient
 	/// A remote site's synchronization with its central site: uploads the batches that wait at this
 	/// site, downloads the batches and batch classes the central site holds for it, takes the admin
 	/// data (revision and the profile's polling schedule) and reports the volume. The central site
-	/// is the one the controller of part 003 picks; each step is one request of its web service.
+	/// is the controller's (part 003) current one; when it cannot be reached the controller picks
+	/// the next that answers. Each step is one request of the central site's web service.
 	/// Wrong credentials give InvalidOperationException, no configured central site a COMException
 	/// 0x800A132F.
 	/// </summary>
@@ -66,7 +67,13 @@ namespace Galtarix.ACIClient
 				m_oCentralSite = null;
 				throw new COMException(Resources.NoCentralSite, ServerNotSetError);
 			}
-			m_oCentralSite = m_oController.NextAciNetClient;
+			UseCentralSite(m_oController.CurrentAciNetClient);
+		}
+
+		/// <summary>Talks to oCentralSite from now on, with the credentials this site keeps for it.</summary>
+		private void UseCentralSite(IACINetClient oCentralSite)
+		{
+			m_oCentralSite = oCentralSite;
 			KdoRecordset oRs = Open("procRsaCentralSite", "strSiteGUID", m_oCentralSite.SiteGuid.ToString("B"));
 			m_oNetwork.UserAccountInfo(oRs.EOF ? "" : oRs.get_FieldValueString("UserID"), oRs.EOF ? "" : oRs.get_FieldValueString("Password"));
 			oRs.Close();
@@ -285,7 +292,8 @@ namespace Galtarix.ACIClient
 				{
 					return AuthDialogResult.AuthenticationDialogFailed;
 				}
-				m_oController.SetCentralSiteURL(m_oCentralSite.URL, oForm.UserName, oForm.Password, m_oCentralSite.SiteGuid.ToString("B"));
+				m_oController.SetCentralSiteInfo(m_oCentralSite.URL, oForm.UserName, oForm.Password,
+					ACINetClientController.GetCentralSiteInfo(m_oCentralSite.URL, oForm.UserName, oForm.Password));
 				m_oNetwork.UserAccountInfo(oForm.UserName, oForm.Password);
 				return AuthDialogResult.AuthenticationDialogOK;
 			}
@@ -352,8 +360,13 @@ namespace Galtarix.ACIClient
 				{
 					throw new InvalidOperationException(oException.Message, oException);
 				}
-				throw;
+				if (oException.Status != WebExceptionStatus.ConnectFailure)
+				{
+					throw;
+				}
 			}
+			UseCentralSite(m_oController.NextAciNetClient);
+			return m_oNetwork.Get(m_oCentralSite.URL, strQuery);
 		}
 
 		private XmlElement AskXml(string strOperation, params string[] astrArgs)

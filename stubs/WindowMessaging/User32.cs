@@ -232,6 +232,10 @@ namespace WindowMessaging
 				{
 					// The program ends.
 				}
+				catch (IOException)
+				{
+					// The sender stopped waiting (its timeout passed).
+				}
 				catch (Exception oException)
 				{
 					Console.Error.WriteLine("WindowMessaging: " + oException.Message);

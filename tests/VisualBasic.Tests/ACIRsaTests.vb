@@ -58,6 +58,7 @@ Public Class ACIRsaTests
         Do Until oCondition()
             If Date.Now > dtEnd Then Return False
             Threading.Thread.Sleep(250)
+            Application.DoEvents()
         Loop
         Return True
     End Function
@@ -101,7 +102,9 @@ Public Class ACIRsaTests
     Public Sub ButtonsAndMenuAskForCredentialsGetClassesSynchronizeAndShowTheStatus()
         Dim strSite As String = TestSite.Create()
         Using oCentral As CentralSiteServer = StartCentralSite("rsa", "secret")
+            Remote("INSERT INTO AcisRProperty (Name, Value) VALUES ('RSAPollingStart', '2020-01-01T00:00:00'), ('RSAPollingInterval', '60')")
             oCentral.Scalar("INSERT INTO CBatchClass (BatchClassID, Name) VALUES (900, 'Receipts')")
+            oCentral.Scalar("INSERT INTO CBatch (BatchGUID, Name, BatchClassID, ForSite) VALUES ('{AAAAAAAA-0000-0000-0000-000000000002}', 'Download me', 900, @site)", "site", RemoteSiteGuid)
             Dim oForm As ACIRsa.frmMain = ACIRsa.My.MyProject.Forms.frmMain
             Dim aoCredentials As New List(Of String) From {"rsa", "secret"}
             Dim oAnswer As New Timer() With {.Interval = 200}
@@ -125,8 +128,12 @@ Public Class ACIRsaTests
                 oForm.btnGetBatchClasses.PerformClick()
                 Assert.Equal("Receipts", Remote("SELECT Name FROM BatchClass WHERE BatchClassID = 900"))
                 Assert.Equal("rsa", Remote("SELECT UserID FROM AcisRCentralSite"))
+                ' The other buttons are on once both workers have reported and the first scheduled sync ran.
+                Assert.True(WaitFor(Function() oForm.btnCredentials.Enabled, 60))
                 oForm.btnSend.PerformClick()
                 Assert.Equal("1", Remote("SELECT Value FROM AcisRProperty WHERE Name = 'ACISAdminRevision'"))
+                oForm.btnDownloadBatches.PerformClick()
+                Assert.True(WaitFor(Function() Remote("SELECT Name FROM Batch WHERE BatchClassID = 900") IsNot Nothing, 30))
                 ' Cancelled this time: nothing changes.
                 oForm.btnCredentials.PerformClick()
                 oForm.statusToolStripMenuItem.PerformClick()
@@ -139,6 +146,7 @@ Public Class ACIRsaTests
                 oAnswer.Dispose()
                 oForm.Dispose()
             End Try
+            Assert.True(WaitFor(Function() Workers() = 0, 20))
         End Using
     End Sub
 
@@ -183,8 +191,8 @@ Public Class ACIRsaTests
         Dim strSite As String = TestSite.Create()
         Using oCentral As CentralSiteServer = StartCentralSite()
             Using oAgent As Process = Start("")
-                ' Running once its window has asked the central site.
-                Assert.True(WaitFor(Function() oCentral.Requests > 0, 60))
+                ' Running once its window has started the workers.
+                Assert.True(WaitFor(Function() Workers() = 2, 60))
                 File.WriteAllText(Path.Combine(strSite, "Local", "RSAShutD.txt"), "")
                 Assert.True(oAgent.WaitForExit(30000))
             End Using
