@@ -210,4 +210,42 @@ Public Class ACIRsaTests
         End Using
         Assert.Contains(" 20003 ACIS Remote Synchronization Agent cannot be closed.", File.ReadAllText(Path.Combine(strSite, "Logs", "RSALog.txt")))
     End Sub
+
+    <Fact>
+    Public Sub WithoutTheHideRsaWorkspaceRightTheLoginRefusesToStart()
+        TestSite.Create()
+        Remote("UPDATE ProfileSetting SET Value = '1' WHERE Name = 'EnableUserProfiles'")
+        Remote("INSERT INTO Profile (ProfilePrimaryKey, IsGroup, UserID, Name) VALUES (10, 0, 'clerk', 'Clerk')")
+        Dim astrShown As New List(Of String)
+        Dim oAnswer As New Timer() With {.Interval = 200}
+        AddHandler oAnswer.Tick, Sub()
+                                     For Each oDialog As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Visible AndAlso f.Modal).ToList()
+                                         astrShown.Add(oDialog.Text)
+                                         If oDialog.Name = "LoginForm" Then
+                                             oDialog.Controls("txtUserID").Text = "clerk"
+                                             CType(oDialog.Controls("btnOK"), Button).PerformClick()
+                                         Else
+                                             oDialog.Close()
+                                         End If
+                                     Next
+                                 End Sub
+        oAnswer.Start()
+        Try
+            Assert.False(New AgentStartup().Start())
+            Assert.Equal("Insecure mode enabled", astrShown.Last())
+            Remote("INSERT INTO ProfileRight (ProfilePrimaryKey, TableType, RightID) VALUES (10, 4, '1')")
+            Assert.True(New AgentStartup().Start())
+        Finally
+            oAnswer.Dispose()
+        End Try
+    End Sub
+
+    ''' <summary>The agent's startup as the application framework runs it (no switches on the command line).</summary>
+    Private Class AgentStartup
+        Inherits ACIRsa.My.MyApplication
+
+        Public Function Start() As Boolean
+            Return OnStartup(New ApplicationServices.StartupEventArgs(New ObjectModel.ReadOnlyCollection(Of String)(New String() {})))
+        End Function
+    End Class
 End Class
