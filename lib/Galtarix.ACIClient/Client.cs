@@ -170,7 +170,7 @@ namespace Galtarix.ACIClient
 			return true;
 		}
 
-		/// <summary>Takes the central site's batch classes; returns how many could not be taken.</summary>
+		/// <summary>Takes the central site's batch classes; 0 when all are in (a failure throws).</summary>
 		public int GetClasses()
 		{
 			Started();

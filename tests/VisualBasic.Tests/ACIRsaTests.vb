@@ -63,16 +63,30 @@ Public Class ACIRsaTests
         Return True
     End Function
 
-    ''' <summary>Processes started with -task: (the agent's workers).</summary>
-    Private Shared Function Workers() As Integer
-        Return Directory.GetDirectories("/proc").Where(Function(d) File.Exists(Path.Combine(d, "cmdline"))).Count(
-            Function(d)
-                Try
-                    Return File.ReadAllText(Path.Combine(d, "cmdline")).Contains("ACIRsa.exe" & ChrW(0) & "-task:")
-                Catch ex As IOException
-                    Return False
-                End Try
-            End Function)
+    ''' <summary>The running (not zombie) processes that nParentId started with -task: (the agent's workers).</summary>
+    Private Shared Function Workers(ByVal nParentId As Integer) As List(Of Integer)
+        Dim anWorkers As New List(Of Integer)
+        For Each strDir As String In Directory.GetDirectories("/proc")
+            Dim nId As Integer
+            If Not Integer.TryParse(Path.GetFileName(strDir), nId) Then Continue For
+            Try
+                Dim astrStat() As String = File.ReadAllText(Path.Combine(strDir, "stat")).Split(")"c).Last().Trim().Split(" "c)
+                If astrStat(0) <> "Z" AndAlso astrStat(1) = nParentId.ToString() AndAlso File.ReadAllText(Path.Combine(strDir, "cmdline")).Contains("ACIRsa.exe" & ChrW(0) & "-task:") Then anWorkers.Add(nId)
+            Catch ex As IOException
+            End Try
+        Next
+        Return anWorkers
+    End Function
+
+    ''' <summary>Whether each of the processes has ended (gone, or a zombie).</summary>
+    Private Shared Function Ended(ByVal anIds As List(Of Integer)) As Boolean
+        Return anIds.All(Function(nId)
+                             Try
+                                 Return File.ReadAllText("/proc/" & nId & "/stat").Split(")"c).Last().Trim().StartsWith("Z")
+                             Catch ex As IOException
+                                 Return True
+                             End Try
+                         End Function)
     End Function
 
     <Fact>
@@ -84,9 +98,11 @@ Public Class ACIRsaTests
             Remote("INSERT INTO Batch (BatchID, Name, BatchClassID, BatchType, Recalled, CreationSiteID, SiteID) VALUES (500, 'Scanned here', 1, 0, 0, 1, 1)")
             ' The schedule the last admin synchronization left: every minute.
             Remote("INSERT INTO AcisRProperty (Name, Value) VALUES ('RSAPollingStart', '2020-01-01T00:00:00'), ('RSAPollingInterval', '60')")
+            Dim anWorkers As List(Of Integer) = Nothing
             Using oAgent As Process = Start("")
                 Assert.True(WaitFor(Function() CInt(oCentral.Scalar("SELECT COUNT(*) FROM CBatch WHERE Name = 'Scanned here' OR Downloaded = 1")) = 2, 60))
-                Assert.Equal(2, Workers())
+                anWorkers = Workers(oAgent.Id)
+                Assert.Equal(2, anWorkers.Count)
                 oAgent.Kill()
             End Using
             Assert.NotNull(Remote("SELECT Value FROM BatchCustomStorage WHERE BatchID = 500 AND Name = 'AcisBatchGUID'"))
@@ -94,7 +110,7 @@ Public Class ACIRsaTests
             Assert.Equal("Claims", Remote("SELECT Name FROM BatchClass WHERE BatchClassID = 102"))
             Assert.Equal("1", Remote("SELECT Value FROM AcisRProperty WHERE Name = 'ACISAdminRevision'"))
             ' Without the main process's window the workers end at their next check.
-            Assert.True(WaitFor(Function() Workers() = 0, 20))
+            Assert.True(WaitFor(Function() Ended(anWorkers), 20))
         End Using
     End Sub
 
@@ -146,7 +162,7 @@ Public Class ACIRsaTests
                 oAnswer.Dispose()
                 oForm.Dispose()
             End Try
-            Assert.True(WaitFor(Function() Workers() = 0, 20))
+            Assert.True(WaitFor(Function() Workers(Process.GetCurrentProcess().Id).Count = 0, 20))
         End Using
     End Sub
 
@@ -190,13 +206,15 @@ Public Class ACIRsaTests
     Public Sub TheShutdownFileEndsTheAgent()
         Dim strSite As String = TestSite.Create()
         Using oCentral As CentralSiteServer = StartCentralSite()
+            Dim anWorkers As List(Of Integer)
             Using oAgent As Process = Start("")
                 ' Running once its window has started the workers.
-                Assert.True(WaitFor(Function() Workers() = 2, 60))
+                Assert.True(WaitFor(Function() Workers(oAgent.Id).Count = 2, 60))
+                anWorkers = Workers(oAgent.Id)
                 File.WriteAllText(Path.Combine(strSite, "Local", "RSAShutD.txt"), "")
                 Assert.True(oAgent.WaitForExit(30000))
             End Using
-            Assert.True(WaitFor(Function() Workers() = 0, 20))
+            Assert.True(WaitFor(Function() Ended(anWorkers), 20))
         End Using
     End Sub
 
