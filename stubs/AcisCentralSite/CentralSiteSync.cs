@@ -32,7 +32,7 @@ namespace AcisCentralSite
 			};
 			Operations["status"] = oContext => Convert.ToInt32(Scalar("SELECT COUNT(*) FROM CBatch WHERE BatchGUID = @batch", oContext, "batch")) > 0 ? "0" : "1";
 			Operations["classes"] = oContext => Rows("BatchClasses", "BatchClass", "SELECT BatchClassID AS ID, Name FROM CBatchClass ORDER BY BatchClassID", oContext);
-			Operations["batches"] = oContext => Rows("Batches", "Batch", string.Format("SELECT BatchGUID, Name, BatchClassID, {0} AS SiteID FROM CBatch WHERE ForSite = @site AND Downloaded = 0", SiteID), oContext, "site");
+			Operations["batches"] = oContext => Rows("Batches", "Batch", "SELECT BatchGUID, Name, BatchClassID, @siteid AS SiteID FROM CBatch WHERE ForSite = @site AND Downloaded = 0", oContext, "site");
 			Operations["downloaded"] = oContext =>
 			{
 				Run("UPDATE CBatch SET Downloaded = 1 WHERE BatchGUID = @batch AND ForSite = @site", oContext, "batch", "site");
@@ -111,6 +111,7 @@ namespace AcisCentralSite
 					{
 						oCommand.Parameters.AddWithValue("@" + strArg, Arg(oContext, strArg));
 					}
+					oCommand.Parameters.AddWithValue("@siteid", SiteID);
 					using (SqliteDataReader oReader = oCommand.ExecuteReader())
 					{
 						while (oReader.Read())
