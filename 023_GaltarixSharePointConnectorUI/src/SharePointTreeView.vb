@@ -228,7 +228,7 @@ Public Class SharePointTreeView
                                                    isMatch As Func(Of IBackendContainer, Boolean)) _
                                                    As ContainerTreeNode
 
-        Dim node = (From n As ContainerTreeNode In nodeCollection _
+        Dim node = (From n In nodeCollection.OfType(Of ContainerTreeNode)() _
                     Where n.Container.ContainerType = containerType AndAlso isMatch(n.Container) _
                     Select n).FirstOrDefault
 
@@ -339,7 +339,7 @@ Public Class SharePointTreeView
         parentNode.QueryState = ContainerTreeNode.QueryStateEnum.QueryCompleted
 
         If list IsNot Nothing Then
-            For Each container In list
+            For Each container As IBackendContainer In list
                 ' Return, not Exit For: reaching the limit ends the whole method.
                 If parentNode.MaxChildrenDisplayed Then Return
 
