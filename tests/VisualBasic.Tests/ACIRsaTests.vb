@@ -158,6 +158,9 @@ Public Class ACIRsaTests
                 oForm.cmdHelpRSA.PerformClick()
                 oForm.btnHide.PerformClick()
                 Assert.False(oForm.Visible)
+                ' A double click on the tray icon reaches the window as the shell's callback message.
+                WindowMessaging.User32.SendMessage(oForm.Handle, &H200, IntPtr.Zero, New IntPtr(&H203))
+                Assert.True(oForm.Visible)
             Finally
                 oAnswer.Dispose()
                 oForm.Dispose()
