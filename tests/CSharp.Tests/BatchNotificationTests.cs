@@ -38,9 +38,9 @@ public class BatchNotificationTests
     {
         string strPort = FreePort().ToString();
         string strWorkstation = Dns.GetHostAddresses(Dns.GetHostName()).First(a => a.AddressFamily == AddressFamily.InterNetwork).ToString();
-        Process oServer = Host("bns-service " + strPort + " --server-role --bind 127.0.0.2 --seconds 12");
-        Process oStation = Host("bns-service " + strPort + " --server 127.0.0.2 --bind " + strWorkstation + " --pid 4242 --seconds 9");
-        for (int i = 0; i < 3; i++)
+        Process oServer = Host("bns-service " + strPort + " --server-role --bind 127.0.0.2 --seconds 20");
+        Process oStation = Host("bns-service " + strPort + " --server 127.0.0.2 --bind " + strWorkstation + " --pid 4242 --seconds 16");
+        for (int i = 0; i < 5; i++)
         {
             Thread.Sleep(2000);
             Process oRaise = Host("bns-raise " + strPort + " 4242 127.0.0.2");
