@@ -42,7 +42,8 @@ Partial Friend Class frmMain
     Private Sub UpdateUIEventHandling(ByVal args As UpdateUIEventArgs)
         If IsChildProcess Then
             If args.EventType = EventTypeEnum.ACIRsaExit Then
-                Application.Exit()
+                ' The status timer raises this on its own thread; Application.Exit ends the window's loop from the window's thread.
+                BeginInvoke(New MethodInvoker(AddressOf Application.Exit))
             ElseIf args.EventType = EventTypeEnum.EnableControl Then
                 m_oACITaskMgr.SendToServer(Me.Handle, TaskType, args.EventType, String.Format("{0},{1}", CInt(args.Control), args.Enabled))
             Else

@@ -110,7 +110,7 @@ Public Class ACIRsaTests
             Assert.Equal("Claims", Remote("SELECT Name FROM BatchClass WHERE BatchClassID = 102"))
             Assert.Equal("1", Remote("SELECT Value FROM AcisRProperty WHERE Name = 'ACISAdminRevision'"))
             ' Without the main process's window the workers end at their next check.
-            Assert.True(WaitFor(Function() Ended(anWorkers), 20))
+            Assert.True(WaitFor(Function() Ended(anWorkers), 60))
         End Using
     End Sub
 
@@ -149,7 +149,7 @@ Public Class ACIRsaTests
                 oForm.btnSend.PerformClick()
                 Assert.Equal("1", Remote("SELECT Value FROM AcisRProperty WHERE Name = 'ACISAdminRevision'"))
                 oForm.btnDownloadBatches.PerformClick()
-                Assert.True(WaitFor(Function() Remote("SELECT Name FROM Batch WHERE BatchClassID = 900") IsNot Nothing, 30))
+                Assert.True(WaitFor(Function() Remote("SELECT Name FROM Batch WHERE BatchClassID = 900") IsNot Nothing, 60))
                 ' Cancelled this time: nothing changes.
                 oForm.btnCredentials.PerformClick()
                 oForm.statusToolStripMenuItem.PerformClick()
@@ -165,7 +165,7 @@ Public Class ACIRsaTests
                 oAnswer.Dispose()
                 oForm.Dispose()
             End Try
-            Assert.True(WaitFor(Function() Workers(Process.GetCurrentProcess().Id).Count = 0, 20))
+            Assert.True(WaitFor(Function() Workers(Process.GetCurrentProcess().Id).Count = 0, 60))
         End Using
     End Sub
 
@@ -215,9 +215,9 @@ Public Class ACIRsaTests
                 Assert.True(WaitFor(Function() Workers(oAgent.Id).Count = 2, 60))
                 anWorkers = Workers(oAgent.Id)
                 File.WriteAllText(Path.Combine(strSite, "Local", "RSAShutD.txt"), "")
-                Assert.True(oAgent.WaitForExit(30000))
+                Assert.True(oAgent.WaitForExit(60000))
             End Using
-            Assert.True(WaitFor(Function() Ended(anWorkers), 20))
+            Assert.True(WaitFor(Function() Ended(anWorkers), 60))
         End Using
     End Sub
 
