@@ -32,20 +32,26 @@ Public Class PanelRegTests
         Return form
     End Function
 
-    <Fact>
-    Public Sub SaveWritesThePanelAndRemoveDeletesIt()
+    ' The form on a new site with Scan checked, the required fields and one MenuBar menu filled.
+    Private Shared Function NewScanPanel() As Form
         TestSite.Create()
         Registry.LocalMachine.DeleteSubKeyTree(TestSite.ProductKey & "\Ascent Capture - Scan", False)
         Dim form As Form = NewPanelReg()
+        CType(Control(form, "chkScan"), CheckBox).Checked = True
+        Control(form, "txtPanelName").Text = "Totals"
+        Control(form, "txtDisplayName").Text = "Batch Totals"
+        Control(form, "txtProgID").Text = "Totals.Panel"
+        Control(form, "txtMenuBarMenu").Text = "&Totals"
+        Control(form, "txtMenuText1").Text = "Show totals"
+        Control(form, "txtEventText1").Text = "OnShow"
+        Return form
+    End Function
+
+    <Fact>
+    Public Sub SaveWritesThePanelAndRemoveDeletesIt()
+        Dim form As Form = NewScanPanel()
         Try
-            CType(Control(form, "chkScan"), CheckBox).Checked = True
-            Control(form, "txtPanelName").Text = "Totals"
-            Control(form, "txtDisplayName").Text = "Batch Totals"
-            Control(form, "txtProgID").Text = "Totals.Panel"
-            Control(form, "txtMenuBarMenu").Text = "&Totals"
             Control(form, "txtMinSizeX").Text = "120"
-            Control(form, "txtMenuText1").Text = "Show totals"
-            Control(form, "txtEventText1").Text = "OnShow"
             Control(form, "txtMenuText2").Text = "Split here"
             Control(form, "txtEventText2").Text = "OnSplit"
             Click(form, "cmdSave")
@@ -70,18 +76,9 @@ Public Class PanelRegTests
 
     <Fact>
     Public Sub ANegativeSizeStopsTheSave()
-        TestSite.Create()
-        Registry.LocalMachine.DeleteSubKeyTree(TestSite.ProductKey & "\Ascent Capture - Scan", False)
-        Dim form As Form = NewPanelReg()
+        Dim form As Form = NewScanPanel()
         Try
-            CType(Control(form, "chkScan"), CheckBox).Checked = True
-            Control(form, "txtPanelName").Text = "Totals"
-            Control(form, "txtDisplayName").Text = "Batch Totals"
-            Control(form, "txtProgID").Text = "Totals.Panel"
-            Control(form, "txtMenuBarMenu").Text = "&Totals"
             Control(form, "txtMinSizeY").Text = "-1"
-            Control(form, "txtMenuText1").Text = "Show totals"
-            Control(form, "txtEventText1").Text = "OnShow"
             Click(form, "cmdSave")
             Assert.Null(Registry.LocalMachine.OpenSubKey(ScanPanels & "\Totals\Menus"))
         Finally
