@@ -110,8 +110,9 @@ namespace Galtarix.SAL.Inf
     }
 
     /// <summary>
-    /// The WCF fault form of SALicSrvException.
+    /// The WCF fault form of SALicSrvException (also handed back through the Remoting endpoint).
     /// </summary>
+    [Serializable]
     [DataContract(Namespace = "sal.galtarix.com")]
     public class SALicSrvExceptionWcf
     {

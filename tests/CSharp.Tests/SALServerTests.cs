@@ -39,29 +39,58 @@ public class SALServerTests
         return oReturn;
     }
 
-    // 047a: the start serves SALicInterface on 127.0.0.1; a remoting client connects and pings.
-    [Fact]
-    public void Start_ServesOnLoopback_ClientConnectsAndPings()
+    // Serves SALicInterface as the start does, at a free port, and hands the client its endpoint.
+    static void Served(bool bStandalone, Action<string> oClient)
     {
         var oListener = new TcpListener(IPAddress.Loopback, 0);
         oListener.Start();
         int nPort = ((IPEndPoint)oListener.LocalEndpoint).Port;
         oListener.Stop();
         TcpChannel oChannel;
-        var oServer = SALicServer.Open(nPort, false, 2, out oChannel);
+        var oServer = SALicServer.Open(nPort, bStandalone, 2, out oChannel);
         try
         {
-            var oLic = (ILicInterface)Activator.GetObject(typeof(ILicInterface), "tcp://127.0.0.1:" + nPort + "/SALicInterface");
-            Guid oBoot;
-            SALicSrvException oError;
-            Assert.Equal(0L, Connect(oLic, Machine, out oBoot, out oError));
-            Assert.Null(oError);
-            Assert.Equal(oBoot, oLic.Ping());
+            oClient("tcp://127.0.0.1:" + nPort + "/SALicInterface");
         }
         finally
         {
             SALicServer.Close(oServer, oChannel);
         }
+    }
+
+    // 047a: the start serves SALicInterface on 127.0.0.1; a remoting client connects and pings.
+    [Fact]
+    public void Start_ServesOnLoopback_ClientConnectsAndPings()
+    {
+        Served(false, strUrl =>
+        {
+            var oLic = (ILicInterface)Activator.GetObject(typeof(ILicInterface), strUrl);
+            Guid oBoot;
+            SALicSrvException oError;
+            Assert.Equal(0L, Connect(oLic, Machine, out oBoot, out oError));
+            Assert.Null(oError);
+            Assert.Equal(oBoot, oLic.Ping());
+        });
+    }
+
+    // 047a: over its endpoint a standalone server serves this machine's client (up to the engine's
+    // refusal) and refuses another machine's key with 9003.
+    [Fact]
+    public void Standalone_ServesThisMachineAndRefusesOtherOverEndpoint()
+    {
+        Served(true, strUrl =>
+        {
+            var oLic = (ILicInterface)Activator.GetObject(typeof(ILicInterface), strUrl);
+            Guid oBoot;
+            SALicSrvException oConnectError;
+            Connect(oLic, "other-machine|3", out oBoot, out oConnectError);
+            Assert.Equal(9003, oConnectError.Error);
+            long lKey = Connect(oLic, Machine + "|3", out oBoot, out oConnectError);
+            Assert.Null(oConnectError);
+            Exception oError;
+            Run(oLic, lKey, oBoot, LicOperationEnum.request_feature_license, out oError, 5);
+            Assert.Equal(8010, ((SALicSrvException)oError).Error);
+        });
     }
 
     // 047a: the standalone same-machine rule and the session limit, which needs a licence the engine refuses.
@@ -161,6 +190,26 @@ public class SALServerTests
         Assert.Null(oInfo);
         Assert.Equal(8010, oWcfError.Error);
         oServer.Shutdown();
+    }
+
+    // 047d: the licence info refusal crosses the served endpoint.
+    [Fact]
+    public void LicenseInfo_RefusalOverEndpoint()
+    {
+        Served(false, strUrl =>
+        {
+            Guid oBoot;
+            SALicSrvException oConnectError;
+            long lKey = Connect((ILicInterface)Activator.GetObject(typeof(ILicInterface), strUrl), Machine, out oBoot, out oConnectError);
+            var oLic = (ISALicInterface)Activator.GetObject(typeof(ISALicInterface), strUrl);
+            object oReturn = null;
+            object[] rgoRef = null;
+            SALicenseInfo oInfo = null;
+            SALicSrvExceptionWcf oWcfError = null;
+            oLic.GetLicenseInfo(lKey, oBoot, (int)LicOperationEnum.license_info, new object[] { 5 }, ref oReturn, ref rgoRef, ref oInfo, ref oWcfError);
+            Assert.Null(oInfo);
+            Assert.Equal(8010, oWcfError.Error);
+        });
     }
 
     class FlushCountingEngine : CLicInterfaceImpClass

@@ -397,7 +397,7 @@ namespace Galtarix.SAL.Server
                         // Host entry lookup can fail without DNS; the plain host name is then
                         // used. A standalone server accepts only sessions from its own machine and
                         // refuses others with 9003.
-                        localHost = System.Net.Dns.GetHostEntry("").HostName;
+                        localHost = System.Net.Dns.GetHostEntry(System.Net.Dns.GetHostName()).HostName;
                     }
                     catch (Exception)
                     {
