@@ -28,15 +28,26 @@ namespace Galtarix.DBCopy
             XElement oRoot = ExportTable(oDatabase, "UserProfiles", "Profile", strXmlFile);
             foreach (XElement oProfile in oRoot.Elements())
                 ProfileNames(oProfile).Add((string)oProfile.Attribute("Name"));
+            for (KdoRecordset oRows = oDatabase.OpenRecordset("SELECT g.Name AS GroupName, u.Name AS UserName FROM ProfileMember m JOIN Profile g ON g.ProfilePrimaryKey = m.GroupKey JOIN Profile u ON u.ProfilePrimaryKey = m.UserKey"); !oRows.EOF; oRows.MoveNext())
+                oRoot.Add(new XElement("ProfileMember", new XAttribute("Group", oRows.get_FieldValueString("GroupName")), new XAttribute("User", oRows.get_FieldValueString("UserName"))));
+            XmlFile.Save(oRoot, strXmlFile, null);
         }
 
-        /// <summary>Adds the profiles of the file that the database lacks (by name); existing ones are kept under CreateNewIfNotExist, else replaced.</summary>
+        /// <summary>Adds the profiles of the file that the database lacks (by name); existing ones are kept under CreateNewIfNotExist, else replaced. The group memberships of the profiles written go with them.</summary>
         public void ImportUserProfilesFromXml(IKdoDatabase oDatabase, string strXmlFile)
         {
             UserProfileNames.Clear();
             GroupProfileNames.Clear();
             foreach (XElement oProfile in ImportTable(oDatabase, "Profile", "ProfilePrimaryKey", strXmlFile))
                 ProfileNames(oProfile).Add((string)oProfile.Attribute("Name"));
+            var oWritten = new HashSet<string>(UserProfileNames.Concat(GroupProfileNames), StringComparer.OrdinalIgnoreCase);
+            foreach (XElement oMember in XmlFile.Load(strXmlFile).Root.Elements("ProfileMember").Where(m => oWritten.Contains((string)m.Attribute("Group")) || oWritten.Contains((string)m.Attribute("User"))))
+            {
+                KdoCommand oCommand = oDatabase.GetNewCommand("INSERT OR IGNORE INTO ProfileMember (GroupKey, UserKey) SELECT g.ProfilePrimaryKey, u.ProfilePrimaryKey FROM Profile g, Profile u WHERE g.Name = @Group AND g.IsGroup = 1 AND u.Name = @User AND u.IsGroup = 0", CommandType.kdoCmdSQLText);
+                oCommand.AddParameter("Group", (string)oMember.Attribute("Group"), 255);
+                oCommand.AddParameter("User", (string)oMember.Attribute("User"), 255);
+                oCommand.Execute(false);
+            }
         }
 
         public void ExportAcisSiteProfilesToXml(IKdoDatabase oDatabase, string strXmlFile)
@@ -44,7 +55,7 @@ namespace Galtarix.DBCopy
             ExportTable(oDatabase, "KCNSSiteProfiles", "RSProfile", strXmlFile);
         }
 
-        /// <summary>Site profiles of the file under TransferMode: a profile the database holds (by name) is kept (CreateNewIfNotExist) or replaced.</summary>
+        /// <summary>Site profiles of the file under TransferMode: a profile the database holds (by name) is kept (CreateNewIfNotExist) or replaced under its key.</summary>
         public void ImportAcisSiteProfilesFromXml(IKdoDatabase oDatabase, string strXmlFile)
         {
             ImportTable(oDatabase, "RSProfile", "RSProfileID", strXmlFile);
@@ -79,15 +90,18 @@ namespace Galtarix.DBCopy
             foreach (XElement oRow in XmlFile.Load(strXmlFile).Root.Elements(strTable))
             {
                 string strName = (string)oRow.Attribute("Name");
-                bool bExists = !DbXmlConverter.Select(oDatabase, strTable, "Name", strName).EOF;
+                KdoRecordset oExisting = DbXmlConverter.Select(oDatabase, strTable, "Name", strName);
+                bool bExists = !oExisting.EOF;
                 if (bExists && TransferMode == DbXmlConverter.DorvolinAcTransferModes.CreateNewIfNotExist)
                 {
                     SendWarning(strTable + " " + strName + " exists and is left as it is.");
                     continue;
                 }
+                var oValues = oRow.Attributes().Where(a => a.Name.LocalName != strKey).ToDictionary(a => a.Name.LocalName, a => (object)a.Value);
+                if (bExists) oValues[strKey] = oExisting.get_FieldValue(strKey);
                 if (bExists) DbXmlConverter.Delete(oDatabase, strTable, "Name", strName);
                 SendStatus(strTable + ": " + strName);
-                DbXmlConverter.Insert(oDatabase, strTable, oRow.Attributes().Where(a => a.Name.LocalName != strKey).ToDictionary(a => a.Name.LocalName, a => (object)a.Value));
+                DbXmlConverter.Insert(oDatabase, strTable, oValues);
                 oWritten.Add(oRow);
             }
             return oWritten;

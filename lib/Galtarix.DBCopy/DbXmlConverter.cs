@@ -173,18 +173,12 @@ namespace Galtarix.DBCopy
         {
             var oText = new System.Text.StringBuilder();
             oText.AppendLine("<!ELEMENT Admin (" + Map.Root + ")*>");
-            foreach (AcMap.Table oTable in Map.RootTable.All())
+            foreach (var oTables in Map.RootTable.All().GroupBy(t => t.Name))
             {
-                var oElements = oTable.Children.Select(c => c.Name).Concat(oTable.Refs.Select(r => r.Table)).Distinct().ToList();
-                oText.AppendLine("<!ELEMENT " + oTable.Name + (oElements.Count == 0 ? " EMPTY>" : " (" + string.Join(" | ", oElements) + ")*>"));
-                foreach (string strColumn in Columns(oDatabase, oTable.Name))
-                    oText.AppendLine("<!ATTLIST " + oTable.Name + " " + strColumn + " CDATA #IMPLIED>");
-            }
-            foreach (var oRef in Map.RootTable.All().SelectMany(t => t.Refs).GroupBy(r => r.Table).Select(g => g.First()))
-            {
-                oText.AppendLine("<!ELEMENT " + oRef.Table + " EMPTY>");
-                foreach (string strColumn in Columns(oDatabase, oRef.Table))
-                    oText.AppendLine("<!ATTLIST " + oRef.Table + " " + strColumn + " CDATA #IMPLIED>");
+                var oElements = oTables.SelectMany(t => t.Children.Select(c => c.Name).Concat(t.Refs.Select(r => r.Table))).Distinct().ToList();
+                oText.AppendLine("<!ELEMENT " + oTables.Key + (oElements.Count == 0 ? " EMPTY>" : " (" + string.Join(" | ", oElements) + ")*>"));
+                foreach (string strColumn in Columns(oDatabase, oTables.Key))
+                    oText.AppendLine("<!ATTLIST " + oTables.Key + " " + strColumn + " CDATA #IMPLIED>");
             }
             File.WriteAllText(strFile, oText.ToString());
         }
@@ -261,7 +255,7 @@ namespace Galtarix.DBCopy
                 object vValue = oRecordset.get_FieldValue(oRef.Column);
                 if (vValue == null || vValue is DBNull) continue;
                 KdoRecordset oShared = Select(oDatabase, oRef.Table, oRef.Key, vValue);
-                if (!oShared.EOF) oElement.Add(RowElement(oRef.Table, oShared));
+                if (!oShared.EOF) oElement.Add(ReadRow(oDatabase, oRef.Shared, oShared));
             }
             if (oTable.Key != null)
             {
@@ -292,14 +286,13 @@ namespace Galtarix.DBCopy
             return vKey;
         }
 
-        /// <summary>The key of the shared row of that name in the database; a row it lacks is added.</summary>
+        /// <summary>The key of the shared row of that name in the database; a row it lacks is added with the rows nested in it.</summary>
         private static object SharedRow(IKdoDatabase oDatabase, AcMap.Reference oRef, XElement oShared)
         {
             string strName = (string)oShared.Attribute(oRef.NameColumn);
             KdoRecordset oRows = Select(oDatabase, oRef.Table, oRef.NameColumn, strName);
             if (!oRows.EOF) return oRows.get_FieldValue(oRef.Key);
-            Insert(oDatabase, oRef.Table, oShared.Attributes().Where(a => a.Name.LocalName != oRef.Key).ToDictionary(a => a.Name.LocalName, a => (object)a.Value));
-            return LastKey(oDatabase, oRef.Table, oRef.Key);
+            return InsertRow(oDatabase, oRef.Shared, oShared, new Dictionary<string, object>());
         }
 
         /// <summary>Deletes the rows that hang on the row with the key, then the row.</summary>
@@ -443,6 +436,13 @@ namespace Galtarix.DBCopy
             public string Table;
             public string Key;
             public string NameColumn;
+            public List<Table> Children = new List<Table>();
+
+            /// <summary>The shared table with the tables whose rows hang on its rows.</summary>
+            public Table Shared
+            {
+                get { return new Table { Name = Table, Key = Key, Children = Children }; }
+            }
         }
 
         internal class Table
@@ -455,7 +455,7 @@ namespace Galtarix.DBCopy
 
             public IEnumerable<Table> All()
             {
-                return new[] { this }.Concat(Children.SelectMany(c => c.All()));
+                return new[] { this }.Concat(Children.Concat(Refs.Select(r => r.Shared)).SelectMany(c => c.All()));
             }
         }
 
@@ -478,7 +478,7 @@ namespace Galtarix.DBCopy
                 Key = (string)oTable.Attribute("Key"),
                 Parent = (string)oTable.Attribute("Parent"),
                 Children = oTable.Elements("Table").Select(Read).ToList(),
-                Refs = oTable.Elements("Ref").Select(r => new Reference { Column = (string)r.Attribute("Column"), Table = (string)r.Attribute("Table"), Key = (string)r.Attribute("Key"), NameColumn = (string)r.Attribute("Name") }).ToList()
+                Refs = oTable.Elements("Ref").Select(r => new Reference { Column = (string)r.Attribute("Column"), Table = (string)r.Attribute("Table"), Key = (string)r.Attribute("Key"), NameColumn = (string)r.Attribute("Name"), Children = r.Elements("Table").Select(Read).ToList() }).ToList()
             };
         }
     }

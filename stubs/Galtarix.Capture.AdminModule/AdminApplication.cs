@@ -1,13 +1,15 @@
 // Stand-in for the administration module's .NET automation API as a command-line tool drives
 // it: the login, the application with its batch classes, export and import of batch class
 // packages (handed on to part 024's Work, as the administration module does), publishing and
-// the assignment of users, groups and remote-site profiles. Works on the site's database.
+// the assignment of users, groups and remote-site profiles. Works on the site's database; the
+// login checks the user through the site's user profiles (Galtarix.PFCapture) when they are on.
 using System;
 using System.Collections;
 using System.Collections.Generic;
 using System.IO;
 using Galtarix.Collection;
 using Galtarix.IKdoLib;
+using Galtarix.PFCapture;
 using ImportExport = Galtarix.AscentCapture.ImportExport;
 
 namespace Galtarix.Capture.AdminModule.InteropServices
@@ -26,7 +28,7 @@ namespace Galtarix.Capture.AdminModule.InteropServices
         DorvolinApiKCNSPIMPReplace
     }
 
-    /// <summary>A session of the administration module. The plain site has no user security: Login opens the site's database.</summary>
+    /// <summary>A session of the administration module. Login opens the site's database; with user profiles enabled the user must log in with the Administration right.</summary>
     public class AdminLogin : IDisposable
     {
         private KdoDatabase m_oDatabase;
@@ -35,6 +37,14 @@ namespace Galtarix.Capture.AdminModule.InteropServices
 
         public void Login(string strUserName, string strPassword)
         {
+            using (var oProfiles = new ProfileCapture())
+            {
+                oProfiles.InitProfileCapture();
+                if (!oProfiles.ValidateUser(false, strUserName, strPassword))
+                    throw new UnauthorizedAccessException("The user ID or password is not valid.");
+                if (!oProfiles.HasRight(ProfileCapture.TableType.RightsTable, "1"))
+                    throw new UnauthorizedAccessException("The user has no administration right.");
+            }
             m_oDatabase = new KdoDatabaseClass();
             m_oDatabase.Open();
             ActiveApplication = new Application(m_oDatabase);
@@ -176,7 +186,8 @@ namespace Galtarix.Capture.AdminModule.InteropServices
 
         /// <summary>
         /// Checks the batch class (an image folder is needed; a class without document classes
-        /// is a warning) and, without errors, adds a published batch class made from it.
+        /// is a warning) and, without errors, adds a published batch class made from it, stamped with the time,
+        /// and writes it as 024 exports a published class: PubTypes/&lt;ID as 8 hex digits&gt;.pub/&lt;same&gt;.xml.
         /// </summary>
         public void Publish()
         {
@@ -187,7 +198,17 @@ namespace Galtarix.Capture.AdminModule.InteropServices
             if (Value("SELECT COUNT(*) FROM BatchDef_DocDef WHERE BatchDefID = @ID") == "0")
                 oWarnings.Add("The batch class has no document classes.", null);
             if (oErrors.Count == 0)
-                Execute("INSERT INTO PublishedBatchDef (BatchDefID, Name) VALUES (@ID, @Name)", "");
+            {
+                Execute("INSERT INTO PublishedBatchDef (BatchDefID, Name, LastPublished) VALUES (@ID, @Name, datetime('now'))", "");
+                using (var oWork = new ImportExport.Work())
+                {
+                    oWork.SetDatabase(m_oDatabase);
+                    oWork.SourceDirectory = Path.Combine(oWork.ServerPath, "PubTypes");
+                    oWork.DestinationDirectory = Path.Combine(oWork.SourceDirectory, m_nID.ToString("X8") + ".pub");
+                    oWork.DestFile = Path.Combine(oWork.DestinationDirectory, m_nID.ToString("X8") + ".xml");
+                    oWork.XmlExportBatchClass(0, int.Parse(Value("SELECT MAX(PubBatchDefID) FROM PublishedBatchDef WHERE BatchDefID = @ID")));
+                }
+            }
             PublishStatus = oErrors.Count == 0;
             PublishWarnings = oWarnings;
             PublishErrors = oErrors;

@@ -100,6 +100,39 @@ public class MigrationUtilTests
         db.Close();
     }
 
+    // 048a, b: into a new site, -userprofile brings a group with its members; -kcns:Replace keeps a site profile's batch class links.
+    [Fact]
+    public void ImportKeepsGroupMembersAndTheLinksOfAReplacedSiteProfile()
+    {
+        KdoDatabase db = NewSite();
+        Sql(db, "INSERT INTO Profile (ProfilePrimaryKey, IsGroup, UserID, Name) VALUES (10, 0, 'jane', 'jane'), (11, 1, 'Reviewers', 'Reviewers')");
+        Sql(db, "INSERT INTO ProfileMember (GroupKey, UserKey) VALUES (11, 10)");
+        Sql(db, "INSERT INTO RSProfile (Name, Description) VALUES ('Branch1', 'exported')");
+        string cab = NewCab();
+        Assert.Contains("Export BatchClass completely", Run("-u:admin", "-p:x", "-e", "-path:" + cab, "-class:Letters", "-userprofile", "-kcns"));
+        db.Close();
+
+        db = NewSite();
+        Sql(db, "INSERT INTO RSProfile (RSProfileID, Name) VALUES (5, 'Branch1')");
+        Sql(db, "INSERT INTO BatchDef_RSProfile (BatchDefID, RSProfileID) VALUES (1, 5)");
+        Assert.Contains("Import batch class completely", Run("-u:admin", "-p:x", "-i", "-path:" + cab, "-userprofile", "-kcns:Replace"));
+        Assert.Equal("Reviewers|jane", Scalar(db, "SELECT g.Name || '|' || u.Name FROM ProfileMember m JOIN Profile g ON g.ProfilePrimaryKey = m.GroupKey JOIN Profile u ON u.ProfilePrimaryKey = m.UserKey"));
+        Assert.Equal("Invoices|Branch1|exported", Scalar(db, "SELECT b.Name || '|' || p.Name || '|' || p.Description FROM BatchDef_RSProfile r JOIN BatchDef b ON b.BatchDefID = r.BatchDefID JOIN RSProfile p ON p.RSProfileID = r.RSProfileID"));
+        db.Close();
+    }
+
+    // 048e: with user profiles on, a wrong user or password is refused before any command.
+    [Fact]
+    public void WrongLoginIsRefusedWhenProfilesAreOn()
+    {
+        KdoDatabase db = NewSite();
+        Sql(db, "UPDATE ProfileSetting SET Value = '1' WHERE Name = 'EnableUserProfiles'");
+        Assert.Contains("Login error: The user ID or password is not valid.", Run("-u:nosuchuser", "-p:wrongpw", "-publish:Letters"));
+        Assert.Equal("0", Scalar(db, "SELECT COUNT(*) FROM PublishedBatchDef"));
+        Assert.Contains("Publishing successful: Letters", Run("-u:Admin", "-p:", "-publish:Letters"));
+        db.Close();
+    }
+
     // 048e: without -p the password is asked for in the terminal and shown masked.
     [Fact]
     public void AsksForThePasswordMasked()

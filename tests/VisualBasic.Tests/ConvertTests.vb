@@ -59,6 +59,19 @@ Public Class ConvertTests
     End Sub
 
     <Fact>
+    Public Sub AClassPublishedByTheMigrationUtilityIsExported()
+        Dim strSite As String = PreviousSite()
+        Using oProcess As Process = Process.Start(New ProcessStartInfo("/usr/bin/mono", """" & Path.Combine(TestSite.RepoRoot, "bin", "Galtarix.MigrationUtil.exe") & """ -publish:Letters") With {.UseShellExecute = False, .RedirectStandardInput = True, .RedirectStandardOutput = True})
+            oProcess.StandardInput.Close()
+            Assert.Contains("Publishing successful: Letters", oProcess.StandardOutput.ReadToEnd())
+            Assert.True(oProcess.WaitForExit(60000))
+        End Using
+        Dim strLog As String = Run(strSite, "/s")
+        Assert.Contains("00000002.pub/00000002.xml.", strLog)
+        Assert.Contains("Conversion completed: successful", strLog)
+    End Sub
+
+    <Fact>
     Public Sub ABatchThatCannotBeOpenedFailsTheRunAndRemovesTheBatchesConvertedBeforeIt()
         Dim strSite As String = PreviousSite()
         File.Delete(Path.Combine(strSite, "BatchDB", "0000001B.MDB"))

@@ -132,6 +132,32 @@ Public Class ImportExportTests
         Assert.Equal("3", Scalar(db, "SELECT COUNT(*) FROM BatchDef"))
     End Sub
 
+    ' 024a, d: a new document class arrives with its index fields, a stored SharePoint field with its stored strings.
+    <Fact>
+    Public Sub ImportBringsIndexFieldsAndStoredFieldStrings()
+        Dim siteA As KdoDatabase = OpenSite()
+        Execute(siteA, "INSERT INTO DocumentDef (DocDefID, Name) VALUES (20, 'Order Form')")
+        Execute(siteA, "INSERT INTO BatchDef_DocDef (BatchDefID, DocDefID) VALUES (2, 20)")
+        Execute(siteA, "INSERT INTO FieldDef (FieldDefID, Name) VALUES (2001, 'OrderNo'), (2002, 'SPTitle')")
+        Execute(siteA, "INSERT INTO IndexField (FieldDefID, DocDefID) VALUES (2001, 20)")
+        Execute(siteA, "INSERT INTO UserFldDef (FieldDefID, BatchDefID) VALUES (2002, 2)")
+        Execute(siteA, "INSERT INTO FieldDefCustomStringStorage VALUES (2002, 'Galtarix.ExternalField.Data', @p0)", "<Field List=""Docs"" />")
+        Dim package As String = Export(siteA, "Letters").DestinationDirectory
+        siteA.Close()
+
+        Dim siteB As KdoDatabase = OpenSite()
+        Dim work As New Work()
+        work.SetDatabase(siteB)
+        work.TransferType = Work.TransferDirection.ImportFromXml
+        work.SourceDirectory = package
+        work.PopFromSrc()
+        work.TransferMode = Work.TransferModes.DuplicateIfExist
+        work.ImportExportBatchClassData = True
+        work.Transfer()
+        Assert.Equal("OrderNo", Scalar(siteB, "SELECT f.Name FROM IndexField i JOIN FieldDef f ON f.FieldDefID = i.FieldDefID JOIN DocumentDef d ON d.DocDefID = i.DocDefID WHERE d.Name = 'Order Form'"))
+        Assert.Equal("<Field List=""Docs"" />", Scalar(siteB, "SELECT s.Value FROM FieldDefCustomStringStorage s JOIN FieldDef f ON f.FieldDefID = s.FieldDefID WHERE f.Name = 'SPTitle' AND s.Name = 'Galtarix.ExternalField.Data'"))
+    End Sub
+
     ' 024e: a package holding an old admin.mdb offers its classes above release 2 and imports them.
     <Fact>
     Public Sub OldAdminDatabaseOffersAndImportsItsNewerClasses()
