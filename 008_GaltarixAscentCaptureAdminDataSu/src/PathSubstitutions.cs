@@ -263,7 +263,7 @@ namespace Galtarix.AscentCapture.AdminDataSubstitution
             xmlStylesheet.LoadXml(acConfig.Read());
 
             // Rules with an empty Old or New attribute are ignored, both here and, because the
-            // same node set feeds the XSLT, in the generated transform.
+            // XSLT selects the same node set, in the generated transform.
             XmlNodeList oReplaceNodes = xmlStylesheet.SelectNodes("/ACConfig/AdminDataSubstitution/Replace[@Old != '' and @New != '']");
 
             foreach (XmlNode node in oReplaceNodes)
@@ -328,7 +328,7 @@ namespace Galtarix.AscentCapture.AdminDataSubstitution
                       </xsl:element>
                     </xsl:element>
                   </xsl:element>
-                  <xsl:apply-templates select=""ACConfig/AdminDataSubstitution/Replace""/>
+                  <xsl:apply-templates select=""ACConfig/AdminDataSubstitution/Replace[@Old != '' and @New != '']""/>
                 </xsl:element>
               </xsl:template>
               <xsl:template match=""Replace"">

@@ -17,6 +17,7 @@ Public Class frmAscent
     Private m_oImp As CImp
     Private m_bGui As Boolean
     Private m_nBatch As Integer
+    Private m_bCancelled As Boolean
 
     Private lblBatch As Label
     Private lblDocument As Label
@@ -109,6 +110,7 @@ Public Class frmAscent
     ''' Stops the run: the processor suspends at its next event and polling stops.
     ''' </summary>
     Public Sub RequestCancel()
+        m_bCancelled = True
         StopTimer()
         m_oImp.Cancel()
     End Sub
@@ -147,7 +149,7 @@ Public Class frmAscent
 
     Private Sub tmrPoll_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles tmrPoll.Tick
         ProcessBatches()
-        StartTimer()
+        If Not m_bCancelled Then StartTimer()
     End Sub
 
     Private Sub btnCancel_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnCancel.Click

@@ -234,7 +234,7 @@ namespace KCRestartProcessManager
                                             nInUse++;
                                             Process oIntProc = oProcessInfo.GetProcess();
                                             string strName = oIntProc.MainWindowTitle;
-                                            if (string.IsNullOrEmpty(strName))
+                                            if (string.IsNullOrEmpty(strName) || strName == "null")
                                             {
                                                 strName = oIntProc.ProcessName;
                                             }
@@ -762,7 +762,7 @@ namespace KCRestartProcessManager
                             {
                                 Process oRetryProcess = oProcInfo.GetProcess();
                                 string strName = oRetryProcess.MainWindowTitle;
-                                if (string.IsNullOrEmpty(strName))
+                                if (string.IsNullOrEmpty(strName) || strName == "null")
                                 {
                                     strName = oRetryProcess.ProcessName;
                                 }

@@ -1,5 +1,6 @@
 // Host side of parts 005 (assembly registration), 025 (script generation), 034 (parameters) and 052 (code names).
 using System;
+using System.IO;
 using Galtarix.IObroVia;
 using Galtarix.RENLETEC.ACRegAsm;
 using Galtarix.Samples.SmpleOcx;
@@ -25,7 +26,8 @@ namespace CaptureHost
         static int Macro(string[] args)
         {
             var builder = new ScriptGenerator.MacroBuilder { TemplatePrefix = "tmpl" };
-            builder.AddEntry(args[1], args[2], short.Parse(args[3]), "", args[4]);
+            builder.AddEntry(WindowsPath(args[1]), args[2], short.Parse(args[3]), "", args[4]);
+            builder.MacroDirectory = WindowsPath(args[0]);
             bool overwrite = true;
             short status = builder.GenerateMacro(ref overwrite);
             Console.WriteLine("status " + status);
@@ -35,7 +37,7 @@ namespace CaptureHost
         [Command("script", "<script file> <script name> (<field name> <sql type> <derived name>)...: generate a script")]
         static int Script(string[] args)
         {
-            var builder = new ScriptGenerator.ScriptBuilder { ScriptDirectory = args[0], TemplatePrefix = "tmpl" };
+            var builder = new ScriptGenerator.ScriptBuilder { ScriptDirectory = WindowsPath(args[0]), TemplatePrefix = "tmpl" };
             for (int i = 2; i + 2 < args.Length; i += 3)
                 builder.AddEntry("", args[i], short.Parse(args[i + 1]), args[i + 2], args[1]);
             bool overwrite = true;
@@ -43,6 +45,9 @@ namespace CaptureHost
             Console.WriteLine("status " + status);
             return status;
         }
+
+        // 025 takes paths in Windows form, as the administration module hands them (MONO_IOMAP maps them back).
+        static string WindowsPath(string path) => Path.GetFullPath(path).Replace('/', '\\');
 
         [Command("parameter", "<name> <string value> <length>: a DorvolinParameter as text")]
         static int Parameter(string[] args)

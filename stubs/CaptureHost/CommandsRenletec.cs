@@ -3,6 +3,7 @@
 using System;
 using System.Diagnostics;
 using System.IO;
+using System.Linq;
 using Galtarix.ACConfiguration;
 using Galtarix.IDorvolinVariables;
 using Galtarix.Installation;
@@ -57,7 +58,7 @@ namespace CaptureHost
         {
             bool bProgress = args.Length > 0 && args[0] == "--progress";
             int nFirst = bProgress ? 1 : 0;
-            string strArgs = string.Join(" ", args, nFirst + 1, args.Length - nFirst - 1);
+            string strArgs = string.Join(" ", args.Skip(nFirst + 1).Select(a => a.Contains(" ") ? "\"" + a + "\"" : a));
             using (AppLauncher oLauncher = new AppLauncher())
             {
                 oLauncher.Message = "Running " + args[nFirst];

@@ -240,7 +240,8 @@ namespace Galtarix.Capture.CaptureModule.InteropServices
         {
             try
             {
-                using (Image image = Image.FromFile(fileName))
+                using (Stream stream = File.OpenRead(fileName))
+                using (Image image = Image.FromStream(stream))
                 {
                     return image.GetFrameCount(FrameDimension.Page);
                 }

@@ -126,6 +126,7 @@ public class AdminDataSubstitutionTests
         File.WriteAllText(Path.Combine(site, "Config", "ACConfig.xml"), "<ACConfig><AdminDataSubstitution><Replace Old=\"DSN=OldDb\" New=\"\"/></AdminDataSubstitution></ACConfig>");
         var substitutions = new Galtarix.AscentCapture.AdminDataSubstitution.PathSubstitutions();
         Assert.False(substitutions.HasSubstitution());
+        Assert.Equal(@"<Db Connection=""DSN=OldDb"" />", substitutions.XmlSubstitution(@"<Db Connection=""DSN=OldDb""/>"));
         var db = OpenSiteDatabase();
         substitutions.DoSubstitutions(db, 1);
         Assert.Equal("DSN=OldDb", Value(db, "SELECT ConnectString FROM ReleaseSetup WHERE RelSetupID = @id", 2));

@@ -61,7 +61,7 @@ public class KCRestartProcessManagerTests
         }
     }
 
-    // 040c: a running program of the target is reported in use (exit code 1, its name in the error log).
+    // 040c: a running program of the target is reported in use (exit code 1, its process name in the error log).
     [Fact]
     public void InUseListsProgramRunningTheTarget()
     {
@@ -73,7 +73,7 @@ public class KCRestartProcessManagerTests
             {
                 Thread.Sleep(1000);
                 Assert.Equal(1, Run("/InUse", "/ErrorLog:" + strErrorLog, "/Target:" + s_strHost));
-                Assert.NotEmpty(File.ReadAllLines(strErrorLog));
+                Assert.Contains(oProgram.ProcessName, File.ReadAllText(strErrorLog));
             }
             finally
             {

@@ -27,6 +27,20 @@ Public Class ACXMLAISTests
         File.WriteAllText(Path.Combine(m_strRoot, "Poll", strFile), "<ImportSession UserID=""admin"" " & strRootAttributes & "><Batches>" & strBatches & "</Batches></ImportSession>")
     End Sub
 
+    ''' <summary>Writes a TIFF of two 1x1 pages byte by byte (libgdiplus saves no multi-page TIFF).</summary>
+    Private Shared Sub WriteTwoPageTiff(ByVal strFile As String)
+        Using oWriter As New BinaryWriter(File.Create(strFile))
+            oWriter.Write(&H2A4949) : oWriter.Write(8)
+            For Each nIfd As Integer In {8, 99}
+                oWriter.Write(CShort(7))
+                For Each nEntry As Integer() In {({256, 1}), ({257, 1}), ({259, 1}), ({262, 0}), ({273, nIfd + 90}), ({278, 1}), ({279, 1})}
+                    oWriter.Write(CShort(nEntry(0))) : oWriter.Write(CShort(4)) : oWriter.Write(1) : oWriter.Write(nEntry(1))
+                Next
+                oWriter.Write(If(nIfd = 8, 99, 0)) : oWriter.Write(CByte(0))
+            Next
+        End Using
+    End Sub
+
     Private Function Saved(ByVal strFolder As String, ByVal strFile As String) As XmlDocument
         Dim oXml As New XmlDocument
         oXml.Load(Path.Combine(m_strRoot, strFolder, strFile))
@@ -42,6 +56,7 @@ Public Class ACXMLAISTests
 
     <Fact>
     Public Sub ImportsDocumentsAndLoosePagesIntoABatchAndMovesTheDescriptionToSuccess()
+        WriteTwoPageTiff(Path.Combine(m_strRoot, "Poll", "img", "c.tif"))
         Describe("one.xml", DocumentAndLoosePage)
         Using oProcessor As clsXMLFileProcessor = NewProcessor()
             Assert.True(oProcessor.DoProcessFiles())
@@ -56,7 +71,7 @@ Public Class ACXMLAISTests
         Assert.Equal("42", oDocument.IndexFields("Number"))
         Assert.Equal({"a.tif", "b.tif"}, oDocument.Pages.Cast(Of IPage).Select(Function(p) Path.GetFileName(p.ImportFileName)))
         Assert.Equal("scan-a.tif", oDocument.Pages(1).OriginalFileName)
-        Assert.Equal("c.tif", Path.GetFileName(oBatch.LoosePages(1).ImportFileName))
+        Assert.Equal({"c.tif", "c.tif"}, oBatch.LoosePages.Cast(Of IPage).Select(Function(p) Path.GetFileName(p.ImportFileName)))
         Assert.Equal("1", Saved("Success", "one.xml").SelectSingleNode("//Batch/@Processed").Value)
         Assert.Empty(Directory.GetFiles(Path.Combine(m_strRoot, "Poll")))
         Assert.Contains("2015  one.xml moved to", File.ReadAllText(LogTraceListener.LogFileName))

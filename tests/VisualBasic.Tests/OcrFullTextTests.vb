@@ -1,17 +1,19 @@
 Imports System.ComponentModel
 Imports System.IO
+Imports System.Text.RegularExpressions
 Imports System.Xml.Linq
 Imports Galtarix.OcrFullText
 Imports Galtarix.UnattendedModules
 Imports Xunit
 
 Public Class OcrFullTextTests
-    ''' <summary>Runs bin/Galtarix.OcrFullText.exe as run.sh does and returns what it printed.</summary>
-    Private Shared Function Run(ByVal strArguments As String, Optional ByVal strPath As String = Nothing) As String
+    ''' <summary>Runs bin/Galtarix.OcrFullText.exe as run.sh does and returns what it printed; a run still going after nSeconds is ended.</summary>
+    Private Shared Function Run(ByVal strArguments As String, Optional ByVal strPath As String = Nothing, Optional ByVal nSeconds As Integer = 0) As String
         Dim oStart As New ProcessStartInfo("/usr/bin/mono", """" & Path.Combine(TestSite.RepoRoot, "bin", "Galtarix.OcrFullText.exe") & """ " & strArguments) With {
             .UseShellExecute = False, .RedirectStandardOutput = True}
         If strPath IsNot Nothing Then oStart.EnvironmentVariables("PATH") = strPath
         Using oProcess As Process = Process.Start(oStart)
+            If nSeconds > 0 AndAlso Not oProcess.WaitForExit(nSeconds * 1000) Then oProcess.Kill()
             Dim strOutput As String = oProcess.StandardOutput.ReadToEnd()
             Assert.True(oProcess.WaitForExit(120000))
             Return strOutput
@@ -46,6 +48,11 @@ Public Class OcrFullTextTests
         Assert.Contains("The OCR engine tesseract could not start", strOutput)
         Assert.DoesNotContain("Notes 0513", strOutput)
         Assert.Equal("Ready,Ready", States(strSite))
+
+        ' With /gui the final error stops polling too: the batch is not opened again.
+        strOutput = Run("/gui /poll:1", "/nonexistent", 8)
+        Assert.Contains("The OCR engine tesseract could not start", strOutput)
+        Assert.Equal(1, Regex.Matches(strOutput, "Batch opened").Count)
     End Sub
 
     <Fact>

@@ -39,4 +39,15 @@ Public Class ScriptGeneratorTests
         Assert.Equal(0, builder.RemoveScriptFile(dir & "\Script.sbl"))
         Assert.Equal(3, builder.RemoveScriptFile(dir & "\Script.sbl"))
     End Sub
+
+    ' 025a-b through the host's macro and script with plain paths: the macro from the template folder given.
+    <Fact>
+    Public Sub HostCommandsTakePlainPaths()
+        Dim dir As String = MakeTemplates().Replace("\", "/")
+        Dim output As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())).FullName
+        Assert.Equal(0, CaptureHost.Program.Main({"macro", dir, output & "/Amount.sbl", "Total", "4", "CheckTotal"}))
+        Assert.StartsWith("Sub CheckTotal(_DORVOLIN_Total As String)", File.ReadAllText(output & "/Amount.sbl"))
+        Assert.Equal(0, CaptureHost.Program.Main({"script", dir & "/Script.sbl", "MyScript", "Total", "4", "Net"}))
+        Assert.StartsWith("' Script MyScript", File.ReadAllText(dir & "/Script.sbl"))
+    End Sub
 End Class
