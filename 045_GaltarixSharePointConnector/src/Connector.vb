@@ -110,9 +110,10 @@ Public Class Connector
     End Function
 
     ''' <summary>
-    ''' The binding of the web services, set in code since a plug-in has no configuration file of its own.
+    ''' The binding of the web services, set in code since a plug-in has no configuration file of its own; its
+    ''' request channel sends the sign-in's cookies and raises SharePoint's faults (RequestBindingElement).
     ''' </summary>
-    Private Function GetBinding(ByVal url As Uri) As BasicHttpBinding
+    Private Function GetBinding(ByVal url As Uri) As Channels.Binding
         Dim binding As New BasicHttpBinding(If(url.Scheme = Uri.UriSchemeHttps, BasicHttpSecurityMode.Transport, BasicHttpSecurityMode.TransportCredentialOnly))
         ' Without an account (no logged-on user name to hand over) there is nothing to authenticate with.
         If String.IsNullOrEmpty(Credentials().UserName) Then
@@ -126,7 +127,9 @@ Public Class Connector
         Dim timeout As TimeSpan = TimeSpan.FromSeconds(_config.RequestTimeoutSeconds)
         binding.SendTimeout = timeout
         binding.ReceiveTimeout = timeout
-        Return binding
+        Dim custom As New Channels.CustomBinding(binding)
+        custom.Elements.Insert(0, New RequestBindingElement(_cookies))
+        Return custom
     End Function
 
     Private Function Configure(Of T As Class)(ByVal client As ClientBase(Of T)) As ClientBase(Of T)
@@ -155,6 +158,12 @@ Public Class Connector
         Dim context As New ClientContext(url)
         context.Credentials = Credentials()
         context.RequestTimeout = CInt(Math.Min(Integer.MaxValue, _config.RequestTimeoutSeconds * 1000))
+        If _cookies IsNot Nothing Then
+            AddHandler context.ExecutingWebRequest, Sub(sender, e)
+                                                        e.WebRequestExecutor.WebRequest.CookieContainer = New CookieContainer()
+                                                        e.WebRequestExecutor.WebRequest.CookieContainer.Add(_cookies)
+                                                    End Sub
+        End If
         Return context
     End Function
 

@@ -33,6 +33,7 @@ namespace CaptureHost
         /// <summary>The library's fields named (display or internal name) by "name=value" arguments, with the values set.</summary>
         static List<IBackendField> SharePointValues(Connector connector, Uri libraryUrl, IEnumerable<string> pairs)
         {
+            if (!pairs.Any()) return new List<IBackendField>();
             var fields = connector.GetLibrary(libraryUrl).Fields;
             return pairs.Select(p =>
             {

@@ -33,6 +33,9 @@ namespace Microsoft.SharePoint.Client
         public Web Web { get; }
         public Site Site { get; }
 
+        /// <summary>Raised with each web request before it is sent (e.g. to give it the cookies of a sign-in).</summary>
+        public event EventHandler<WebRequestEventArgs> ExecutingWebRequest;
+
         public void Load<T>(T clientObject, params Expression<Func<T, object>>[] retrievals) where T : ClientObject
         {
             // The server answers every property of a loaded object, so the retrievals only name what the caller reads.
@@ -70,6 +73,7 @@ namespace Microsoft.SharePoint.Client
             req.Method = method;
             req.Timeout = RequestTimeout;
             req.Credentials = Credentials;
+            ExecutingWebRequest?.Invoke(this, new WebRequestEventArgs(req));
             if (body != null)
             {
                 req.ContentType = contentType;
@@ -86,6 +90,7 @@ namespace Microsoft.SharePoint.Client
             var req = (HttpWebRequest)WebRequest.Create(url);
             req.Credentials = Credentials;
             req.Timeout = RequestTimeout;
+            ExecutingWebRequest?.Invoke(this, new WebRequestEventArgs(req));
             using (var resp = req.GetResponse())
             using (var s = resp.GetResponseStream())
             using (var m = new MemoryStream()) { s.CopyTo(m); return m.ToArray(); }
@@ -104,6 +109,18 @@ namespace Microsoft.SharePoint.Client
         internal string RefId;
         internal abstract XElement Path();
         internal virtual void Fill(XElement e) { }
+    }
+
+    public class WebRequestEventArgs : EventArgs
+    {
+        public WebRequestEventArgs(HttpWebRequest request) { WebRequestExecutor = new WebRequestExecutor(request); }
+        public WebRequestExecutor WebRequestExecutor { get; }
+    }
+
+    public class WebRequestExecutor
+    {
+        internal WebRequestExecutor(HttpWebRequest request) { WebRequest = request; }
+        public HttpWebRequest WebRequest { get; }
     }
 
     public class ServerException : Exception

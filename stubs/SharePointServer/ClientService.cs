@@ -14,6 +14,7 @@ namespace SharePointServer
         static readonly XNamespace Sp = SiteModel.Sp;
         const int AlreadyExists = unchecked((int)0x8107090D);
         const int NotFound = unchecked((int)0x80070002);
+        const int PathNotFound = unchecked((int)0x80070003);
 
         class ServerError : Exception
         {
@@ -61,10 +62,13 @@ namespace SharePointServer
                         var fileRef = SiteModel.Join(SiteModel.ListPath(list), leaf);
                         if (SiteModel.Items(list).Any(i => SiteModel.Same(SiteModel.FileRef(i), fileRef)))
                             throw new ServerError("A file or folder with the name " + fileRef + " already exists.", AlreadyExists);
-                        var item = SiteModel.NewItem(list);
                         var parts = SiteModel.Split(fileRef);
+                        var dir = string.Join("/", parts.Take(parts.Length - 1));
+                        if (!SiteModel.Same(dir, SiteModel.ListPath(list)) && !SiteModel.Items(list).Any(i => (string)i.Attribute("FSObjType") == "1" && SiteModel.Same(SiteModel.FileRef(i), dir)))
+                            throw new ServerError("The system cannot find the path specified.", PathNotFound);
+                        var item = SiteModel.NewItem(list);
                         item.Add(new XAttribute("FSObjType", (string)action.Attribute("objectType") == "1" ? "1" : "0"), new XAttribute("FileLeafRef", parts.Last()),
-                            new XAttribute("FileDirRef", string.Join("/", parts.Take(parts.Length - 1))));
+                            new XAttribute("FileDirRef", dir));
                         SetFields(list, item, action);
                         _new[(string)action.Attribute("ref")] = (list, item);
                         return ItemElement(list, item);

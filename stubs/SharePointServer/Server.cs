@@ -1,5 +1,7 @@
 // Stand-in for a SharePoint server on 127.0.0.1: routes each HTTP request to the SOAP web services, the client
-// object model's endpoint or the files (GET a file, PUT one into a library) of the site model.
+// object model's endpoint or the files (GET a file, PUT one into a library) of the site model. A web marked
+// Claims="true" (and its sub-webs) answers only requests that bring the FedAuth cookie of the sign-in at
+// /_trust/ (a browser's GET of the site is sent there and back); any other request gets 401.
 using System;
 using System.IO;
 using System.Linq;
@@ -14,6 +16,7 @@ namespace SharePointServer
     {
         readonly HttpListener _listener = new HttpListener();
         readonly SiteModel _model;
+        readonly string _token = Guid.NewGuid().ToString("N");
 
         public Server(SiteModel model, int port)
         {
@@ -48,6 +51,20 @@ namespace SharePointServer
                 if (request.HasEntityBody && request.HttpMethod == "POST")
                     using (var r = new StreamReader(request.InputStream, Encoding.UTF8)) body = r.ReadToEnd();
                 var service = path.IndexOf("/_vti_bin/", StringComparison.OrdinalIgnoreCase);
+                if (path == "/_trust/")
+                {
+                    response.AppendCookie(new Cookie("FedAuth", _token, "/"));
+                    response.Redirect(request.QueryString["Source"]);
+                    response.Close();
+                    return;
+                }
+                var site = _model.FindWeb(service >= 0 ? path.Substring(0, service) : path, out var isWeb);
+                if (site.AncestorsAndSelf(SiteModel.Sp + "Web").Any(w => (string)w.Attribute("Claims") == "true") && request.Cookies["FedAuth"]?.Value != _token)
+                {
+                    if (service < 0 && request.HttpMethod == "GET") { response.Redirect(host + "/_trust/?Source=" + Uri.EscapeDataString(request.Url.AbsoluteUri)); response.Close(); }
+                    else Write(response, 401, "text/plain", "Unauthorized");
+                    return;
+                }
                 if (service >= 0 && path.EndsWith("/client.svc/ProcessQuery", StringComparison.OrdinalIgnoreCase))
                     Write(response, 200, "text/xml", new ClientService(_model).Handle(body));
                 else if (service >= 0)
@@ -63,7 +80,7 @@ namespace SharePointServer
                 {
                     byte[] content;
                     lock (_model.Lock) content = _model.ReadFile(path);
-                    if (content == null) { Write(response, 404, "text/plain", "Not found"); return; }
+                    if (content == null) { Write(response, isWeb ? 200 : 404, "text/plain", isWeb ? "" : "Not found"); return; }
                     response.ContentType = "application/octet-stream";
                     response.OutputStream.Write(content, 0, content.Length);
                     response.Close();

@@ -77,6 +77,27 @@ Public Class SharePointConnectorTests
     End Sub
 
     <Fact>
+    Public Sub AClaimsSiteAnswersOnlyRequestsWithTheSignInsCookies()
+        _model.RootWeb.SetAttributeValue("Claims", "true")
+        Dim site As New Uri(_server.Url & "/")
+        Dim signedIn As New Connector()
+        Assert.Throws(Of UnauthorizedException)(Sub() signedIn.Connect(Nothing, Nothing, site, Nothing, True, Nothing, Nothing, True))
+        ' As 046 and 016 sign in: the web sign-in's cookies handed to Connect.
+        signedIn.Connect(Nothing, Nothing, site, Nothing, False, "Claim", New Galtarix.SharePoint.Connector.UI.Login().ClaimsBasedWebLogin(site), True)
+        Dim invoiceSet = signedIn.GetFolderContentTypes(Documents).First(Function(c) c.Name = "Invoice Set")
+        signedIn.CreateDocumentSet(Documents, Documents, "", "Set D", invoiceSet.Id, New List(Of IBackendField))
+        Assert.Equal(IBackendContainer.TypeEnum.DocumentSet, signedIn.GetFolder(site, "Documents", "Set D").ContainerType)
+    End Sub
+
+    <Fact>
+    Public Sub ServerFaultsReachTheConnectorsHandlers()
+        Dim nowhere As New Uri(_server.Url & "/Nowhere")
+        Assert.Throws(Of ContainerNotFoundException)(Sub() _connector.CreateFolder(nowhere, nowhere, "", "X", Nothing, New List(Of IBackendField)))
+        Assert.Throws(Of ContainerNotFoundException)(Sub() _connector.GetFolderContentTypes(nowhere))
+        Assert.Throws(Of InvalidContentTypeException)(Sub() _connector.GetContentTypeFields(Documents, New BackendContentType("Bogus", "0x0101FF")))
+    End Sub
+
+    <Fact>
     Public Sub ContentTypesCarryTheirFieldsAndDocumentSetsTheirAllowedTypes()
         Dim invoiceSet = _connector.GetFolderContentTypes(Documents).First(Function(c) c.Name = "Invoice Set")
         _connector.GetContentTypeFields(Documents, invoiceSet)
@@ -123,6 +144,13 @@ Public Class SharePointConnectorTests
         Dim invoiceSet = _connector.GetFolderContentTypes(Documents).First(Function(c) c.Name = "Invoice Set")
         Assert.ThrowsAny(Of Exception)(Sub() _connector.CreateDocumentSet(Documents, Documents, "", "Set C", invoiceSet.Id, Values()))
         Assert.Null(Item("Shared Documents/Set C"))
+    End Sub
+
+    <Fact>
+    Public Sub ADocumentSetUnderAMissingFolderIsRefused()
+        Dim invoiceSet = _connector.GetFolderContentTypes(Documents).First(Function(c) c.Name = "Invoice Set")
+        Assert.Throws(Of Microsoft.SharePoint.Client.ServerException)(Sub() _connector.CreateDocumentSet(Documents, Documents, "Ghost", "Bundle Five", invoiceSet.Id, Values()))
+        Assert.Null(Item("Shared Documents/Ghost/Bundle Five"))
     End Sub
 
     <Fact>
