@@ -325,6 +325,8 @@ namespace Galtarix.AscentCapture.BatchNotification
 			lock (m_oLockObject)
 			{
 				m_oServiceUtil = oServiceUtil;
+				// Mono keeps each remoting call's HTTP connection open: no per-host limit may hold later calls
+				ServicePointManager.DefaultConnectionLimit = int.MaxValue;
 
 				RegistryKey oAscentCaptureServerRegKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\\Galtarix Image Products\\Ascent Capture Server");
 				if (oAscentCaptureServerRegKey == null)
@@ -868,7 +870,9 @@ namespace Galtarix.AscentCapture.BatchNotification
 				}
 			}
 
-			// Open Channel to allow client side activation.
+			// Open Channel to allow client side activation. Mono keeps each call's HTTP connection open:
+			// no per-host limit may hold later calls.
+			ServicePointManager.DefaultConnectionLimit = int.MaxValue;
 			IChannel oChannel;
 
 			if (m_oChannel == null)

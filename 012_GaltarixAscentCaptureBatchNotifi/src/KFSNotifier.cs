@@ -424,9 +424,9 @@ namespace Galtarix.AscentCapture.BatchNotification {
                         }
                     }
                 }
-                catch (Exception ex) {
+                catch (Exception ex) when (!(ex is ThreadAbortException)) {
                     // Any exception here counts as a send failure, including one from rereading
-                    // the configuration.
+                    // the configuration; not the abort of this thread at process exit.
                     Logit("Exception in dowork: " + ex);
                     TrackFailure();
                 }

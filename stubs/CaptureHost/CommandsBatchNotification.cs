@@ -169,7 +169,7 @@ namespace CaptureHost
             return 0;
         }
 
-        [Command("bns-notify", "PORT PID: hosts 012's service as server; a BatchNotifier enables events for PID, raises Batch Available, gets it, disables")]
+        [Command("bns-notify", "PORT PID [COUNT]: hosts 012's service as server; a BatchNotifier enables events for PID, raises Batch Available COUNT times (each arrives), disables")]
         static int BnsNotify(string[] args)
         {
             InstallService(null, false);
@@ -178,11 +178,15 @@ namespace CaptureHost
             int nPid = int.Parse(args[1]);
             using (var oNotifier = new BatchNotifier())
             {
-                var oArrived = new ManualResetEvent(false);
+                var oArrived = new AutoResetEvent(false);
                 oNotifier.BatchAvailableEventHandler += () => { Console.WriteLine("BatchAvailable"); oArrived.Set(); };
                 oNotifier.EnableBatchNotificationEvents(nPid, 60000);
-                oNotifier.RaiseBatchAvailableEvent(nPid);
-                bool bArrived = oArrived.WaitOne(10000);
+                bool bArrived = true;
+                for (int i = int.Parse(args.Length > 2 ? args[2] : "1"); i > 0 && bArrived; i--)
+                {
+                    oNotifier.RaiseBatchAvailableEvent(nPid);
+                    bArrived = oArrived.WaitOne(10000);
+                }
                 oNotifier.DisableBatchNotificationEvents();
                 Console.WriteLine(bArrived ? "event received" : "no event");
                 oService.Stop();

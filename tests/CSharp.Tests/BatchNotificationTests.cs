@@ -22,33 +22,42 @@ public class BatchNotificationTests
         return nPort;
     }
 
+    static string RunDir() { return Path.Combine(Path.GetTempPath(), "bns-" + Guid.NewGuid().ToString("N")); }
+
     /// <summary>Starts ./run.sh CaptureHost with its own site and registry (one "machine" each).</summary>
-    static Process Host(string strArgs)
+    static Process Host(string strArgs, string strRunDir = null)
     {
         var oInfo = new ProcessStartInfo("sh", Path.Combine(TestSite.RepoRoot, "run.sh") + " CaptureHost " + strArgs)
         { UseShellExecute = false, RedirectStandardOutput = true };
-        oInfo.EnvironmentVariables["RUN_DIR"] = Path.Combine(Path.GetTempPath(), "bns-" + Guid.NewGuid().ToString("N"));
+        oInfo.EnvironmentVariables["RUN_DIR"] = strRunDir ?? RunDir();
         return Process.Start(oInfo);
     }
 
-    // 012a: a workstation host registers with the server host; a Batch Available event raised from
-    // a third station reaches the server, which fans it out to the workstation's process event.
+    /// <summary>Reads a bns-service host's output until it has started its service.</summary>
+    static Process Started(Process oHost)
+    {
+        while (!oHost.StandardOutput.ReadLine().StartsWith("started")) { }
+        return oHost;
+    }
+
+    // 012a: a workstation host registers with the server host; each of five Batch Available events
+    // raised from a third station reaches the server, which fans it out to the workstation's process event.
     [Fact]
     public void ServerFansBatchAvailableOutToRegisteredWorkstation()
     {
         string strPort = FreePort().ToString();
         string strWorkstation = Dns.GetHostAddresses(Dns.GetHostName()).First(a => a.AddressFamily == AddressFamily.InterNetwork).ToString();
-        Process oServer = Host("bns-service " + strPort + " --server-role --bind 127.0.0.2 --seconds 20");
-        Process oStation = Host("bns-service " + strPort + " --server 127.0.0.2 --bind " + strWorkstation + " --pid 4242 --seconds 16");
+        Process oServer = Started(Host("bns-service " + strPort + " --server-role --bind 127.0.0.2 --seconds 30"));
+        Process oStation = Started(Host("bns-service " + strPort + " --server 127.0.0.2 --bind " + strWorkstation + " --pid 4242 --seconds 25"));
         for (int i = 0; i < 5; i++)
         {
-            Thread.Sleep(2000);
+            Thread.Sleep(1000);
             Process oRaise = Host("bns-raise " + strPort + " 4242 127.0.0.2");
             oRaise.WaitForExit();
         }
         string strStation = oStation.StandardOutput.ReadToEnd();
         oServer.WaitForExit();
-        Assert.Contains("BatchAvailable 4242", strStation);
+        Assert.Equal(5, strStation.Split('\n').Count(l => l.StartsWith("BatchAvailable 4242")));
     }
 
     /// <summary>This test process as the server host: the service installed, Init and Start, its channel open.</summary>
@@ -62,7 +71,8 @@ public class BatchNotificationTests
         return strPort;
     });
 
-    // 012b: a capture module's BatchNotifier gets BatchAvailable after it raises the event for its process.
+    // 012b: a capture module's BatchNotifier gets BatchAvailable after each of five raises of the event
+    // for its process (a raise that blocks runs on a pool thread and fails the wait).
     [Fact]
     public void BatchNotifierRaisesAndReceivesBatchAvailable()
     {
@@ -70,11 +80,14 @@ public class BatchNotificationTests
         TestSite.Create();
         using (var oNotifier = new BatchNotifier())
         {
-            var oArrived = new ManualResetEvent(false);
+            var oArrived = new AutoResetEvent(false);
             oNotifier.BatchAvailableEventHandler += () => oArrived.Set();
             oNotifier.EnableBatchNotificationEvents(5151, 60000);
-            oNotifier.RaiseBatchAvailableEvent(5151);
-            Assert.True(oArrived.WaitOne(10000));
+            for (int i = 0; i < 5; i++)
+            {
+                ThreadPool.QueueUserWorkItem(o => oNotifier.RaiseBatchAvailableEvent(5151));
+                Assert.True(oArrived.WaitOne(10000), "raise " + (i + 1));
+            }
             oNotifier.DisableBatchNotificationEvents();
         }
     }
@@ -151,6 +164,26 @@ public class BatchNotificationTests
             Assert.Empty(oServer.Received);
         }
         File.Delete(FailureLog);
+    }
+
+    // 012c: the abort of the notifier's worker thread at each process exit is no failed send: after
+    // three runs that send nothing, the next run's notification still reaches the KFS server.
+    [Fact]
+    public void KfsProcessExitIsNoFailedSend()
+    {
+        string strRunDir = RunDir();
+        Directory.CreateDirectory(Path.Combine(strRunDir, "site", "Config"));
+        File.WriteAllText(Path.Combine(strRunDir, "site", "Config", "ACConfig.xml"),
+            "<ACConfig><KFSNotification><KFSService Host=\"127.0.0.1\" Protocol=\"http\" Port=\"" + FreePort() + "\" Path=\"" + KfsPath + "\" /></KFSNotification></ACConfig>");
+        File.Delete(FailureLog);
+        string strOutput = null;
+        foreach (string strReason in new[] { "None", "None", "None", "BatchReady" })
+        {
+            Process oRun = Host("bns-kfs " + Path.Combine(TestSite.RepoRoot, "stubs", "KfsServer", "SampleNotification.xml") + " " + strReason + " Batch=B42", strRunDir);
+            strOutput = oRun.StandardOutput.ReadToEnd();
+            oRun.WaitForExit();
+        }
+        Assert.Contains("KFS received 1 BatchReady: Batch=B42; Queue=Validation", strOutput);
     }
 
     // 012d: the installer registers the service (disabled) and the server name, runs InstSvc; uninstall undoes both.
