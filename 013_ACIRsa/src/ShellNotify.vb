@@ -1,7 +1,8 @@
 ''' <summary>
 ''' The agent's tray icon. Like a shell notify icon with WM_MOUSEMOVE as its callback message, a
 ''' double click or right click on the icon reaches the owner window as WM_MOUSEMOVE whose lParam
-''' names the mouse message (the form reads it as e.X).
+''' names the mouse message (the form reads it as e.X). The icon goes when the application exits too:
+''' under Mono, Application.Exit raises no FormClosed for the hidden form, where the form deletes it.
 ''' </summary>
 Friend Class ShellNotify
     Private WithEvents m_oNotifyIcon As New NotifyIcon
@@ -12,6 +13,7 @@ Friend Class ShellNotify
         m_oNotifyIcon.Icon = Icon.FromHandle(hIcon)
         m_oNotifyIcon.Text = strTip
         m_oNotifyIcon.Visible = True
+        AddHandler Application.ApplicationExit, Sub() Delete()
     End Sub
 
     Public Sub ModifyToolTip(ByVal strTip As String)

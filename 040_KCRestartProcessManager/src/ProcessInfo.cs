@@ -65,7 +65,7 @@ namespace KCRestartProcessManager
 
     /// <summary>
     /// The program file a process runs. Under Mono a managed program's main module is the runtime
-    /// itself: its program is the first file on its command line (after mono-service's), from the
+    /// itself: its program is the first file on its command line (after the service runner's), from the
     /// process's working directory.
     /// </summary>
     public static class ProcessCommandLine
@@ -84,7 +84,7 @@ namespace KCRestartProcessManager
                 for (int nIndex = 1; nIndex < arrayArgs.Length; nIndex++)
                 {
                     string strArg = arrayArgs[nIndex];
-                    if (strArg.Length > 0 && !strArg.StartsWith("-") && !Path.GetFileName(strArg).StartsWith("mono-service"))
+                    if (strArg.Length > 0 && !strArg.StartsWith("-") && !Path.GetFileName(strArg).StartsWith("ServiceRunner"))
                     {
                         byte[] arrayCwd = new byte[4096];
                         int nLength = readlink("/proc/" + oProcess.Id + "/cwd", arrayCwd, arrayCwd.Length);

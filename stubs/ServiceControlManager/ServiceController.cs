@@ -3,7 +3,7 @@
 // A service is the key HKLM\SYSTEM\CurrentControlSet\Services\<name> with DisplayName, Description,
 // ImagePath ("program" arguments), Start (2 automatic, 3 manual, 4 disabled) and ObjectName, as on
 // Windows; Mono keeps the registry in files, so a later run lists what is installed. A running
-// service is its program under mono-service; the stand-in keeps its process id as ProcessId.
+// service is its program under ServiceRunner; the stand-in keeps its process id as ProcessId.
 using System;
 using System.Collections.Generic;
 using System.Diagnostics;
@@ -149,7 +149,7 @@ namespace ServiceControlManager
 			m_eStatus = ProcessOf() == null ? ServiceControllerStatus.Stopped : ServiceControllerStatus.Running;
 		}
 
-		/// <summary>Starts the service's program under mono-service with the image path's arguments.</summary>
+		/// <summary>Starts the service's program under the runner with the image path's arguments.</summary>
 		public void Start()
 		{
 			Refresh();
@@ -163,14 +163,12 @@ namespace ServiceControlManager
 			}
 			Match oMatch = Regex.Match(ImagePath, "^\\s*(\"(?<exe>[^\"]*)\"|(?<exe>\\S+))\\s*(?<args>.*)$");
 			string strExe = oMatch.Groups["exe"].Value;
-			string strLock = Path.Combine(Path.GetTempPath(), "service-" + Regex.Replace(ServiceName, "[^A-Za-z0-9]", "_") + ".lock");
-			File.Delete(strLock);
-			// mono-service.exe itself (its shell script takes no arguments for the program), beside mscorlib.
-			string strRunner = Path.Combine(Path.GetDirectoryName(typeof(object).Assembly.Location), "mono-service.exe");
+			// The runner beside this assembly; it runs the program in the program's folder, as mono-service does.
+			string strRunner = Path.Combine(Path.GetDirectoryName(typeof(ServiceController).Assembly.Location), "ServiceRunner.exe");
 			ProcessStartInfo oStart = new ProcessStartInfo("mono",
-				string.Format("\"{0}\" -l:\"{1}\" -d:\"{2}\" \"{3}\" {4}", strRunner, strLock, Path.GetDirectoryName(strExe),
-					strExe, oMatch.Groups["args"].Value));
+				string.Format("\"{0}\" \"{1}\" {2}", strRunner, strExe, oMatch.Groups["args"].Value));
 			oStart.UseShellExecute = false;
+			oStart.WorkingDirectory = Path.GetDirectoryName(strExe);
 			Process oProcess = Process.Start(oStart);
 			using (RegistryKey oKey = ServiceRegistry.OpenService(ServiceName, true))
 			{
@@ -179,7 +177,7 @@ namespace ServiceControlManager
 			m_eStatus = ServiceControllerStatus.Running;
 		}
 
-		/// <summary>Asks the service's process to stop (SIGTERM: mono-service calls the service's OnStop).</summary>
+		/// <summary>Asks the service's process to stop (SIGTERM: the runner calls the service's OnStop).</summary>
 		public void Stop()
 		{
 			Process oProcess = ProcessOf();

@@ -182,7 +182,8 @@ namespace WindowMessaging
 			while (true)
 			{
 				TcpClient oClient = s_oListener.AcceptTcpClient();
-				new Thread(() => Answer(oClient)) { IsBackground = true }.Start();
+				// On the thread pool: a thread started while the program ends aborts the runtime.
+				ThreadPool.QueueUserWorkItem(o => Answer(oClient));
 			}
 		}
 

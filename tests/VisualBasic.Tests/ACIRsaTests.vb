@@ -41,14 +41,13 @@ Public Class ACIRsaTests
         End Try
     End Function
 
-    Private Shared Function Start(ByVal strArguments As String, Optional ByVal strEventLog As String = Nothing) As Process
+    Private Shared Function Start(ByVal strArguments As String) As Process
         Dim oStart As New ProcessStartInfo("mono", """" & Path.Combine(TestSite.RepoRoot, "bin", "ACIRsa.exe") & """ " & strArguments) With {.UseShellExecute = False}
-        If strEventLog IsNot Nothing Then oStart.EnvironmentVariables("MONO_EVENTLOG_TYPE") = "local:" & strEventLog
         Return Process.Start(oStart)
     End Function
 
-    Private Shared Sub Run(ByVal strArguments As String, Optional ByVal strEventLog As String = Nothing)
-        Using oProcess As Process = Start(strArguments, strEventLog)
+    Private Shared Sub Run(ByVal strArguments As String)
+        Using oProcess As Process = Start(strArguments)
             Assert.True(oProcess.WaitForExit(60000))
         End Using
     End Sub
@@ -196,29 +195,90 @@ Public Class ACIRsaTests
     End Sub
 
     <Fact>
-    Public Sub ServiceModeStopsAtTheLicenceRefusal()
+    Public Sub TheServiceStopsAtTheLicenceRefusalAndItsProcessEnds()
         TestSite.Create()
         Dim strEventLog As String = Path.Combine(Path.GetTempPath(), "eventlog-" & Guid.NewGuid().ToString("N"))
-        Run("/SERVICE", strEventLog)
+        Run("/uninstall /all")
+        Run("/install")
+        Environment.SetEnvironmentVariable("MONO_EVENTLOG_TYPE", "local:" & strEventLog)
+        Try
+            Using oService As New ServiceControlManager.ServiceController(ServiceName)
+                oService.Start()
+                oService.WaitForStatus(System.ServiceProcess.ServiceControllerStatus.Stopped, TimeSpan.FromSeconds(60))
+            End Using
+        Finally
+            Environment.SetEnvironmentVariable("MONO_EVENTLOG_TYPE", Nothing)
+            Run("/uninstall")
+        End Try
         Dim strEntries As String = String.Join("", Directory.GetFiles(strEventLog, "*.log", SearchOption.AllDirectories).Select(AddressOf File.ReadAllText))
         Assert.Contains("Source: " & ServiceName, strEntries)
         Assert.Contains("The licence server holds no licence for ACIS Remote Synchronization Agent", strEntries)
     End Sub
 
     <Fact>
-    Public Sub TheShutdownFileEndsTheAgent()
+    Public Sub TheShutdownFileAndTheTrayMenuEndTheAgentBesideASystemTray()
         Dim strSite As String = TestSite.Create()
-        Using oCentral As CentralSiteServer = StartCentralSite()
-            Dim anWorkers As List(Of Integer)
-            Using oAgent As Process = Start("")
-                ' Running once its window has started the workers.
-                Assert.True(WaitFor(Function() Workers(oAgent.Id).Count = 2, 60))
-                anWorkers = Workers(oAgent.Id)
-                File.WriteAllText(Path.Combine(strSite, "Local", "RSAShutD.txt"), "")
-                Assert.True(oAgent.WaitForExit(60000))
-            End Using
-            Assert.True(WaitFor(Function() Ended(anWorkers), 60))
+        Using oCentral As CentralSiteServer = StartCentralSite(), oTray As Process = Process.Start("wmsystemtray", "--non-wmaker -geometry 64x64+0+0")
+            Try
+                RunUntilClosed(Sub() File.WriteAllText(Path.Combine(strSite, "Local", "RSAShutD.txt"), ""))
+                RunUntilClosed(Sub()
+                                   ' A right click on the icon (docked at 8,4 in the tray), Close (the menu's first item), Yes.
+                                   UserInput(20, 16, 3)
+                                   UserInput(100, 26, 1)
+                                   UserInput(Screen.PrimaryScreen.Bounds.Width \ 2, Screen.PrimaryScreen.Bounds.Height \ 2, 0)
+                               End Sub)
+            Finally
+                oTray.Kill()
+            End Try
         End Using
+    End Sub
+
+    ''' <summary>Starts the agent, closes it with oClose once it runs, and sees it end with 0, its workers too, and no crash dump.</summary>
+    Private Shared Sub RunUntilClosed(ByVal oClose As Action)
+        Dim dtStart As Date = Date.Now
+        Dim anWorkers As List(Of Integer)
+        Using oAgent As Process = Start("")
+            ' Running once its window has started the workers.
+            Assert.True(WaitFor(Function() Workers(oAgent.Id).Count = 2, 60))
+            anWorkers = Workers(oAgent.Id)
+            oClose()
+            Assert.True(oAgent.WaitForExit(30000))
+            Assert.Equal(0, oAgent.ExitCode)
+        End Using
+        Assert.True(WaitFor(Function() Ended(anWorkers), 60))
+        Assert.Empty(Directory.GetFiles(Environment.CurrentDirectory, "mono_crash.*").Where(Function(f) File.GetLastWriteTime(f) >= dtStart))
+    End Sub
+
+    Private Declare Function XOpenDisplay Lib "libX11.so.6" (ByVal pName As IntPtr) As IntPtr
+    Private Declare Function XCloseDisplay Lib "libX11.so.6" (ByVal pDisplay As IntPtr) As Integer
+    Private Declare Function XDefaultRootWindow Lib "libX11.so.6" (ByVal pDisplay As IntPtr) As IntPtr
+    Private Declare Function XQueryPointer Lib "libX11.so.6" (ByVal pDisplay As IntPtr, ByVal nWindow As IntPtr, ByRef nRoot As IntPtr, ByRef nChild As IntPtr,
+        ByRef nRootX As Integer, ByRef nRootY As Integer, ByRef nX As Integer, ByRef nY As Integer, ByRef nMask As UInteger) As Boolean
+    Private Declare Function XKeysymToKeycode Lib "libX11.so.6" (ByVal pDisplay As IntPtr, ByVal nKeysym As IntPtr) As Byte
+    Private Declare Function XTestFakeMotionEvent Lib "libXtst.so.6" (ByVal pDisplay As IntPtr, ByVal nScreen As Integer, ByVal nX As Integer, ByVal nY As Integer, ByVal nDelay As IntPtr) As Integer
+    Private Declare Function XTestFakeButtonEvent Lib "libXtst.so.6" (ByVal pDisplay As IntPtr, ByVal nButton As Integer, ByVal bPress As Boolean, ByVal nDelay As IntPtr) As Integer
+    Private Declare Function XTestFakeKeyEvent Lib "libXtst.so.6" (ByVal pDisplay As IntPtr, ByVal nKeycode As Integer, ByVal bPress As Boolean, ByVal nDelay As IntPtr) As Integer
+
+    ''' <summary>
+    ''' A user's click (nButton 1 left, 3 right) or Return (nButton 0) at x, y of the display once a window shows there; it
+    ''' returns once what the input opens or closes shows there.
+    ''' </summary>
+    Private Shared Sub UserInput(ByVal x As Integer, ByVal y As Integer, ByVal nButton As Integer)
+        Dim pDisplay As IntPtr = XOpenDisplay(IntPtr.Zero)
+        Dim nRoot, nChild As IntPtr, n As Integer, nMask As UInteger
+        Dim oWindow As Func(Of IntPtr) = Function()
+                                             XQueryPointer(pDisplay, XDefaultRootWindow(pDisplay), nRoot, nChild, n, n, n, n, nMask)
+                                             Return nChild
+                                         End Function
+        XTestFakeMotionEvent(pDisplay, -1, x, y, IntPtr.Zero)
+        Assert.True(WaitFor(Function() oWindow() <> IntPtr.Zero, 30), String.Format("No window at {0},{1}", x, y))
+        Dim nWindow As IntPtr = oWindow()
+        Dim nKey As Integer = XKeysymToKeycode(pDisplay, New IntPtr(&HFF0D))
+        For Each bPress As Boolean In {True, False}
+            If nButton = 0 Then XTestFakeKeyEvent(pDisplay, nKey, bPress, IntPtr.Zero) Else XTestFakeButtonEvent(pDisplay, nButton, bPress, IntPtr.Zero)
+        Next
+        Assert.True(WaitFor(Function() oWindow() <> nWindow, 30), String.Format("Nothing changed at {0},{1}", x, y))
+        XCloseDisplay(pDisplay)
     End Sub
 
     <Fact>
