@@ -25,6 +25,7 @@ namespace WindowMessaging
 		private static readonly Dictionary<string, int> s_oRegistered = new Dictionary<string, int>();
 		private static readonly MethodInfo s_oWndProc = typeof(Control).GetMethod("WndProc", BindingFlags.Instance | BindingFlags.NonPublic);
 		private static TcpListener s_oListener;
+		private static volatile bool s_bEnded;
 
 		private static string Folder
 		{
@@ -101,6 +102,7 @@ namespace WindowMessaging
 				Directory.CreateDirectory(Folder);
 				File.WriteAllText(Path.Combine(Folder, System.Diagnostics.Process.GetCurrentProcess().Id.ToString()), ((IPEndPoint)s_oListener.LocalEndpoint).Port.ToString());
 				new Thread(Serve) { IsBackground = true }.Start();
+				Application.ApplicationExit += (o, e) => s_bEnded = true;
 			}
 		}
 
@@ -268,7 +270,21 @@ namespace WindowMessaging
 				oControl.BeginInvoke(oCall);
 				return 0;
 			}
-			return oControl.InvokeRequired ? (long)oControl.Invoke(oCall) : oCall();
+			if (!oControl.InvokeRequired)
+			{
+				return oCall();
+			}
+			// Not waited for once the program's message loop has ended: a thread still waiting when the process
+			// ends is aborted, and under Mono that abort can kill the runtime.
+			IAsyncResult oPending = oControl.BeginInvoke(oCall);
+			while (!oPending.AsyncWaitHandle.WaitOne(250))
+			{
+				if (s_bEnded)
+				{
+					return 0;
+				}
+			}
+			return (long)oControl.EndInvoke(oPending);
 		}
 	}
 

@@ -238,9 +238,12 @@ Public Class ACIRsaTests
         Dim dtStart As Date = Date.Now
         Dim anWorkers As List(Of Integer)
         Using oAgent As Process = Start("")
-            ' Running once its window has started the workers.
+            ' Running once its window has started the workers and they have built theirs (each then opens its messaging port).
             Assert.True(WaitFor(Function() Workers(oAgent.Id).Count = 2, 60))
             anWorkers = Workers(oAgent.Id)
+            Dim strPorts As String = Path.Combine(Path.GetTempPath(), "galtarix-windows", Environment.GetEnvironmentVariable("DISPLAY").Replace(":"c, "_"c))
+            Assert.True(WaitFor(Function() anWorkers.All(Function(nId) File.Exists(Path.Combine(strPorts, nId.ToString()))), 60))
+            Threading.Thread.Sleep(1000)
             oClose()
             Assert.True(oAgent.WaitForExit(30000))
             Assert.Equal(0, oAgent.ExitCode)
