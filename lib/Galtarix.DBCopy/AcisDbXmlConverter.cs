@@ -25,7 +25,7 @@ namespace Galtarix.DBCopy
         {
             UserProfileNames.Clear();
             GroupProfileNames.Clear();
-            XElement oRoot = ExportTable(oDatabase, "UserProfiles", "Profile", strXmlFile);
+            XElement oRoot = ExportTable(oDatabase, "UserProfiles", "Profile");
             foreach (XElement oProfile in oRoot.Elements())
                 ProfileNames(oProfile).Add((string)oProfile.Attribute("Name"));
             for (KdoRecordset oRows = oDatabase.OpenRecordset("SELECT g.Name AS GroupName, u.Name AS UserName FROM ProfileMember m JOIN Profile g ON g.ProfilePrimaryKey = m.GroupKey JOIN Profile u ON u.ProfilePrimaryKey = m.UserKey"); !oRows.EOF; oRows.MoveNext())
@@ -52,7 +52,7 @@ namespace Galtarix.DBCopy
 
         public void ExportAcisSiteProfilesToXml(IKdoDatabase oDatabase, string strXmlFile)
         {
-            ExportTable(oDatabase, "KCNSSiteProfiles", "RSProfile", strXmlFile);
+            XmlFile.Save(ExportTable(oDatabase, "KCNSSiteProfiles", "RSProfile"), strXmlFile, null);
         }
 
         /// <summary>Site profiles of the file under TransferMode: a profile the database holds (by name) is kept (CreateNewIfNotExist) or replaced under its key.</summary>
@@ -70,7 +70,7 @@ namespace Galtarix.DBCopy
             return (string)oProfile.Attribute("IsGroup") == "1" ? GroupProfileNames : UserProfileNames;
         }
 
-        private XElement ExportTable(IKdoDatabase oDatabase, string strRoot, string strTable, string strXmlFile)
+        private XElement ExportTable(IKdoDatabase oDatabase, string strRoot, string strTable)
         {
             var oRoot = new XElement(strRoot);
             for (KdoRecordset oRows = oDatabase.OpenRecordset("SELECT * FROM [" + strTable + "]"); !oRows.EOF; oRows.MoveNext())
@@ -79,7 +79,6 @@ namespace Galtarix.DBCopy
                 SendStatus(strTable + ": " + (string)oRow.Attribute("Name"));
                 oRoot.Add(oRow);
             }
-            XmlFile.Save(oRoot, strXmlFile, null);
             return oRoot;
         }
 
@@ -98,8 +97,11 @@ namespace Galtarix.DBCopy
                     continue;
                 }
                 var oValues = oRow.Attributes().Where(a => a.Name.LocalName != strKey).ToDictionary(a => a.Name.LocalName, a => (object)a.Value);
-                if (bExists) oValues[strKey] = oExisting.get_FieldValue(strKey);
-                if (bExists) DbXmlConverter.Delete(oDatabase, strTable, "Name", strName);
+                if (bExists)
+                {
+                    oValues[strKey] = oExisting.get_FieldValue(strKey);
+                    DbXmlConverter.Delete(oDatabase, strTable, "Name", strName);
+                }
                 SendStatus(strTable + ": " + strName);
                 DbXmlConverter.Insert(oDatabase, strTable, oValues);
                 oWritten.Add(oRow);
@@ -125,7 +127,7 @@ namespace Galtarix.DBCopy
             try
             {
                 string strServerPath = Path.GetDirectoryName(Path.GetDirectoryName(KdoDatabaseClass.DatabaseFile()));
-                ExportTable(oDatabase, "BatchCatalog", "BatchCatalog", Path.Combine(strServerPath, "BatchDB/Catalog/BatchCat.xml"));
+                XmlFile.Save(ExportTable(oDatabase, "BatchCatalog", "BatchCatalog"), Path.Combine(strServerPath, "BatchDB/Catalog/BatchCat.xml"), null);
             }
             finally
             {

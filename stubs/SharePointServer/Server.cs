@@ -58,8 +58,8 @@ namespace SharePointServer
                     response.Close();
                     return;
                 }
-                var site = _model.FindWeb(service >= 0 ? path.Substring(0, service) : path, out var isWeb);
-                if (site.AncestorsAndSelf(SiteModel.Sp + "Web").Any(w => (string)w.Attribute("Claims") == "true") && request.Cookies["FedAuth"]?.Value != _token)
+                var web = _model.FindWeb(service >= 0 ? path.Substring(0, service) : path, out var exact);
+                if (web.AncestorsAndSelf(SiteModel.Sp + "Web").Any(w => (string)w.Attribute("Claims") == "true") && request.Cookies["FedAuth"]?.Value != _token)
                 {
                     if (service < 0 && request.HttpMethod == "GET") { response.Redirect(host + "/_trust/?Source=" + Uri.EscapeDataString(request.Url.AbsoluteUri)); response.Close(); }
                     else Write(response, 401, "text/plain", "Unauthorized");
@@ -69,7 +69,6 @@ namespace SharePointServer
                     Write(response, 200, "text/xml", new ClientService(_model).Handle(body));
                 else if (service >= 0)
                 {
-                    var web = _model.FindWeb(path.Substring(0, service), out var exact);
                     if (!exact) { Write(response, 404, "text/plain", "Not found"); return; }
                     var answer = new SoapService(_model, host, web).Handle(body, out var status);
                     Write(response, status, "text/xml; charset=utf-8", answer);
@@ -80,7 +79,7 @@ namespace SharePointServer
                 {
                     byte[] content;
                     lock (_model.Lock) content = _model.ReadFile(path);
-                    if (content == null) { Write(response, isWeb ? 200 : 404, "text/plain", isWeb ? "" : "Not found"); return; }
+                    if (content == null) { Write(response, exact ? 200 : 404, "text/plain", exact ? "" : "Not found"); return; }
                     response.ContentType = "application/octet-stream";
                     response.OutputStream.Write(content, 0, content.Length);
                     response.Close();

@@ -181,15 +181,20 @@ public class SALServerTests
         long lKey = Connect(oServer, Machine, out oBoot, out oConnectError);
         Assert.Equal(oBoot, oServer.Ping());
         Assert.Equal(LicConnection.GetModuleVersion(), oServer.GetServerVersion());
+        AssertLicenseInfoRefused(oServer, lKey, oBoot);
+        oServer.Shutdown();
+    }
 
+    // The licence info of feature 5 comes back as the engine's refusal (8010), with no info.
+    static void AssertLicenseInfoRefused(ISALicInterface oLic, long lKey, Guid oBoot)
+    {
         object oReturn = null;
         object[] rgoRef = null;
         SALicenseInfo oInfo = null;
         SALicSrvExceptionWcf oWcfError = null;
-        oServer.GetLicenseInfo(lKey, oBoot, (int)LicOperationEnum.license_info, new object[] { 5 }, ref oReturn, ref rgoRef, ref oInfo, ref oWcfError);
+        oLic.GetLicenseInfo(lKey, oBoot, (int)LicOperationEnum.license_info, new object[] { 5 }, ref oReturn, ref rgoRef, ref oInfo, ref oWcfError);
         Assert.Null(oInfo);
         Assert.Equal(8010, oWcfError.Error);
-        oServer.Shutdown();
     }
 
     // 047d: the licence info refusal crosses the served endpoint.
@@ -201,14 +206,7 @@ public class SALServerTests
             Guid oBoot;
             SALicSrvException oConnectError;
             long lKey = Connect((ILicInterface)Activator.GetObject(typeof(ILicInterface), strUrl), Machine, out oBoot, out oConnectError);
-            var oLic = (ISALicInterface)Activator.GetObject(typeof(ISALicInterface), strUrl);
-            object oReturn = null;
-            object[] rgoRef = null;
-            SALicenseInfo oInfo = null;
-            SALicSrvExceptionWcf oWcfError = null;
-            oLic.GetLicenseInfo(lKey, oBoot, (int)LicOperationEnum.license_info, new object[] { 5 }, ref oReturn, ref rgoRef, ref oInfo, ref oWcfError);
-            Assert.Null(oInfo);
-            Assert.Equal(8010, oWcfError.Error);
+            AssertLicenseInfoRefused((ISALicInterface)Activator.GetObject(typeof(ISALicInterface), strUrl), lKey, oBoot);
         });
     }
 
