@@ -46,8 +46,8 @@ Public Class DbValPluginSetup
   End Sub ' ShowPropertiesDialog
 
   ''' <summary>
-  ''' A connection failure is reported as two messages. A missing column is ignored here because
-  ''' OnApply reports it.
+  ''' A connection failure is reported as two messages. A missing column or table is ignored here
+  ''' because OnApply reports it.
   ''' </summary>
   Private Sub PublishWarnings(ByRef oSetupData As ValPluginSetupData)
     Using oValidation As New DbValidation
@@ -59,6 +59,7 @@ Public Class DbValPluginSetup
         oSetupData.ReturnMessage(My.Resources.Resources.strUnableToConnect)
         oSetupData.ReturnMessage(e.Message)
       Catch e As ColumnNotFoundException
+      Catch e As TableNotInDatabaseException
       End Try
     End Using ' oValidation
   End Sub ' PublishWarnings
@@ -75,6 +76,9 @@ Public Class DbValPluginSetup
       Catch e As DbException
         Return
       Catch e As ColumnNotFoundException
+        oSetupData.ReturnMessage(My.Resources.Resources.strMissingColumn)
+        Return
+      Catch e As TableNotInDatabaseException
         oSetupData.ReturnMessage(My.Resources.Resources.strMissingColumn)
         Return
       End Try

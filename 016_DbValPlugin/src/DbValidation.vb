@@ -42,7 +42,11 @@ Friend Class DbValidation
     ''' </summary>
     Public Sub Load(ByVal oData As IValPluginData, ByVal bConnect As Boolean, ByVal bVerify As Boolean)
         Parse(oData.CustomStorageString)
-        If String.IsNullOrEmpty(Config.Name) Then Return
+        If String.IsNullOrEmpty(Config.Name) Then
+            ' Nothing set up: publish checks an empty mapping; setup shows no table.
+            If Mode = ObroViaValMode.ObroViaValModePublish Then LookupTable = New DbValTable
+            Return
+        End If
         If bConnect OrElse Mode = ObroViaValMode.ObroViaValModeSetup Then
             OpenConnection(Config)
             LoadLookupTable()

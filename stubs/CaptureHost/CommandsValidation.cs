@@ -20,6 +20,7 @@ namespace CaptureHost
         {
             string trigger = Option(ref args, "--trigger"), noMatch = Option(ref args, "--nomatch"), multiple = Option(ref args, "--multiple");
             bool sharePoint = Flag(ref args, "--sharepoint");
+            if (sharePoint) NoFormsContext();
             var session = new AbsAdminSessionClass();
             var controller = (ValPluginSetupController)Interaction.CreateObject("ValPMgr.ValPluginSetupController");
             controller.Session = session;

@@ -153,7 +153,12 @@ Public Class DbValPluginTests
     End Sub
 
     <Fact>
-    Public Sub PublishReportsAnUnreachableDatabaseAndAMissingColumn()
+    Public Sub PublishReportsAnUnreachableDatabaseAndAMissingColumnOrTable()
+        ' Never set up: nothing to check.
+        _assoc.CustomStorageString = ""
+        Assert.Empty(SetupController().SetupEvent(DorvolinValPluginSetupEvent.DorvolinValPluginSetupPublish))
+        Assert.Empty(SetupController().SetupEvent(DorvolinValPluginSetupEvent.DorvolinValPluginSetupOnApply))
+
         _assoc.CustomStorageString = Settings("Nowhere", "Customers", "CustNo", "CustomerNo", 3, 1, "CustNo=", "City=City")
         Dim warnings = SetupController().SetupEvent(DorvolinValPluginSetupEvent.DorvolinValPluginSetupPublish)
         Assert.Equal(2, warnings.Count)
@@ -161,6 +166,11 @@ Public Class DbValPluginTests
         Assert.Empty(SetupController().SetupEvent(DorvolinValPluginSetupEvent.DorvolinValPluginSetupOnApply))
 
         _assoc.CustomStorageString = Settings("DbvLookup", "Customers", "CustNo", "CustomerNo", 3, 1, "CustNo=", "Region=City")
+        Assert.Empty(SetupController().SetupEvent(DorvolinValPluginSetupEvent.DorvolinValPluginSetupPublish))
+        Assert.Equal({"A column used by this database validation is missing from the database table."},
+                     SetupController().SetupEvent(DorvolinValPluginSetupEvent.DorvolinValPluginSetupOnApply))
+
+        _assoc.CustomStorageString = Settings("DbvLookup", "Vendors", "VendNo", "CustomerNo", 3, 1, "VendNo=", "Town=City")
         Assert.Empty(SetupController().SetupEvent(DorvolinValPluginSetupEvent.DorvolinValPluginSetupPublish))
         Assert.Equal({"A column used by this database validation is missing from the database table."},
                      SetupController().SetupEvent(DorvolinValPluginSetupEvent.DorvolinValPluginSetupOnApply))
