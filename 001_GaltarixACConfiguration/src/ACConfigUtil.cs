@@ -170,7 +170,7 @@ namespace Galtarix.ACConfiguration
                 }
                 catch
                 {
-                    cPassword = strPassword;
+                    cPassword = ACUtilExtended(cm_nEncrypt, cm_strInit, this.EncryptStringAscii(strPassword));
                 }
             }
 			return cPassword;
