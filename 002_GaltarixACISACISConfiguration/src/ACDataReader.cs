@@ -185,11 +185,16 @@ namespace Galtarix.ACIS.ACISConfiguration
 
 						// The queue cursor is not reset for each batch class; it moves forward
 						// only and stops at the first row of the next BatchDefID. A queue row
-						// whose BatchDefID does not match the current batch row stops the loop for
-						// that batch class.
+						// whose BatchDefID is higher than the current batch row stops the loop for
+						// that batch class; a row with a lower BatchDefID has no batch row and is skipped.
 						while ( !oQueueRecordset.EOF )
 						{
 							int nBatchDefID = oQueueRecordset.get_FieldValueLong ( "BatchDefID" ) ;
+							if ( nBatchDefID < nCurrentBatchDefID )
+							{
+								oQueueRecordset.MoveNext () ;
+								continue ;
+							}
 							if ( nCurrentBatchDefID != nBatchDefID )
 							{
 								break ;

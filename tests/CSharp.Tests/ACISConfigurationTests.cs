@@ -144,8 +144,8 @@ public class ACISConfigurationTests
         }
     }
 
-    // 002f: modules, batch classes, users and their rights (own, through a group and through Everyone) from
-    // the user profiles (051), user deletion.
+    // 002f: modules, batch classes (a queue row of no batch class is passed over), users and their
+    // rights (own, through a group and through Everyone) from the user profiles (051), user deletion.
     [Fact]
     public void AdminDataListsUsersAndRights()
     {
@@ -160,6 +160,9 @@ public class ACISConfigurationTests
         profiles.AddProfileRight(group, 2, "4");
         profiles.AddProfileRight(2, 3, "Letters");
         profiles.Dispose();
+        var database = Database();
+        database.Execute("INSERT INTO Queue (QueueID, BatchDefID, ProcessID) VALUES (9, 0, 1)", false);
+        database.Close();
         using (var manager = Manager())
         {
             Assert.Equal(4, manager.GetACModuleList().Count);
