@@ -2903,6 +2903,15 @@ namespace Galtarix.ACIS.ACISConfiguration
               oProfile.AddVolumeLicenseLimit(new AcisProfileVolLicenseLimit(oRecordsetVol));
               oRecordsetVol.MoveNext();
             }
+            // The priority procedure returns rows for every profile. When only one profile is
+            // loaded, rows of other profiles ahead of it are skipped.
+            if (strWhere.Length > 0)
+            {
+              while (!oRecordsetPRI.EOF && strProfileID != GetProfileID(oRecordsetPRI))
+              {
+                oRecordsetPRI.MoveNext();
+              }
+            }
             while (!oRecordsetPRI.EOF)
             {
               if (strProfileID != GetProfileID(oRecordsetPRI))

@@ -117,7 +117,7 @@ public class ACISConfigurationTests
     }
 
     // 002e: alternate central sites; removing one renumbers the site priorities of the profiles
-    // that listed it.
+    // that listed it. A profile another manager added is read with its own site priorities.
     [Fact]
     public void AlternateSiteRemovalRenumbersPriorities()
     {
@@ -141,6 +141,18 @@ public class ACISConfigurationTests
             var priority = (ISitePriority)manager.GetProfileByName("East").SitePriorityList.Cast<object>().Single();
             Assert.Equal(second, priority.SiteGuid);
             Assert.Equal(1, priority.Priority);
+        }
+        using (var stale = Manager())
+        using (var manager = Manager())
+        {
+            foreach (var name in new[] { "North", "South" })
+            {
+                var profile = AddProfile(manager, name);
+                profile.AddSitePriority(1, second);
+                manager.UpdateProfile(profile, false);
+            }
+            foreach (var name in new[] { "North", "South" })
+                Assert.Single(stale.GetProfileByName(name).SitePriorityList.Cast<object>());
         }
     }
 
