@@ -972,7 +972,8 @@ namespace Galtarix.ACIS.Remote
                     }
                     catch (AbandonedMutexException)
                     {
-                        //eat the exception since the mutex not in order is not the end of the world and we may get it on a retry
+                        //an abandoned wait still grants ownership to this thread, so treat it as acquired
+                        createdNew = (m_oMutex != null);
                     }
                 }
             }
