@@ -62,31 +62,36 @@ namespace Galtarix.AscentCapture.AdminDataSubstitution
 
             // The index is the single character one position past the prefix. "OCR Storage Folder
             // 2" reads 2, and "OCR Storage Folder 12" reads 1. A destination shorter than the
-            // prefix plus two characters throws from Substring, and a non-digit leaves Index at 0.
+            // prefix plus two characters, and a non-digit, leave Index at 0.
             if (!string.IsNullOrEmpty(strDestination) && strDestination.StartsWith(c_strOCR_STORAGE_FOLDER ))
             {
                 m_eType = StorageFolderType.OCR;
-                int.TryParse(strDestination.Substring(c_strOCR_STORAGE_FOLDER.Length + 1 , 1), out m_nIndex);
+                if (strDestination.Length >= c_strOCR_STORAGE_FOLDER.Length + 2)
+                    int.TryParse(strDestination.Substring(c_strOCR_STORAGE_FOLDER.Length + 1 , 1), out m_nIndex);
             }
             else if (!string.IsNullOrEmpty(strDestination) && strDestination.StartsWith(c_strPDF_STORAGE_FOLDER ))
             {
                 m_eType = StorageFolderType.PDF;
-                int.TryParse(strDestination.Substring(c_strPDF_STORAGE_FOLDER.Length + 1, 1), out m_nIndex);  
+                if (strDestination.Length >= c_strPDF_STORAGE_FOLDER.Length + 2)
+                    int.TryParse(strDestination.Substring(c_strPDF_STORAGE_FOLDER.Length + 1, 1), out m_nIndex);  
             }
             else if (!string.IsNullOrEmpty(strDestination) && strDestination.StartsWith(c_strIMG_STORAGE_FOLDER))
             {
                 m_eType = StorageFolderType.IMAGE;
-                int.TryParse(strDestination.Substring(c_strIMG_STORAGE_FOLDER.Length + 1, 1), out m_nIndex);  
+                if (strDestination.Length >= c_strIMG_STORAGE_FOLDER.Length + 2)
+                    int.TryParse(strDestination.Substring(c_strIMG_STORAGE_FOLDER.Length + 1, 1), out m_nIndex);  
             }
             else if (!string.IsNullOrEmpty(strDestination) && strDestination.StartsWith(c_strDEFAULT_STORAGE_FOLDER))
             {
                 m_eType = StorageFolderType.DEFAULT;
-                int.TryParse(strDestination.Substring(c_strDEFAULT_STORAGE_FOLDER.Length + 1, 1), out m_nIndex);  
+                if (strDestination.Length >= c_strDEFAULT_STORAGE_FOLDER.Length + 2)
+                    int.TryParse(strDestination.Substring(c_strDEFAULT_STORAGE_FOLDER.Length + 1, 1), out m_nIndex);  
             }
             else if (!string.IsNullOrEmpty(strDestination) && strDestination.StartsWith(c_strINDEX_STORAGE_FOLDER))
             {
                 m_eType = StorageFolderType.INDEX;
-                int.TryParse(strDestination.Substring(c_strINDEX_STORAGE_FOLDER.Length + 1, 1), out m_nIndex);  
+                if (strDestination.Length >= c_strINDEX_STORAGE_FOLDER.Length + 2)
+                    int.TryParse(strDestination.Substring(c_strINDEX_STORAGE_FOLDER.Length + 1, 1), out m_nIndex);  
             }
             else
             {

@@ -47,12 +47,16 @@ public class AdminDataSubstitutionTests
     }
 
     // 008a: image folder, release directories (also one built from default-storage links), connect
-    // string, custom property and text-constant link are rewritten by exact and regex rules.
+    // string, custom property and text-constant link are rewritten by exact and regex rules; a link
+    // to a storage folder with no slot number is read too.
     [Fact]
     public void DoSubstitutionsRewritesTheBatchClassValues()
     {
         TestSite.Create();
         var db = OpenSiteDatabase();
+        KdoCommand link = db.GetNewCommand("INSERT INTO ReleaseLink (RelSetupID, Source, SourceType, Destination) VALUES (2, 'Total', 0, @id)", CommandType.kdoCmdSQLText);
+        link.AddParameter("id", "IMG Storage Folder", 0);
+        link.Execute(false);
         var substitutions = new Galtarix.AscentCapture.AdminDataSubstitution.PathSubstitutions();
         substitutions.DoSubstitutions(db, 1);
         substitutions.DoSubstitutions(db, 2);
