@@ -313,11 +313,12 @@ namespace Galtarix.AdminDialogs
                     m_oDatabase.CommitTransaction();
                                            
                 }
-                catch (Exception)
+                catch (Exception ex)
                 {
-                    // A failure rolls back all the updates together. The dialog still closes with
-                    // OK below.
+                    // A failure rolls back all the updates together. The dialog stays open.
                     m_oDatabase.RollbackTransaction();
+                    MessageBox.Show(ex.Message, Text, MessageBoxButtons.OK, MessageBoxIcon.Error);
+                    return;
                 }
                 
                 this.DialogResult = DialogResult.OK;
@@ -758,10 +759,11 @@ namespace Galtarix.AdminDialogs
                 oReleaseSetupInfoTmp.m_strRelSetupType = oReleaseSetupInfoOriginal.m_strRelSetupType;
                 oReleaseSetupInfoTmp.m_strBatchClassName = oReleaseSetupInfoOriginal.m_strBatchClassName;
                 oReleaseSetupInfoTmp.m_strDocClassName = oReleaseSetupInfoOriginal.m_strDocClassName;
-                // SupportsCustomEncryption and SetupProgID are not copied. SaveReleaseSetup then
-                // encrypts these setups with the object ID when there is one, and otherwise with
-                // ACUtil alone.
+                // SupportsCustomEncryption and SetupProgID are copied, so SaveReleaseSetup
+                // encrypts these setups the same way later loads decrypt them.
                 oReleaseSetupInfoTmp.m_strObjectID = oReleaseSetupInfoOriginal.m_strObjectID;
+                oReleaseSetupInfoTmp.m_bEnableEncryption = oReleaseSetupInfoOriginal.m_bEnableEncryption;
+                oReleaseSetupInfoTmp.m_strSetupProgID = oReleaseSetupInfoOriginal.m_strSetupProgID;
                 
                 foreach (ExportCredentialsInfo oExportCrdsInf in m_oExportCredentialsCol)
                 {                   

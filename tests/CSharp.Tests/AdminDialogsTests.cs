@@ -106,7 +106,7 @@ public class AdminDialogsTests
     }
 
     // 009b: after two batch classes were renamed, the credentials stored under their old names go to
-    // the matching setups of both classes.
+    // the matching setups of both classes, each encrypted as its connector decrypts it.
     [Fact]
     public void DoExportCredentialsCarriesHistoryOfEveryBatchClass()
     {
@@ -138,6 +138,7 @@ public class AdminDialogsTests
         Assert.Equal(new[] { "Text Export|hist", "Database Export|histdb" }, RowsAfterwards());
         Assert.Equal("hist/histpw", Stored(db, "UserName", 1) + "/" + Stored(db, "Password", 1));
         Assert.Equal("hist/histpw", Stored(db, "UserName", 3, ObjectId) + "/" + Stored(db, "Password", 3, ObjectId));
+        Assert.Equal("histdb", new Galtarix.ReleaseLib.ReleaseSetupControllerClass().Decrypt(Stored(db, "UserName", 2), "Galtarix.DBRelease.Setup"));
         db.Close();
     }
 }
