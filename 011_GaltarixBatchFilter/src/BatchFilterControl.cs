@@ -1699,7 +1699,7 @@ namespace Galtarix.BatchFilter
 		private void cmbFilteringProfiles_DropDown(object sender, EventArgs e)
 		{
 			// Check whether need ID list update from document data here 
-			if (cmbFilteringProfiles.Items.Count == 0)
+			if (cmbFilteringProfiles.Items.Count == 0 && m_strFilterProfiles != null)
 			{
 				// Items are emptied whenever criteria change by hand or the current profile is not
 				// found, so they are rebuilt from the cache when the list opens.
