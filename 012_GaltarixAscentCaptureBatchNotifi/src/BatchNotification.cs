@@ -61,6 +61,7 @@ namespace Galtarix.AscentCapture.BatchNotification
 		private static string m_strServerUri = null;
 		private static string m_strHttpPort = null;
 		private static bool m_bIsRegistered = false;
+		private static Timer m_oRegisterTimer = null;
 		private static bool? s_bUseFQDN = null;
 
 		private static void CallRegisterWorkstationOnTimer(object oObject)
@@ -242,7 +243,8 @@ namespace Galtarix.AscentCapture.BatchNotification
 
 				if (!m_bIsServer && !m_bIsRegistered)
 				{
-					Timer timer = new Timer(new TimerCallback(CallRegisterWorkstationOnTimer), null, TimeSpan.FromMinutes(0), TimeSpan.FromMinutes(2));
+					m_oRegisterTimer = new Timer(new TimerCallback(CallRegisterWorkstationOnTimer), null, TimeSpan.FromMinutes(0), TimeSpan.FromMinutes(2));
+					m_bIsRegistered = true;
 				}
 			}
 		}
