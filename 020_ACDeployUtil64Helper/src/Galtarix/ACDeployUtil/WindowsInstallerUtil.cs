@@ -40,7 +40,7 @@ namespace Galtarix.ACDeployUtil
 
                     // Matching ignores case, so "c:\old" also matches "C:\Old".
                     int index = subkeyName.IndexOf(prevServerPath, StringComparison.CurrentCultureIgnoreCase);
-                    if (index >= 0)
+                    if (index == 0 && (subkeyName.Length == prevServerPath.Length || prevServerPath.EndsWith("\\") || subkeyName[prevServerPath.Length] == '\\'))
                     {
                         // New Key Capture server folder name
                         count++;
@@ -100,14 +100,15 @@ namespace Galtarix.ACDeployUtil
 
                                         // Check if the value contains the previous server path 
                                         int index = value.IndexOf(prevServerPath, StringComparison.CurrentCultureIgnoreCase);
-                                        if (index >= 0)
+                                        if (index >= 0 && (index + prevServerPath.Length == value.Length || prevServerPath.EndsWith("\\") || value[index + prevServerPath.Length] == '\\'))
                                         {
                                             // Calculate the new key capture server path
                                             count++;
-                                            StringBuilder newServerRegValue = new StringBuilder(serverPath);
-                                            // Same prefix swap as for the folder names, but the
-                                            // value name stays and only its data changes.
-                                            newServerRegValue.Append(value.Substring(prevServerPath.Length));
+                                            StringBuilder newServerRegValue = new StringBuilder(value.Substring(0, index));
+                                            newServerRegValue.Append(serverPath);
+                                            // Same swap as for the folder names, keeping any leading
+                                            // text; the value name stays and only its data changes.
+                                            newServerRegValue.Append(value.Substring(index + prevServerPath.Length));
                                             string newValue = newServerRegValue.ToString();
 
                                             // Set new value
