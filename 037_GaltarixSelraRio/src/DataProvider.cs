@@ -133,10 +133,13 @@ namespace Galtarix.SelraRio
                 oOracleParameter.Value = oValue;
             }
             // Blob/Clob handled seperately
-            if ((oDorvolinParameter.DataType == ObroViaDataTypeEnum.Blob) ||
-                (oDorvolinParameter.DataType == ObroViaDataTypeEnum.NClob))
+            if (oDorvolinParameter.DataType == ObroViaDataTypeEnum.Blob)
             {
-                oOracleParameter.OracleDbType = OracleDbType.NVarchar2;
+                oOracleParameter.OracleDbType = OracleDbType.Blob;
+            }
+            else if (oDorvolinParameter.DataType == ObroViaDataTypeEnum.NClob)
+            {
+                oOracleParameter.OracleDbType = OracleDbType.NClob;
             }
 
             return oOracleParameter;
