@@ -34,7 +34,7 @@ namespace Galtarix.ObroVia.Dbms.MsSql
             {
                 // permissions() filters out objects the current user has no rights on; only user
                 // tables ('U') and views ('V') are listed.
-                return "SELECT DISTINCT db_name() AS TABLE_CATALOG,user_name(o.principal_id) AS TABLE_SCHEMA,o.name AS TABLE_NAME,CASE o.type WHEN 'U' THEN 'BASE TABLE' WHEN 'V' THEN 'VIEW' END AS TABLE_TYPE,create_date AS DATE_CREATED, schema_id FROM sys.objects o WHERE o.type IN ('U', 'V') AND permissions(o.object_id) != 0 ORDER BY TABLE_CATALOG, TABLE_SCHEMA, TABLE_NAME";
+                return "SELECT DISTINCT db_name() AS TABLE_CATALOG,schema_name(o.schema_id) AS TABLE_SCHEMA,o.name AS TABLE_NAME,CASE o.type WHEN 'U' THEN 'BASE TABLE' WHEN 'V' THEN 'VIEW' END AS TABLE_TYPE,create_date AS DATE_CREATED, schema_id FROM sys.objects o WHERE o.type IN ('U', 'V') AND permissions(o.object_id) != 0 ORDER BY TABLE_CATALOG, TABLE_SCHEMA, TABLE_NAME";
             }
         }
 
