@@ -35,8 +35,7 @@ namespace Galtarix.PrivateProfileDataCom
     }
 
     /// <summary>
-    /// A string index is looked up as a key; any other index is cast to int, so a boxed type other
-    /// than int throws InvalidCastException rather than ArgumentOutOfRangeException.
+    /// A string index is looked up as a key; any other index is converted to int.
     /// </summary>
     public object this[object varIndex]
     {
@@ -46,18 +45,17 @@ namespace Galtarix.PrivateProfileDataCom
         {
           if (!this.collection.ContainsKey((string)varIndex))
             throw new ArgumentOutOfRangeException("varIndex");
-          return this.collection[((string)varIndex)];
+          return new DomainInfo(this.collection[((string)varIndex)]);
         }
         else
         {
           // The check lets zero through, and zero then becomes position -1 at the next step.
-          if (0 > (int)varIndex ||
-              (int)varIndex > this.collection.Count)
+          if (0 > Convert.ToInt32(varIndex) ||
+              Convert.ToInt32(varIndex) > this.collection.Count)
             throw new ArgumentOutOfRangeException("varIndex");
 
-          // Items are returned as the underlying objects, not wrapped in the COM DomainInfo class
-          // as the Add methods do.
-          return this.collection.Values[(int)varIndex - 1];
+          // Items are wrapped in the COM DomainInfo class, as the Add methods do.
+          return new DomainInfo(this.collection.Values[Convert.ToInt32(varIndex) - 1]);
         }
       }
     }
@@ -99,10 +97,10 @@ namespace Galtarix.PrivateProfileDataCom
       else
       {
         // Same 1-based rule as the indexer, so removing 1 drops the first domain.
-        if (0 > (int)varIndex ||
-            (int)varIndex > this.collection.Count)
+        if (0 > Convert.ToInt32(varIndex) ||
+            Convert.ToInt32(varIndex) > this.collection.Count)
           throw new ArgumentOutOfRangeException("varIndex");
-        this.collection.RemoveAt((int)varIndex - 1);
+        this.collection.RemoveAt(Convert.ToInt32(varIndex) - 1);
       }
     }
   }
