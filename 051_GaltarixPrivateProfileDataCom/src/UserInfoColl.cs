@@ -52,11 +52,11 @@ namespace Galtarix.PrivateProfileDataCom
         else
         {
           // Zero passes this range check and then maps to position -1.
-          if (0 > (int)Index ||
-              (int)Index > this.collection.Count)
+          if (0 > Convert.ToInt32(Index) ||
+              Convert.ToInt32(Index) > this.collection.Count)
             throw new ArgumentOutOfRangeException("Index");
 
-          return new UserInfo(this.collection.Values[(int)Index - 1]);
+          return new UserInfo(this.collection.Values[Convert.ToInt32(Index) - 1]);
         }
       }
     }

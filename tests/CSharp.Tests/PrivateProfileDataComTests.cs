@@ -69,7 +69,7 @@ public class PrivateProfileDataComTests
         data.Dispose();
     }
 
-    [Fact] // 051c
+    [Fact] // 051c; a 16-bit position finds a user and a group
     public void UsersAndGroups_AddUpdateDelete_DefaultGroup()
     {
         var data = Open();
@@ -96,6 +96,8 @@ public class PrivateProfileDataComTests
         data.DeleteUser(jane);
         Assert.Equal(1, data.GetUsersColl().Count);
         Assert.Equal(2, data.GetGroupsColl().Count);
+        Assert.NotNull(data.GetUsersColl()[(short)1]);
+        Assert.NotNull(data.GetGroupsColl()[(short)1]);
         data.Dispose();
     }
 
