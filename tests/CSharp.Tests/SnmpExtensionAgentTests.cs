@@ -18,6 +18,7 @@ public class SnmpExtensionAgentTests
 
     // 053a: the agent takes the next number under ExtensionAgents (the licence refusal only warns) and
     // writes Pathname; uninstall removes just its own entry and Pathname. Without SNMP the install fails.
+    // After a gap in the numbers the agent takes the next free one.
     [Fact]
     public void InstallWritesAgentEntryAndUninstallRemovesIt()
     {
@@ -41,6 +42,14 @@ public class SnmpExtensionAgentTests
         using (var oKey = Registry.LocalMachine.OpenSubKey(AgentsKey))
             Assert.Equal(new[] { "0", "1" }, oKey.GetValueNames());
         Assert.Null(AscentInfo.GetRegistrySetting("Pathname", null, false));
+
+        using (var oKey = Registry.LocalMachine.OpenSubKey(AgentsKey, true))
+            oKey.DeleteValue("0");
+        oState = new Hashtable();
+        Installer().Install(oState);
+        Assert.Equal("2", oState["agentNumber"]);
+        using (var oKey = Registry.LocalMachine.OpenSubKey(AgentsKey))
+            Assert.Equal("Another agent", oKey.GetValue("1"));
     }
 
     // 053b: instances of GaltarixCapture_Service (schema from 054's MOF) are written, read by key, listed and deleted.

@@ -66,9 +66,11 @@ namespace SnmpExtensionAgent
             // Set the agent number (count of numbers in the ExtensionAgents folder ...
             //
             int agentId = rk.ValueCount;
+            while (rk.GetValue(String.Format("{0}", agentId)) != null)
+                agentId++;
             // The agent's value name is the current number of values under ExtensionAgents: with
             // three entries already present it becomes "3". If a value of that name exists,
-            // SetValue overwrites it.
+            // the next unused number is taken instead.
             this.agentNumber = String.Format("{0}", agentId);
             //
             // Write out the agentNumber value - claim the registry spot
@@ -120,8 +122,11 @@ namespace SnmpExtensionAgent
                 this.agentNumber = (String)value;       // save for error messages
                 // Removes the value name saved at install time, not a recount. Other agents may
                 // have been added or removed since, so recounting could hit the wrong entry.
-                parentkey.DeleteValue((string)value);
-                parentkey.Close();
+                if (parentkey != null)
+                {
+                    parentkey.DeleteValue((string)value);
+                    parentkey.Close();
+                }
 
                 AscentInfo asc = new AscentInfo();
                 string ascPath = AscentInfo.AscentHKLM;
