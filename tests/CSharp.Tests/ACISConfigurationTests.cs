@@ -117,7 +117,7 @@ public class ACISConfigurationTests
     }
 
     // 002e: alternate central sites; removing one renumbers the site priorities of the profiles
-    // that listed it.
+    // that listed it. A profile another manager added is read with its own site priorities.
     [Fact]
     public void AlternateSiteRemovalRenumbersPriorities()
     {
@@ -142,10 +142,22 @@ public class ACISConfigurationTests
             Assert.Equal(second, priority.SiteGuid);
             Assert.Equal(1, priority.Priority);
         }
+        using (var stale = Manager())
+        using (var manager = Manager())
+        {
+            foreach (var name in new[] { "North", "South" })
+            {
+                var profile = AddProfile(manager, name);
+                profile.AddSitePriority(1, second);
+                manager.UpdateProfile(profile, false);
+            }
+            foreach (var name in new[] { "North", "South" })
+                Assert.Single(stale.GetProfileByName(name).SitePriorityList.Cast<object>());
+        }
     }
 
-    // 002f: modules, batch classes, users and their rights (own, through a group and through Everyone) from
-    // the user profiles (051), user deletion.
+    // 002f: modules, batch classes (a queue row of no batch class is passed over), users and their
+    // rights (own, through a group and through Everyone) from the user profiles (051), user deletion.
     [Fact]
     public void AdminDataListsUsersAndRights()
     {
@@ -160,6 +172,9 @@ public class ACISConfigurationTests
         profiles.AddProfileRight(group, 2, "4");
         profiles.AddProfileRight(2, 3, "Letters");
         profiles.Dispose();
+        var database = Database();
+        database.Execute("INSERT INTO Queue (QueueID, BatchDefID, ProcessID) VALUES (9, 0, 1)", false);
+        database.Close();
         using (var manager = Manager())
         {
             Assert.Equal(4, manager.GetACModuleList().Count);
