@@ -161,7 +161,7 @@ namespace Galtarix.ACIS.ACISConfiguration
 		{
 			lock  (m_oAdminDataLock )
 			{
-				IKdoRecordset oYieldRecordset = null ;
+				IKdoRecordset oBatchRecordset = null ;
 				IKdoRecordset oQueueRecordset = null ;
 				m_oBatchClassHash.Clear ( ) ;
 				try
@@ -169,18 +169,18 @@ namespace Galtarix.ACIS.ACISConfiguration
 					// Both queries sort by BatchDefID so the queue rows can be walked in step with
 					// the batch rows in a single pass, like a merge join.
 					string strSQL = "SELECT * FROM BatchDef WHERE (BatchDefID <> 0) AND (BatchDef.PublishedBatchDefID = 0) ORDER BY BatchDefID" ;
-					oYieldRecordset = oAdminDatabase.OpenRecordset ( strSQL ) ;
+					oBatchRecordset = oAdminDatabase.OpenRecordset ( strSQL ) ;
 
 					// QueueID is the second sort key, so modules are added in queue order within
 					// each batch class.
 					strSQL = "SELECT * FROM Queue WHERE PublishedBatchDefID=0 ORDER BY BatchDefID, QueueID" ;
 					oQueueRecordset = oAdminDatabase.OpenRecordset ( strSQL ) ;
 
-					while ( !oYieldRecordset.EOF )
+					while ( !oBatchRecordset.EOF )
 					{
-						int nCurrentBatchDefID = oYieldRecordset.get_FieldValueLong ( "BatchDefID" ) ;
-						string strBatchName =  oYieldRecordset.get_FieldValueString ( "Name" ) ;
-						string strBatchDescription = oYieldRecordset.get_FieldValueString ( "Description" ) ;
+						int nCurrentBatchDefID = oBatchRecordset.get_FieldValueLong ( "BatchDefID" ) ;
+						string strBatchName =  oBatchRecordset.get_FieldValueString ( "Name" ) ;
+						string strBatchDescription = oBatchRecordset.get_FieldValueString ( "Description" ) ;
 						ACBatchClass oNewBatchClass = new ACBatchClass ( nCurrentBatchDefID , strBatchName , strBatchDescription ) ;
 
 						// The queue cursor is not reset for each batch class; it moves forward
@@ -248,18 +248,18 @@ namespace Galtarix.ACIS.ACISConfiguration
 						// name make Add throw.
 						m_oBatchClassHash.Add ( oNewBatchClass.BatchClassName , oNewBatchClass ) ;
 
-						oYieldRecordset.MoveNext () ;
+						oBatchRecordset.MoveNext () ;
 					}
 				}
 				finally
 				{
-					if ( oYieldRecordset != null )
+					if ( oBatchRecordset != null )
 					{
-						oYieldRecordset.Close () ;
+						oBatchRecordset.Close () ;
 						// The COM recordsets are released in this block even when the load throws,
 						// so the admin database is not left with open cursors.
-						if (Marshal.IsComObject(oYieldRecordset)) Marshal.ReleaseComObject(oYieldRecordset);
-						oYieldRecordset = null ;
+						if (Marshal.IsComObject(oBatchRecordset)) Marshal.ReleaseComObject(oBatchRecordset);
+						oBatchRecordset = null ;
 					}
 
 					if ( oQueueRecordset != null )
