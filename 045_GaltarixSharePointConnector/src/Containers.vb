@@ -560,7 +560,7 @@ Partial Friend Class Containers
     ''' <returns></returns>
     ''' <remarks></remarks>
     Private Function GetFolderSegment(ByRef siteUrlDest As Uri, ByRef folderUrlDest As Uri) As String
-        Dim siteUrlDestWDash As Uri = Nothing
+        Dim siteUrlDestWithSlash As Uri = Nothing
         Dim folderDest As String
         Dim segIndex As Integer
         Dim folderSegment As String
@@ -568,12 +568,12 @@ Partial Friend Class Containers
         ' MakeRelativeUri needs the trailing slash, or the site's last segment would be
         ' counted as part of the relative path.
         If Not siteUrlDest.AbsoluteUri.EndsWith("/") Then
-            siteUrlDestWDash = New Uri(siteUrlDest.AbsoluteUri.ToString + "/")
+            siteUrlDestWithSlash = New Uri(siteUrlDest.AbsoluteUri + "/")
         Else
-            siteUrlDestWDash = siteUrlDest
+            siteUrlDestWithSlash = siteUrlDest
         End If
 
-        folderDest = siteUrlDestWDash.MakeRelativeUri(folderUrlDest).ToString()
+        folderDest = siteUrlDestWithSlash.MakeRelativeUri(folderUrlDest).ToString()
         segIndex = folderDest.IndexOf("/")
         folderSegment = folderDest.Substring(segIndex, folderDest.Length - segIndex)
 
@@ -626,7 +626,7 @@ Partial Friend Class Containers
             Throw New UnauthorizedException(My.Resources.UnauthorizedGetListItems, ex, _connector.SiteURL.ToString())
         Catch ex As FaultException
             If ex.ListNotFound Then
-                Throw New ContainerNotFoundException(String.Format(My.Resources.LibrayNotFound, libraryUrl.AbsoluteUri.ToString()), libraryUrl.AbsoluteUri.ToString, Nothing)
+                Throw New ContainerNotFoundException(String.Format(My.Resources.LibrayNotFound, libraryUrl.AbsoluteUri), libraryUrl.AbsoluteUri, Nothing)
             End If
             Throw New ConnectionTargetException(My.Resources.AccessGetListItemsFailed & ex.SoapExceptionDetail, ex, libraryUrl.ToString())
         Catch ex As InvalidOperationException
@@ -904,7 +904,7 @@ Partial Friend Class Containers
 
         ' The folder must exist in relativePath. With no matching row, Item(0) is Nothing and
         ' this line throws.
-        folderID = listItem.SelectNodes("//@ows_ID").Item(0).Value.ToString
+        folderID = listItem.SelectNodes("//@ows_ID").Item(0).Value
         batchForFolderMetaUpdate = New XElement("Batch", New XAttribute("OnError", "Return"),
                                                     New XAttribute("RootFolder", ""),
                                                     New XAttribute("DateInUtc", "True"),
@@ -1221,8 +1221,8 @@ Partial Friend Class Containers
         ' these references. This has to be done in two steps.
         ' A. Get the children of the document set content type that are in the namespace
         '    that identifies the allowed content types. Get their IDs.
-        Dim helper As Galtarix.SharePoint.Connector.SP.Webs.WebsSoapClient = _connector.GetWebsService(siteUrl)
-        Dim contentTypeNode As XElement = helper.GetContentType(docSetContentType.Id)
+        Dim websService As Galtarix.SharePoint.Connector.SP.Webs.WebsSoapClient = _connector.GetWebsService(siteUrl)
+        Dim contentTypeNode As XElement = websService.GetContentType(docSetContentType.Id)
         ' Only XmlDocument elements in the allowedcontenttypes namespace are read. Each child
         ' of theirs carries one allowed id.
         nodes = From element As XElement In contentTypeNode.Elements(Connector.SpNs + "XmlDocuments").Elements(Connector.SpNs + "XmlDocument")
@@ -1255,9 +1255,9 @@ Partial Friend Class Containers
     Public Function GetSiteContentType(siteUrl As Uri, contentTypeId As String) As BackendContentType
         Dim nodes As IEnumerable(Of BackendContentType)
         Dim contentTypes As List(Of BackendContentType)
-        Dim helper As Galtarix.SharePoint.Connector.SP.Webs.WebsSoapClient = _connector.GetWebsService(siteUrl)
+        Dim websService As Galtarix.SharePoint.Connector.SP.Webs.WebsSoapClient = _connector.GetWebsService(siteUrl)
 
-        Dim listNode As XElement = helper.GetContentTypes()
+        Dim listNode As XElement = websService.GetContentTypes()
         ' Matching is by suffix, and the first match wins when several ids end with
         ' contentTypeId.
         nodes = From ct As XElement In listNode.Elements() Let id = ct.Attribute("ID").Value Where id.EndsWith(contentTypeId)

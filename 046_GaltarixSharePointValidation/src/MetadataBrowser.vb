@@ -82,9 +82,9 @@ Public Class MetadataBrowser
                 e.Node.EndEdit(False)
                 e.Node.Text = e.Label
 
-                Dim terdeNode = DirectCast(e.Node, ManagedMetadataViewer.TermTreeNode)
-                terdeNode.Term.Id = newTermId
-                terdeNode.Term.Name = e.Label
+                Dim termNode = DirectCast(e.Node, ManagedMetadataViewer.TermTreeNode)
+                termNode.Term.Id = newTermId
+                termNode.Term.Name = e.Label
 
             Catch ex As Exception
                 MessageBox.Show("Error creating new term: " + ex.Message, My.Resources.MessageTitle, MessageBoxButtons.OK, MessageBoxIcon.Error)

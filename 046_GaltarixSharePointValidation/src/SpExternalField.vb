@@ -119,7 +119,7 @@ Public Class SpExternalField
     Property TargetUrl() As String Implements IExternalField.TargetUrl
         Get
             ' Location must be set before this is read. Create always sets it.
-            Return CType(Me.Location.TargetUrl.ToString(), String)
+            Return Me.Location.TargetUrl.ToString()
         End Get
         Set(ByVal Value As String)
             ' Throws for Nothing or for a string that is not an absolute URI, and the old target

@@ -177,7 +177,7 @@ namespace Galtarix.AscentCapture.Scripting.NetScript
             Guid projectGuid = Guid.NewGuid();
             Guid assemblyGuid = Guid.NewGuid();
 
-            ExpandTemplateMacros(oProjectFolder, projectGuid.ToString("D").ToLower(), assemblyGuid.ToString("B").ToUpper(), strProjectName, strScriptLibraryPath);
+            ExpandTemplateMacros(oProjectFolder, assemblyGuid.ToString("D").ToLower(), projectGuid.ToString("B").ToUpper(), strProjectName, strScriptLibraryPath);
         }
 
         private void ExpandTemplateMacros(DirectoryInfo oDirInfo, string strAssemblyGuid, string strProjectGuid, string strProjectName, string strStartModulePath)
