@@ -349,11 +349,9 @@ Friend Class DbValConnection
                 ' Aliases come from a separate ADODB connection built from the same connection
                 ' string.
                 If Me.config.DatabaseType <> ObroViaType.ObroViaTypeAccess Then
-                    'ORACLE Defect Fix---------------------------------------------------------------
 
                     AppendAliases(oTableCollection)
 
-                    'ORACLE Defect Fix ends ---------------------------------------------------------
 
                 End If
             Else
@@ -505,8 +503,8 @@ Friend Class DbValConnection
         oTables.MoveFirst()
 
         While Not oTables.EOF
-            strType = CType(oTables.Fields("TABLE_TYPE").Value, Object).ToString()
-            strName = CType(oTables.Fields("TABLE_NAME").Value, Object).ToString()
+            strType = oTables.Fields("TABLE_TYPE").Value.ToString()
+            strName = oTables.Fields("TABLE_NAME").Value.ToString()
 
             If strType <> "SYSTEM TABLE" _
             AndAlso strType <> "SYSTEM VIEW" _

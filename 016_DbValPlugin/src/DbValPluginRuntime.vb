@@ -177,20 +177,20 @@ Public Class DbValPluginRuntime
     Dim strSilentMessage As String = String.Empty
 
     'This is the default return value
-    Dim rtimePlugin_RuntimeEvent As DorvolinValPluginRuntimeResult
-    rtimePlugin_RuntimeEvent = DorvolinValPluginRuntimeResult.DorvolinValPluginRuntimeFailure
+    Dim runtimeResult As DorvolinValPluginRuntimeResult
+    runtimeResult = DorvolinValPluginRuntimeResult.DorvolinValPluginRuntimeFailure
 
     If Me.ValidationApplies Then
 
       If Me.DoDatabaseLookup(lngDbLookupError) Then
-        rtimePlugin_RuntimeEvent = DorvolinValPluginRuntimeResult.DorvolinValPluginRuntimeSuccess
+        runtimeResult = DorvolinValPluginRuntimeResult.DorvolinValPluginRuntimeSuccess
       End If
 
     Else
-      rtimePlugin_RuntimeEvent = DorvolinValPluginRuntimeResult.DorvolinValPluginRuntimeSuccess
+      runtimeResult = DorvolinValPluginRuntimeResult.DorvolinValPluginRuntimeSuccess
     End If
 
-    DoDatabaseValidation = rtimePlugin_RuntimeEvent
+    DoDatabaseValidation = runtimeResult
   End Function
 
   ''' <summary>
@@ -249,8 +249,7 @@ Public Class DbValPluginRuntime
         Return m_oValidation.Trigger = ObroViaValTrigger.ObroViaValFieldPostProcess And booMatchInputIndexField
 
       Case Else
-        ' This code equals ObroViaValErrInvalidTrigger in modEnums.
-        Err.Raise(-2147212496)
+        Err.Raise(ObroViaValResource.ObroViaValErrInvalidTrigger)
     End Select
   End Function ' Function ValidationApplies() As Boolean
 
@@ -408,15 +407,15 @@ Public Class DbValPluginRuntime
     Dim strColName, strDBDataType As String
     Dim dtTemp As DateTime
     Dim objdrow As DataRow
-    Dim isNumber As Double
+    Dim dblNumber As Double
 
     objXMLDoc.SetXmlString(strXML)
 
-    Dim lookyPath = "Rows"
-    Dim objRowsData As DataElement = objXMLDoc.FindSingleChildElementByName(lookyPath)
+    Dim strPath = "Rows"
+    Dim objRowsData As DataElement = objXMLDoc.FindSingleChildElementByName(strPath)
 
-    lookyPath = "Row/Columns"
-    objColumsRow = objRowsData.FindSingleChildElementByName(lookyPath)
+    strPath = "Row/Columns"
+    objColumsRow = objRowsData.FindSingleChildElementByName(strPath)
     objDataColumns = objColumsRow.FindAllChildElementsByName("Column")
     For Each objColume In objDataColumns
       strColName = objColume.GetStringAttribute("Name", String.Empty)
@@ -444,24 +443,24 @@ Public Class DbValPluginRuntime
               strDBDataType = "System.Single" Or
               strDBDataType = "System.Decimal" Then
 
-            isNumber = 0
+            dblNumber = 0
 
             ' Invariant culture is tried first, then the current culture, and unparsable text is
             ' kept as it is. For example, "1234.5" becomes "1234,5" under a culture with a comma
             ' decimal separator.
             If Double.TryParse(objColume.ElementText, System.Globalization.NumberStyles.Number,
                                System.Globalization.CultureInfo.InvariantCulture.NumberFormat,
-                               isNumber) Then
+                               dblNumber) Then
 
-              objdrow.Item(strColName) = isNumber.ToString(
+              objdrow.Item(strColName) = dblNumber.ToString(
                 System.Globalization.CultureInfo.CurrentUICulture.NumberFormat)
-              objColume.ElementText = isNumber.ToString(
+              objColume.ElementText = dblNumber.ToString(
                 System.Globalization.CultureInfo.CurrentUICulture.NumberFormat)
 
-            ElseIf Double.TryParse(objColume.ElementText, isNumber) Then
-              objdrow.Item(strColName) = isNumber.ToString(
+            ElseIf Double.TryParse(objColume.ElementText, dblNumber) Then
+              objdrow.Item(strColName) = dblNumber.ToString(
                 System.Globalization.CultureInfo.CurrentUICulture.NumberFormat)
-              objColume.ElementText = isNumber.ToString(
+              objColume.ElementText = dblNumber.ToString(
                 System.Globalization.CultureInfo.CurrentUICulture.NumberFormat)
 
             Else

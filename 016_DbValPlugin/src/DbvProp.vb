@@ -894,7 +894,7 @@ Friend Class DbvProp
     Private Sub cmdHelp_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdHelp.Click
         ' The help topic is a base id plus the selected tab index, so reordering tabs changes
         ' which topic opens.
-        Help.ShowAdmin(156673 + tabDatabase.SelectedIndex)
+        Help.ShowAdmin(HIDD_DATABASE_VALIDATION_DATABASE_TAB + tabDatabase.SelectedIndex)
     End Sub
 
     Protected Overrides Sub OnHelpRequested(ByVal hevent As System.Windows.Forms.HelpEventArgs)

@@ -27,8 +27,7 @@ Friend Class IndexFieldNotFoundException
      ByVal innerException As Exception)
 
     MyBase.New(FormatMessage(message, indexField), innerException)
-    ' Same value as ObroViaValErrIndexFieldNotFound in modEnums.
-    HResult = -2147212495
+    HResult = ObroViaValResource.ObroViaValErrIndexFieldNotFound
 
     m_indexField = indexField
   End Sub

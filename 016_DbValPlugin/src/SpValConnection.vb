@@ -52,7 +52,7 @@ Friend Class SpValConnection
         Dim libList = _connector.GetLibraryCollection(New System.Uri(_config.Name))
         For Each library As IBackendLibrary In libList
             Dim t As New DbValTable
-            t.Name = DirectCast(library, IBackendContainer).Name
+            t.Name = library.Name
             ' The library is kept as XML so LoadColumns can rebuild it without another site
             ' request.
             t.AdditionalData = SerializeList(DirectCast(library, BackendLibrary))
@@ -66,7 +66,7 @@ Friend Class SpValConnection
         Dim list As IBackendLibrary = DeserializeList(oTable.AdditionalData)
 
         If list.Fields Is Nothing OrElse list.Fields.Count = 0 Then
-            list = _connector.GetLibrary(New Uri(_config.Name.TrimEnd("/"c) & "/" & DirectCast(list, IBackendContainer).Id))
+            list = _connector.GetLibrary(New Uri(_config.Name.TrimEnd("/"c) & "/" & list.Id))
             oTable.AdditionalData = SerializeList(DirectCast(list, BackendLibrary))
         End If
 
@@ -136,7 +136,7 @@ Friend Class SpValConnection
 
         Dim r As DialogResult
         Dim form As New SharePointTreeForm
-        form.sharePointTreeView.ContainerTypes = CType(17, IBackendContainer.TypeEnum)
+        form.sharePointTreeView.ContainerTypes = IBackendContainer.TypeEnum.Site Or IBackendContainer.TypeEnum.Library
         form.sharePointTreeView.LibraryBaseTypes = BackendLibrary.LibraryBaseType.GenericList
         form.sharePointTreeView.Connector = _connector
         form.sharePointTreeView.Selected = location
@@ -159,7 +159,7 @@ Friend Class SpValConnection
     End Function
 
     Private Sub DisplayHelp(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
-        Help.ShowAdmin(&H21100)
+        Help.ShowAdmin(HIDD_DATABASE_VALIDATION_SHAREPOINT_BROWSE)
     End Sub
 
 #Region "Connection"
