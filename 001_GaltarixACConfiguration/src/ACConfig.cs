@@ -192,9 +192,9 @@ namespace Galtarix.ACConfiguration
 		public bool IsChanged()
 		{
 			var nKey = GetCurrentProcessUniqueAsKey();
-			var fPrevDtm = this.RetrieveProcessLastReadConfigDateTime(nKey);
+			var dtmLastRead = this.RetrieveProcessLastReadConfigDateTime(nKey);
 
-			return this.IsChangedCompareTo(fPrevDtm);
+			return this.IsChangedCompareTo(dtmLastRead);
 		} // IsChanged
 
 		public bool IsChangedCompareTo(DateTime dtmLastContentsTime)

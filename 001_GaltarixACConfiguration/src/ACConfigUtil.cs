@@ -99,18 +99,18 @@ namespace Galtarix.ACConfiguration
 			else
 				return strSource;
 
-			var aa = new int[strOut.Length];
+			var arrCodes = new int[strOut.Length];
 			for (var i=0;i<strOut.Length;i++)
 			{
-				aa[i] = strOut[i];
+				arrCodes[i] = strOut[i];
 			}
 			var strRes = "";
-			for (var i = 0; i < aa.Length; i++)
+			for (var i = 0; i < arrCodes.Length; i++)
 			{
-				if(i!=(aa.Length-1))
-					strRes = strRes + aa[i].ToString() + ",";
+				if(i!=(arrCodes.Length-1))
+					strRes = strRes + arrCodes[i].ToString() + ",";
 				else
-					strRes = strRes + aa[i].ToString();
+					strRes = strRes + arrCodes[i].ToString();
 			}
 			return strRes;
 		}
