@@ -56,35 +56,35 @@ namespace Galtarix.ACIS.ACISConfiguration
 		/// <returns>True if value is null value and False if value is not a null value or empty</returns>
 		public static bool IsNull ( object oValue , AcisConstant.DataTypeT nDataType )
 		{
-			bool nNull  = false ;
+			bool bNull  = false ;
 
 			if ( nDataType == DataTypeT.STRING )
 			{
 				// A null value becomes an empty string here, so it is not seen as
 				// STRING_NULL_VALUE.
 				string strValue = Convert.ToString ( oValue ) ;
-				nNull = strValue.Equals ( STRING_NULL_VALUE ) ;
+				bNull = strValue.Equals ( STRING_NULL_VALUE ) ;
 			}
 			else if ( nDataType == AcisConstant.DataTypeT.INTEGER )
 			{
 				// Convert.ToInt32 turns a null into 0, not -1, so a null value counts as not null
 				// for INTEGER.
 				int nValue = Convert.ToInt32 ( oValue ) ;
-				nNull = ( nValue == INTEGER_NULL_VALUE ) ;			
+				bNull = ( nValue == INTEGER_NULL_VALUE ) ;			
 			}
 			else if ( nDataType == AcisConstant.DataTypeT.DATETIME )
 			{
 				DateTime oValue1 = Convert.ToDateTime ( oValue ) ;
 				// The null date is the DateTime with zero ticks, which is also what
 				// Convert.ToDateTime returns for null, so a null value counts as null here.
-				nNull = oValue1 == new System.DateTime ( DATETIME_NULL_VALUE ) ;	
+				bNull = oValue1 == new System.DateTime ( DATETIME_NULL_VALUE ) ;	
 			}
 			else if ( nDataType == DataTypeT.COLLECTION )
 			{
-				nNull = ( oValue == null ) ;	
+				bNull = ( oValue == null ) ;	
 			}
 
-			return nNull ;
+			return bNull ;
 		}
 		/// <summary>
 		/// returns a value which represents the null value based on type
@@ -115,7 +115,7 @@ namespace Galtarix.ACIS.ACISConfiguration
 			object oValue = oRecordset.get_FieldValue ( strFieldName ) ;
 			// Database nulls are read as zero ticks, which matches the null value that IsNull uses
 			// for DATETIME.
-			return ( oValue == null || oValue is System.DBNull ) ? new System.DateTime ( 0 ) : (System.DateTime) oValue ;
+			return ( oValue == null || oValue is System.DBNull ) ? new System.DateTime ( DATETIME_NULL_VALUE ) : (System.DateTime) oValue ;
 		}
 
 		public static void LogToConsole ( string strMsg )

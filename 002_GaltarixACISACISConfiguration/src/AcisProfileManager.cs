@@ -748,7 +748,7 @@ namespace Galtarix.ACIS.ACISConfiguration
             oCommand.Execute(false);
             // The output parameter is at index 1, the second added. An unparsable value leaves 0,
             // which means not recalled.
-            int.TryParse(((object)oCommand.get_ParameterValue(1)).ToString(), out nRecalled);
+            int.TryParse(oCommand.get_ParameterValue(1).ToString(), out nRecalled);
           }
         }
       }
@@ -1105,7 +1105,7 @@ namespace Galtarix.ACIS.ACISConfiguration
         }
         catch (Exception exc)
         {
-          AcisConfigException.ThrowAcisConfigException(this, exc as Exception);
+          AcisConfigException.ThrowAcisConfigException(this, exc);
         }
       }          
     }
@@ -1206,7 +1206,7 @@ namespace Galtarix.ACIS.ACISConfiguration
           // 1, for example 4, then -1, then 5. While children are being rewritten,
           // LoadProfileUtility sees -1 or a revision it does not cache, and retries instead of
           // caching a half-written profile.
-          oProfile.Revision = -1;
+          oProfile.Revision = cm_nProfileUpdateInProgress;
           oProfile.Update(oRecordset);
           oRecordset.Update();
           UpdateProfileChildren(oProfile, true);
@@ -2701,7 +2701,7 @@ namespace Galtarix.ACIS.ACISConfiguration
               IAcisSiteProfile oProfile = (IAcisSiteProfile)m_oProfileIDHash[strProfileID];
               // -1 marks a profile whose children are being rewritten by another writer, so it is
               // never accepted as stable even if the cached revision is also -1.
-              if (oProfile.Revision != nRevision || nRevision == -1)
+              if (oProfile.Revision != nRevision || nRevision == cm_nProfileUpdateInProgress)
               {
                 bChanged = true;
               }
@@ -3381,9 +3381,9 @@ namespace Galtarix.ACIS.ACISConfiguration
           // With several rows, the last one describes this site.
           oRecordset.MoveLast();
           string strCurrentSiteGuid = oRecordset.get_FieldValueString("SiteGuid");
-          string m_strSiteName = oRecordset.get_FieldValueString("SiteName");
-          int m_nDatabaseVersion = oRecordset.get_FieldValueLong("VersionNumber");
-          m_oCurrentSiteInfo = new SiteInfo(strCurrentSiteGuid, m_strSiteName, m_nDatabaseVersion);
+          string strSiteName = oRecordset.get_FieldValueString("SiteName");
+          int nDatabaseVersion = oRecordset.get_FieldValueLong("VersionNumber");
+          m_oCurrentSiteInfo = new SiteInfo(strCurrentSiteGuid, strSiteName, nDatabaseVersion);
         }
       }
       finally
@@ -3551,7 +3551,7 @@ namespace Galtarix.ACIS.ACISConfiguration
           int nRevision = oProfile.Revision;
           // Same -1 marker as in AddProfile. Readers retry until the final revision nRevision + 1
           // is written below.
-          oProfile.Revision = -1;
+          oProfile.Revision = cm_nProfileUpdateInProgress;
           oProfile.Update(oRecordset);
           oRecordset.Update();
           UpdateProfileChildren(oProfile, bLicenseChanged);
