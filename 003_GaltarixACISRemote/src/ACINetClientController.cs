@@ -780,10 +780,10 @@ namespace Galtarix.ACIS.Remote
 			IKdoCommand oCmd = ((IKdoDatabase)ACSysDB).GetNewCommand("procGetAcisRTransfer", CommandType.cmdText);
 			using (KcCommand kcDisposer = new KcCommand(ref oCmd))
 			{
-				KdoParameter oParam = ((IKdoCommand)oCmd).AddParameter("strBatchGUID", strBatchGUID, 38) ;
+				KdoParameter oParam = oCmd.AddParameter("strBatchGUID", strBatchGUID, 38) ;
 				using (KcParameter kcParamDisposer = new KcParameter(ref oParam))
 				{
-					IKdoRecordset oRs = ((IKdoCommand)oCmd).OpenRecordset();
+					IKdoRecordset oRs = oCmd.OpenRecordset();
 					using (KcRecordset aciRecDisposer = new KcRecordset(ref oRs))
 					{
 						if (!oRs.EOF)

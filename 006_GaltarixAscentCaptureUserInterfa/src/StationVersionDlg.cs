@@ -482,16 +482,16 @@ namespace Galtarix.AscentCapture.UserInterface
             {
                 // Both values must be present. Otherwise the defaults stay: column 0 with no sort
                 // order.
-                object o1 = AscentInfo.GetSubKeyValue(cm_strRegStationVersion, cm_strRegSortKey, true);
-                object o2 = AscentInfo.GetSubKeyValue(cm_strRegStationVersion, cm_strRegSortDirection, true);
-                if (o1 != null && o2 != null)
+                object oSortKey = AscentInfo.GetSubKeyValue(cm_strRegStationVersion, cm_strRegSortKey, true);
+                object oSortDirection = AscentInfo.GetSubKeyValue(cm_strRegStationVersion, cm_strRegSortDirection, true);
+                if (oSortKey != null && oSortDirection != null)
                 {
-                    int value1 = Convert.ToInt32(o1);
+                    int nSortColumn = Convert.ToInt32(oSortKey);
                     // The direction is stored as SortOrder minus one, so it is shifted back here:
                     // stored 0 becomes Ascending (1) and stored 1 becomes Descending (2).
-                    int value2 = Convert.ToInt32(o2) + 1;
-                    m_lvwColumnSorter.SortColumn = value1;
-                    m_lvwColumnSorter.Order = (SortOrder)value2;
+                    int nSortOrder = Convert.ToInt32(oSortDirection) + 1;
+                    m_lvwColumnSorter.SortColumn = nSortColumn;
+                    m_lvwColumnSorter.Order = (SortOrder)nSortOrder;
                     // Any failure, such as a non-numeric value, is swallowed by the catch below,
                     // and the dialog opens unsorted.
                     lstViewVersions.Sort();

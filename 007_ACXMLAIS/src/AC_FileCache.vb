@@ -208,7 +208,7 @@ Class clsFileCache
 
 		Dim oCachedFile As clsCachedFile
 		Dim oCachedFilesProcessed As List(Of clsCachedFile)
-		Dim poCachedFilesProcessed As List(Of IPage) = Nothing
+		Dim poFilePages As List(Of IPage) = Nothing
 
 		' m_lCurrentFile is 1-based and 0 means no file has been taken yet. At the end Nothing is
 		' returned and the index is not moved.
@@ -228,11 +228,11 @@ Class clsFileCache
 				oCachedFilesProcessed.Add(oCachedFile)
 				LoadCollection(oBatch, oCachedFilesProcessed)
 			End If
-			poCachedFilesProcessed = oCachedFile.PageCollection
+			poFilePages = oCachedFile.PageCollection
 			m_lCachedFilesProcessed = m_lCachedFilesProcessed + 1
 		End If
 		RaiseEvent ProcessingFiles(m_lCachedFilesProcessed, m_oCachedFiles.Count)
-		Return poCachedFilesProcessed
+		Return poFilePages
 
 	End Function
 

@@ -117,10 +117,10 @@ namespace Galtarix.AscentCapture.AdminDataSubstitution
             // RowIndex -1 is the column header.
             if(e.ColumnIndex == cm_nButtonIndex && e.RowIndex != -1)
             {
-                string strDataBase = GetDataGridViewCellString(e.RowIndex, cm_nCurrentItemIndex, dataGridViewListPaths);
+                string strCurrentItem = GetDataGridViewCellString(e.RowIndex, cm_nCurrentItemIndex, dataGridViewListPaths);
 
                 SubstitutionDesForm oForm = new SubstitutionDesForm();
-                oForm.SetData(m_oDicDescription[strDataBase]);
+                oForm.SetData(m_oDicDescription[strCurrentItem]);
                 oForm.ShowDialog();
             }
         }
@@ -135,11 +135,11 @@ namespace Galtarix.AscentCapture.AdminDataSubstitution
             // With no resolver, no external DTD or entity referenced by the stored configuration
             // is fetched.
             oDoc.XmlResolver = null;
-            IACConfig m_oConfig = new ACConfig();
+            IACConfig oConfig = new ACConfig();
             
-			m_oConfig.Initialize(null, null);
+			oConfig.Initialize(null, null);
 
-            oDoc.LoadXml(m_oConfig.Read());
+            oDoc.LoadXml(oConfig.Read());
             XmlNode oAdminNode = oDoc.SelectSingleNode("//ACConfig");
 
             if (oAdminNode == null)
@@ -224,7 +224,7 @@ namespace Galtarix.AscentCapture.AdminDataSubstitution
                 oDoc.WriteTo(oXmlTextWriter);
                 string strXmlContent = oStringWriter.ToString();
 
-                m_oConfig.Write(strXmlContent);
+                oConfig.Write(strXmlContent);
             }
         }
 

@@ -256,15 +256,15 @@ namespace Galtarix.AscentCapture.AdminDataSubstitution
             substitutions = CollectionsUtil.CreateCaseInsensitiveHashtable();
             xslCustomStringStorageTransform = new XslCompiledTransform();
 
-            XmlDocument xmlStylesheet = new XmlDocument();
-            xmlStylesheet.XmlResolver = null;
+            XmlDocument xmlConfig = new XmlDocument();
+            xmlConfig.XmlResolver = null;
             IACConfig acConfig = new ACConfig();
             acConfig.Initialize(null, null);
-            xmlStylesheet.LoadXml(acConfig.Read());
+            xmlConfig.LoadXml(acConfig.Read());
 
             // Rules with an empty Old or New attribute are ignored, both here and, because the
             // XSLT selects the same node set, in the generated transform.
-            XmlNodeList oReplaceNodes = xmlStylesheet.SelectNodes("/ACConfig/AdminDataSubstitution/Replace[@Old != '' and @New != '']");
+            XmlNodeList oReplaceNodes = xmlConfig.SelectNodes("/ACConfig/AdminDataSubstitution/Replace[@Old != '' and @New != '']");
 
             foreach (XmlNode node in oReplaceNodes)
             {
@@ -355,7 +355,7 @@ namespace Galtarix.AscentCapture.AdminDataSubstitution
             StringWriter stringWriter = new StringWriter();
             XmlTextWriter transform = new XmlTextWriter(stringWriter);
 
-            xsltTransComp.Transform(xmlStylesheet.CreateNavigator(), null, transform);
+            xsltTransComp.Transform(xmlConfig.CreateNavigator(), null, transform);
 
             XmlDocument oFinalStylesheet = new XmlDocument();
             oFinalStylesheet.LoadXml(stringWriter.ToString());
@@ -862,7 +862,7 @@ namespace Galtarix.AscentCapture.AdminDataSubstitution
             KdoCommand oKdoCommand = oKdoDatabase.GetNewCommand("qryBatchDef_FromID", CommandType.kdoCmdQuery);
             using (KcCommand oCommand = new KcCommand(ref oKdoCommand))
             {
-                KdoParameter oKdoParameter = oKdoCommand.AddParameter("BatchDefID", (object)batchDefId, 0, ParameterType.kdoParamInput);
+                KdoParameter oKdoParameter = oKdoCommand.AddParameter("BatchDefID", batchDefId, 0, ParameterType.kdoParamInput);
                 using (KcParameter oParameter = new KcParameter(ref oKdoParameter))
                 {
                     KdoRecordset oKdoRecordset = oKdoCommand.OpenRecordset();
@@ -1327,7 +1327,7 @@ namespace Galtarix.AscentCapture.AdminDataSubstitution
 
                                     oKdoRecordset.set_FieldValue("RelSetupID", nKey);
                                     oKdoRecordset.set_FieldValue("Source", strNewSourceName);
-                                    oKdoRecordset.set_FieldValue("SourceType", 1); //For Text constant
+                                    oKdoRecordset.set_FieldValue("SourceType", (int)ReleaseLink.SourceTypeEnum.DORVOLIN_REL_TEXTCONSTANT);
                                     oKdoRecordset.set_FieldValue("Destination", itemCol[i].Destination);
                                     oKdoRecordset.Update();
 
@@ -1450,7 +1450,7 @@ namespace Galtarix.AscentCapture.AdminDataSubstitution
 
                                 oKdoRecordset.set_FieldValue("RelSetupID", nKey);
                                 oKdoRecordset.set_FieldValue("Source", strNewStorageFolder);
-                                oKdoRecordset.set_FieldValue("SourceType", 1); //For Text constant
+                                oKdoRecordset.set_FieldValue("SourceType", (int)ReleaseLink.SourceTypeEnum.DORVOLIN_REL_TEXTCONSTANT);
                                 oKdoRecordset.set_FieldValue("Destination", strKey + "#1#1");
                                 oKdoRecordset.Update();
 
