@@ -1454,8 +1454,7 @@ namespace Galtarix.BatchFilter
 				oBFCEventArgs.strFilterProfileID = "";
 			}
 			// The apply event carries no profile ID.
-			BatchFilterControlEventArgs e1 = new BatchFilterControlEventArgs();
-			OnApplyEvent(e1);
+			OnApplyEvent(new BatchFilterControlEventArgs());
 			m_bDataIsDirty = false;
 
 			// Unselect all profiles

@@ -127,9 +127,9 @@ namespace Galtarix.AscentCapture.BatchNotification
 					// distribute in random order for now
 					Random oRandomizer = new Random();
 					int nStartingIndex = oRandomizer.Next(0, m_UriCache.Count - 1);
-					int nThreadListCount = m_UriCache.Count;
+					int nUriCount = m_UriCache.Count;
 
-					for (int i = nThreadListCount - 1; i >= 0; i--)
+					for (int i = nUriCount - 1; i >= 0; i--)
 					{
 						string strUri = list[nStartingIndex];
 
@@ -341,9 +341,9 @@ namespace Galtarix.AscentCapture.BatchNotification
 					oAscentCaptureServiceRegKey.Close();
 
 					// get the server name for remote access
-					RegistryKey oSvmReg = Registry.LocalMachine.OpenSubKey("SOFTWARE\\Galtarix Image Products\\Ascent Capture\\3.0");
-					string strServerName = (string)oSvmReg.GetValue("ServerName");
-					oSvmReg.Close();
+					RegistryKey oAscentCaptureRegKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\\Galtarix Image Products\\Ascent Capture\\3.0");
+					string strServerName = (string)oAscentCaptureRegKey.GetValue("ServerName");
+					oAscentCaptureRegKey.Close();
 
 					if (strServerName == null || "" == strServerName)
 					{

@@ -403,8 +403,8 @@ namespace Galtarix.AscentCapture.BatchNotification {
                     NotificationConfig config = GetNextNotification();
                     Logit("DoWork: Notification not null = " + (config == null ? "false" : "true") + "  lastsendfail = " + _lastSendFail.ToString());
                     Logit("_lastSendFail is " + _lastSendFail.ToString());
-                    TimeSpan div30Minutes = new System.TimeSpan(0, 0, _configUpdateSeconds);
-                    if (div30Minutes < TimeSpan.FromTicks(DateTime.UtcNow.Ticks - this._lastConfigCheckTicks)) {
+                    TimeSpan configUpdateInterval = new System.TimeSpan(0, 0, _configUpdateSeconds);
+                    if (configUpdateInterval < TimeSpan.FromTicks(DateTime.UtcNow.Ticks - this._lastConfigCheckTicks)) {
                         // The change check runs only after a batch is dequeued, so rereads happen
                         // only when work arrives. GetDefaultConfiguration resets the stamp itself.
                         if (this._oACConfig.IsChanged()) {
@@ -510,8 +510,8 @@ namespace Galtarix.AscentCapture.BatchNotification {
             get {
                 // The folder is per machine, so every process using this path shares one failure
                 // count.
-                string programFilesx86Path = Environment.GetFolderPath(System.Environment.SpecialFolder.CommonApplicationData);
-                string datafolder = System.IO.Path.Combine(programFilesx86Path, "Galtarix\\Front Office Server");
+                string commonAppDataPath = Environment.GetFolderPath(System.Environment.SpecialFolder.CommonApplicationData);
+                string datafolder = System.IO.Path.Combine(commonAppDataPath, "Galtarix\\Front Office Server");
                 return datafolder;
             }
         }

@@ -96,7 +96,7 @@ namespace Galtarix.AscentCapture.BatchNotification {
             }
             catch (Exception exception) {
             }
-            return ToXmlString((KFSNotification)m_KFSNotification);
+            return ToXmlString(m_KFSNotification);
         }
 
         /// <summary>
