@@ -102,7 +102,7 @@ Partial Public Class ACITaskMgr
             SendMessageTimeout(MainProcessHandle, WindowMessage.WM_COPYDATA, hWnd, lParam, 0, m_nMessageTimeout, result)
             fRet = Marshal.GetLastWin32Error()
             nRetry -= 1
-        Loop Until fRet = 0 OrElse nRetry <= 0 OrElse fRet <> 1460
+        Loop Until fRet = 0 OrElse nRetry <= 0 OrElse fRet <> ERROR_TIMEOUT
         ' Both unmanaged blocks are freed once, after the last attempt, so every retry reuses the
         ' same lParam.
         Marshal.FreeHGlobal(copyData.lpData)
@@ -121,7 +121,7 @@ Partial Public Class ACITaskMgr
             SendMessageTimeout(Handle(oTaskType), WindowMessage.WM_COPYDATA, hWnd, lParam, 0, m_nMessageTimeout, result)
             fRet = Marshal.GetLastWin32Error()
             nRetry -= 1
-        Loop Until fRet = 0 OrElse nRetry <= 0 OrElse fRet <> 1460
+        Loop Until fRet = 0 OrElse nRetry <= 0 OrElse fRet <> ERROR_TIMEOUT
         Marshal.FreeHGlobal(copyData.lpData)
         Marshal.FreeHGlobal(lParam)
         Return fRet

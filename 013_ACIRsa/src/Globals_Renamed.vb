@@ -78,10 +78,10 @@ Module Globals_Renamed
 
             Dim nTempTaskType As Integer
             If strTemp(0) = "d" Then
-                nTempTaskType = 2
+                nTempTaskType = ACITaskType.DownloadingProcess
             Else
                 ' Any first character other than "d" gives type 3.
-                nTempTaskType = 3
+                nTempTaskType = ACITaskType.UploadingProcess
             End If
 
             m_nTaskType = CType(nTempTaskType, ACITaskType)

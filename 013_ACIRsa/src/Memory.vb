@@ -9,7 +9,7 @@ Public Class Memory
 
     Private Const LMEM_FIXED As Integer = 0
     Private Const LMEM_ZEROINIT As Integer = &H40
-    Private Const LPTR As Integer = 0 Or &H40
+    Private Const LPTR As Integer = LMEM_FIXED Or LMEM_ZEROINIT
 
     <DllImport("kernel32", SetLastError:=True)> _
     Private Shared Function LocalAlloc(ByVal uFlags As Integer, ByVal uBytes As Integer) As IntPtr

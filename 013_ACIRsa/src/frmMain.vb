@@ -283,7 +283,7 @@ Friend Class frmMain
             Case Messages.WM_LBUTTONDBLCLK
                 Me.Show()
                 SetStatus(m_serverConnect.GetLastAttemptStatus())
-            Case &H205
+            Case Messages.WM_RBUTTONUP
                 ' The form is brought to the foreground first, so the context menu closes when the
                 ' user clicks elsewhere.
                 SetForegroundWindow(Me.Handle)
@@ -897,10 +897,10 @@ Friend Class frmMain
             ' Free only after PtrToStringAuto has made the managed copy that ProcessMessage
             ' received.
             System.Runtime.InteropServices.Marshal.FreeHGlobal(msg.LParam)
-        ElseIf msg.Msg = 1045 Then
+        ElseIf msg.Msg = WM_CHECK_ACISTATUS Then
             ' An lParam of 10 ends the application. DoEvents lets the queued close messages run
             ' before this handler returns.
-            If msg.LParam = New IntPtr(10) Then
+            If msg.LParam = New IntPtr(ACISTATUS_PROCESSERROR) Then
                 Application.Exit()
                 Application.DoEvents()
             Else

@@ -318,7 +318,7 @@ Partial Class MyApplication
         If oRSAServerSettings IsNot Nothing Then
             Dim oLog As New Galtarix.ACIClient.Logger()
             oLog.LogFilePath = Galtarix.RENLETEC.Configuration.AscentInfo.ServerPath + "\\Logs"
-            oLog.UserLogWriteString(20003, String.Format("{0} {1}.", RSAResources.Resources.WarningLogMessage, My.Computer.Name))
+            oLog.UserLogWriteString(absErrorRunRSAOnCentralSite, String.Format("{0} {1}.", RSAResources.Resources.WarningLogMessage, My.Computer.Name))
 
             ' With /s or /silent only the log entry is written.
             If Not Regex.IsMatch([Command](), "[/-](s|silent)\b", RegexOptions.IgnoreCase) Then
