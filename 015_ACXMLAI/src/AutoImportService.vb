@@ -27,10 +27,7 @@ Module clsAscentMsg
 
         ''If a window handle was parsed
         If intWindow Then
-            Dim wp, lp As Integer
-            wp = 0
-            lp = 0
-            PostMessage(intWindow, intMessage, wp, lp)
+            PostMessage(intWindow, intMessage, 0, 0)
         End If
     End Sub
 

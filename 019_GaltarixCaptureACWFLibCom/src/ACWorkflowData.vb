@@ -65,7 +65,6 @@ Public Class ACWorkflowData
 
         ' lHints is passed through unchanged; this class gives it no meaning of its own.
         oCSDKDataElem = m_oACWorkflowData.ExtractSetupACDataElement(lHints)
-        oComDataElem = Nothing
         ' The SDK element is wrapped in the DBLiteOptCom adapter so COM callers get that
         ' library's IACDataElement. Each call yields a new adapter.
         oComDataElem = New ACDataElementAdapter(oCSDKDataElem)
@@ -82,7 +81,6 @@ Public Class ACWorkflowData
         Dim oCSDKDataElem As Galtarix.Capture.SDK.Data.IACDataElement
 
         oCSDKDataElem = m_oACWorkflowData.ExtractRuntimeACDataElement(lHints)
-        oComDataElem = Nothing
         oComDataElem = New ACDataElementAdapter(oCSDKDataElem)
         Return oComDataElem
     End Function
@@ -203,8 +201,7 @@ Public Class ACWorkflowData
             ' no error, and the stored value may be unchanged.
             Try
                 m_oACWorkflowData.BatchCustomStorageString(strName) = Value
-            Catch xx As Exception
-                Dim ss As String = xx.Message
+            Catch
             End Try
 
         End Set

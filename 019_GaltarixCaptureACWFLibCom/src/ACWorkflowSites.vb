@@ -128,15 +128,15 @@ Public Class ACWorkflowSites
     ''' <returns>The enumerator</returns>
     Public Function GetEnumerator() As System.Collections.IEnumerator Implements IACWorkflowSites.GetEnumerator
         Dim oACWorkflowSite As IACWorkflowSite
-        Dim oSDKModule As Galtarix.Capture.SDK.Workflow.IACWorkflowSite
+        Dim oSDKSite As Galtarix.Capture.SDK.Workflow.IACWorkflowSite
         ' Each call replaces the cached list with a fresh snapshot. The returned enumerator
         ' does not see later changes to the underlying collection.
         m_oComVisibleCollection = New ArrayList
-        For Each oSDKModule In m_oACWorkflowSites
+        For Each oSDKSite In m_oACWorkflowSites
             ' Nothing entries are skipped, so enumeration can yield fewer items than the
             ' underlying collection holds.
-            If Not oSDKModule Is Nothing Then
-                oACWorkflowSite = ModuleFactory.CreateACWorkflowSite(oSDKModule)
+            If Not oSDKSite Is Nothing Then
+                oACWorkflowSite = ModuleFactory.CreateACWorkflowSite(oSDKSite)
                 m_oComVisibleCollection.Add(oACWorkflowSite)
             End If
         Next

@@ -53,16 +53,16 @@ Imports System.Runtime.InteropServices
 
 #Region "Public Methods"
     Public Function GetEnumerator() As System.Collections.IEnumerator Implements IACWorkflowStates.GetEnumerator
-        Dim oItem1 As IACWorkflowState
-        Dim oItem2 As SDK.Workflow.IACWorkflowState
+        Dim oACWorkflowState As IACWorkflowState
+        Dim oSDKState As SDK.Workflow.IACWorkflowState
 
         ' Rebuilt on every call, so the list reflects the SDK collection at that moment. Nothing
         ' items are skipped.
         m_oComVisibleCollection = New ArrayList
-        For Each oItem2 In m_oACWorkflowStates
-            If oItem2 IsNot Nothing Then
-                oItem1 = CreateACWorkflowState(oItem2)
-                m_oComVisibleCollection.Add(oItem1)
+        For Each oSDKState In m_oACWorkflowStates
+            If oSDKState IsNot Nothing Then
+                oACWorkflowState = CreateACWorkflowState(oSDKState)
+                m_oComVisibleCollection.Add(oACWorkflowState)
             End If
         Next
         Return m_oComVisibleCollection.GetEnumerator
