@@ -24,79 +24,79 @@ namespace Galtarix.ACDeployUtil
             int count = 0;
 
             /** HKEY_LOCAL_MACHINE/SOFTWARE/Microsoft/Windows/Installer/Folders */
-            RegistryKey subkey = Registry.LocalMachine.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Installer\\Folders", true);
+            RegistryKey foldersKey = Registry.LocalMachine.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Installer\\Folders", true);
 
-            if (subkey != null)
+            if (foldersKey != null)
             {
                 // The value names here are folder paths themselves, so the match is made on the
                 // name and not the data.
-                string[] subkeyNames = subkey.GetValueNames();
+                string[] valueNames = foldersKey.GetValueNames();
                 // Names are taken as an array first, so adding and deleting values in the loop
                 // does not disturb the iteration.
-                foreach (string subkeyName in subkeyNames)
+                foreach (string valueName in valueNames)
                 {
                     // Get the value type
-                    RegistryValueKind valueKind = subkey.GetValueKind(subkeyName);
+                    RegistryValueKind valueKind = foldersKey.GetValueKind(valueName);
 
                     // Matching ignores case, so "c:\old" also matches "C:\Old".
-                    int index = subkeyName.IndexOf(prevServerPath, StringComparison.CurrentCultureIgnoreCase);
-                    if (index == 0 && (subkeyName.Length == prevServerPath.Length || prevServerPath.EndsWith("\\") || subkeyName[prevServerPath.Length] == '\\'))
+                    int index = valueName.IndexOf(prevServerPath, StringComparison.CurrentCultureIgnoreCase);
+                    if (index == 0 && (valueName.Length == prevServerPath.Length || prevServerPath.EndsWith("\\") || valueName[prevServerPath.Length] == '\\'))
                     {
                         // New Key Capture server folder name
                         count++;
-                        StringBuilder newSubkeyName = new StringBuilder(serverPath);
+                        StringBuilder newValueNameBuilder = new StringBuilder(serverPath);
                         // Keeps what follows the first prevServerPath.Length characters; with
                         // "C:\Old" (6 chars) and "D:\New", "C:\Old\bin\" becomes "D:\New\bin\".
-                        newSubkeyName.Append(subkeyName.Substring(prevServerPath.Length));
-                        string newKeyName = newSubkeyName.ToString();
+                        newValueNameBuilder.Append(valueName.Substring(prevServerPath.Length));
+                        string newValueName = newValueNameBuilder.ToString();
 
                         // A registry value cannot be renamed, so the data is written under the new
                         // name and the old name is then removed.
-                        object value = subkey.GetValue(subkeyName);
+                        object value = foldersKey.GetValue(valueName);
 
                         // Set new value
-                        subkey.SetValue(newKeyName, value, valueKind);
+                        foldersKey.SetValue(newValueName, value, valueKind);
 
                         // Delete old value
-                        subkey.DeleteValue(subkeyName);
+                        foldersKey.DeleteValue(valueName);
                     }
                 }
-                subkey.Close();
+                foldersKey.Close();
             }
 
             /** HKEY_LOCAL_MACHINE/SOFTWARE/Microsoft/Window/Installer/UserData */
-            RegistryKey subkey2 = Registry.LocalMachine.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Installer\\UserData", true);
+            RegistryKey userDataKey = Registry.LocalMachine.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Installer\\UserData", true);
 
-            if (subkey2 != null)
+            if (userDataKey != null)
             {
                 // Each subkey here is one user's store; only its Components subkey is scanned.
-                string[] subkeyNames2 = subkey2.GetSubKeyNames();
+                string[] userKeyNames = userDataKey.GetSubKeyNames();
 
-                foreach (string subkeyName in subkeyNames2)
+                foreach (string userKeyName in userKeyNames)
                 {
-                    RegistryKey subkey3 = subkey2.OpenSubKey(subkeyName + "\\Components", true);
+                    RegistryKey componentsKey = userDataKey.OpenSubKey(userKeyName + "\\Components", true);
 
-                    if (subkey3 != null)
+                    if (componentsKey != null)
                     {
-                        string[] subkeyNames3 = subkey3.GetSubKeyNames();
-                        foreach (string subkeyName3 in subkeyNames3)
+                        string[] componentNames = componentsKey.GetSubKeyNames();
+                        foreach (string componentName in componentNames)
                         {
                             // Each component key holds values whose data is an installed path.
-                            RegistryKey subkey4 = subkey3.OpenSubKey(subkeyName3, true);
+                            RegistryKey componentKey = componentsKey.OpenSubKey(componentName, true);
 
-                            if (subkey4 != null)
+                            if (componentKey != null)
                             {
-                                string[] valueNames = subkey4.GetValueNames();
+                                string[] valueNames = componentKey.GetValueNames();
 
                                 foreach (string valueName in valueNames)
                                 {
                                     // Get the value
-                                    string value = subkey4.GetValue(valueName).ToString();
+                                    string value = componentKey.GetValue(valueName).ToString();
                                     // Empty data cannot hold the old path, so it is skipped.
                                     if (!string.IsNullOrEmpty(value))
                                     {
                                         // Get the value type
-                                        RegistryValueKind valueKind = subkey4.GetValueKind(valueName);
+                                        RegistryValueKind valueKind = componentKey.GetValueKind(valueName);
 
                                         // Check if the value contains the previous server path 
                                         int index = value.IndexOf(prevServerPath, StringComparison.CurrentCultureIgnoreCase);
@@ -112,17 +112,17 @@ namespace Galtarix.ACDeployUtil
                                             string newValue = newServerRegValue.ToString();
 
                                             // Set new value
-                                            subkey4.SetValue(valueName, newValue, valueKind);
+                                            componentKey.SetValue(valueName, newValue, valueKind);
                                         }
                                     }
                                 }
-                                subkey4.Close();
+                                componentKey.Close();
                             }
                         }
-                        subkey3.Close();
+                        componentsKey.Close();
                     }
                 }
-                subkey2.Close();
+                userDataKey.Close();
             }
 
             // A count of zero means no record referred to the old path.
