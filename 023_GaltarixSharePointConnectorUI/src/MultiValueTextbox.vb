@@ -619,10 +619,10 @@ Public Class MultiValueTextBox
     Dim txt As String = Text()
     ' Tab characters are stripped from the text. Setting SelectedText raises TextChanged again,
     ' so the nested call removes any further tabs.
-    Dim tabChar As Integer = txt.IndexOf(Chr(9))
+    Dim tabPosition As Integer = txt.IndexOf(Chr(9))
 
-    If (tabChar > -1) Then
-      Me.Select(tabChar, 1)
+    If (tabPosition > -1) Then
+      Me.Select(tabPosition, 1)
       Me.SelectedText = ""
     End If
 

@@ -105,11 +105,10 @@ Public Class SharePointTreeView
                 ' into "b" and "c".
                 Dim RelativeUrl = value.TargetUrl.ToString + "/"
                 Dim RelativeUrlWithoutRoot As String = (RelativeUrl.Substring(n.Container.Path.ToString().Length))
-                Dim TargetUrl As String() = RelativeUrlWithoutRoot.ToString().Split("/".ToCharArray(), StringSplitOptions.RemoveEmptyEntries)
-                For idx As Integer = 0 To TargetUrl.Length - 1
-                    Dim j As Integer = idx + 1
+                Dim pathSegments As String() = RelativeUrlWithoutRoot.Split("/".ToCharArray(), StringSplitOptions.RemoveEmptyEntries)
+                For idx As Integer = 0 To pathSegments.Length - 1
                     Dim RelativeUri As String = _
-                        String.Join("/", TargetUrl.Take(j).Select(Function(p) p).ToArray)
+                        String.Join("/", pathSegments.Take(idx + 1).ToArray)
 
                     ' Each step appends the cumulative path ("b", then "b/c") to the root
                     ' path, and looks for it one level below the previous site.
@@ -311,9 +310,9 @@ Public Class SharePointTreeView
         Dim list As List(Of IBackendContainer) = Nothing
         Select Case childType
             Case IBackendContainer.TypeEnum.Site
-                list = _connector.GetSiteCollection(DirectCast(parentNode.SiteUrl, Uri))
+                list = _connector.GetSiteCollection(parentNode.SiteUrl)
             Case IBackendContainer.TypeEnum.Library
-                list = _connector.GetLibraryCollection(DirectCast(parentNode.SiteUrl, System.Uri)). _
+                list = _connector.GetLibraryCollection(parentNode.SiteUrl). _
                     Where(Function(l)
                               ' Unless LibraryBaseTypes is All, every flag of a library's
                               ' BaseType must also be set in LibraryBaseTypes.
@@ -330,8 +329,8 @@ Public Class SharePointTreeView
                     Select(Function(l) CType(l, IBackendContainer)).ToList
 
             Case IBackendContainer.TypeEnum.Folder
-                list = _connector.GetFolderCollection(DirectCast(parentNode.SiteUrl, System.Uri), _
-                    CType(parentNode.Library, IBackendContainer).Name, parentNode.ContainerFolderPath, ItemLimit.ToString())
+                list = _connector.GetFolderCollection(parentNode.SiteUrl, _
+                    parentNode.Library.Name, parentNode.ContainerFolderPath, ItemLimit.ToString())
 
         End Select
         ' Marked completed before adding, even when the connector returns Nothing, so the
@@ -361,10 +360,10 @@ Public Class SharePointTreeView
         Dim list As List(Of IBackendField) = Nothing
         ' Sites list site columns; libraries list their own columns.
         If parentNode.Container.ContainerType = IBackendContainer.TypeEnum.Site Then
-            list = _connector.GetSiteColumnCollection(DirectCast(parentNode.SiteUrl, Uri))
+            list = _connector.GetSiteColumnCollection(parentNode.SiteUrl)
         Else
-            list = _connector.GetLibraryColumnCollection(DirectCast(parentNode.SiteUrl, Uri), _
-                CType(parentNode.Library, IBackendContainer).Name)
+            list = _connector.GetLibraryColumnCollection(parentNode.SiteUrl, _
+                parentNode.Library.Name)
         End If
         parentNode.QueryState = ContainerTreeNode.QueryStateEnum.QueryCompleted
 
@@ -400,7 +399,7 @@ Public Class SharePointTreeView
     ''' selection entirely.
     ''' </summary>
     Private Sub SharePointTreeAfterSelect(sender As Object, e As TreeViewEventArgs) Handles MyBase.AfterSelect
-        Dim sharepointconnector As New SharePointLocation
+        Dim location As New SharePointLocation
         Dim node As ContainerTreeNode
 
         If TypeOf e.Node Is ContainerTreeNode Then
@@ -411,35 +410,35 @@ Public Class SharePointTreeView
             ' supplies the rest of the path.
             Dim fieldNode As FieldTreeNode = DirectCast(e.Node, FieldTreeNode)
 
-            sharepointconnector.ColumnId = fieldNode.Field.Id
-            sharepointconnector.ColumnDisplayName = fieldNode.Field.DisplayName
+            location.ColumnId = fieldNode.Field.Id
+            location.ColumnDisplayName = fieldNode.Field.DisplayName
 
             node = DirectCast(fieldNode.Parent, ContainerTreeNode)
         End If
         ' The separator is carried over from the previous selection, so folder paths keep the
         ' same format.
-        sharepointconnector.FolderSeparator = Selected.FolderSeparator
+        location.FolderSeparator = Selected.FolderSeparator
         While node IsNot Nothing
             Select Case node.Container.ContainerType
                 Case IBackendContainer.TypeEnum.Site
                     ' The walk goes upward, so only the nearest site sets TargetUrl; outer
                     ' sites are ignored.
-                    If sharepointconnector.TargetUrl Is Nothing Then
-                        sharepointconnector.TargetUrl = DirectCast(node.Container.Path, Uri)
+                    If location.TargetUrl Is Nothing Then
+                        location.TargetUrl = node.Container.Path
                     End If
 
                 Case IBackendContainer.TypeEnum.Library
-                    sharepointconnector.LibraryDisplayName = node.Container.Name
-                    sharepointconnector.LibraryId = node.Container.Id
+                    location.LibraryDisplayName = node.Container.Name
+                    location.LibraryId = node.Container.Id
 
                 Case IBackendContainer.TypeEnum.Folder
                     ' Names are prepended while climbing. For Lib/A/B with "/", B gives "B",
                     ' then A gives "A/B".
-                    If sharepointconnector.FolderNames.Length > 0 Then
-                        sharepointconnector.FolderNames = _
-                            sharepointconnector.FolderSeparator + sharepointconnector.FolderNames
+                    If location.FolderNames.Length > 0 Then
+                        location.FolderNames = _
+                            location.FolderSeparator + location.FolderNames
                     End If
-                    sharepointconnector.FolderNames = node.Container.Name + sharepointconnector.FolderNames
+                    location.FolderNames = node.Container.Name + location.FolderNames
 
             End Select
 
@@ -448,7 +447,7 @@ Public Class SharePointTreeView
 
         End While
 
-        _selected = sharepointconnector
+        _selected = location
     End Sub
 
 End Class
