@@ -258,7 +258,7 @@ Public Class Work
                 ' server's AdminDB folder.
                 sDestinationDirectory = m_strServerPath
 
-                m_oDbCopy.MappingFile = m_strExePath & "\AcMap.xml"
+                m_oDbCopy.MappingFile = m_strExePath & "\" & m_strMappingFile
 
 
                 ' Errors from here on jump to CheckErr, which closes the databases and raises the
@@ -353,7 +353,7 @@ CheckErr:
                     m_oDbCopy = New DbXmlConverter
                 End If
 
-                m_oDbCopy.MappingFile = m_strExePath & "\AcMap.xml"
+                m_oDbCopy.MappingFile = m_strExePath & "\" & m_strMappingFile
                 m_oDbCopy.UseUniversalFormat = True
 
                 ' The old-name map is rebuilt on every Transfer, so GetNewBatchDefIDFromOldName
@@ -595,7 +595,7 @@ CheckErr:
             m_oDbCopy = New DbXmlConverter
         End If
 
-        m_oDbCopy.MappingFile = m_strExePath & "\AcMap.xml"
+        m_oDbCopy.MappingFile = m_strExePath & "\" & m_strMappingFile
 
         m_oDbCopy.CopySamples = True
         m_oDbCopy.CopySblScripts = True
@@ -612,7 +612,7 @@ CheckErr:
         ' at "..\Admin.dtd", one folder above the file.
         CreateDefinitionFiles(sSourceDirectory)
 
-        m_oDbCopy.ExportDataDefinitionFile = "..\Admin.dtd"
+        m_oDbCopy.ExportDataDefinitionFile = "..\" & m_strExportSetupDTD
 
         m_oDbCopy.ExportSetupToXml(dbSrc, m_strDestFile, lPubBatchDefID, lBatchID)
 
@@ -928,7 +928,7 @@ CheckErr:
         Dim oDirectoryInfo As DirectoryInfo = Nothing
 
         If m_oKdoDbAdmin Is Nothing Then
-            Err.Raise(1209, "Work.OpenTheDatabases(35)", My.Resources.strDatabaseNotInitialized)
+            Err.Raise(IDS_DATABASE_NOT_INITIALIZED, "Work.OpenTheDatabases(35)", My.Resources.strDatabaseNotInitialized)
         End If
 
         m_bOpenedMdbSrc = False
@@ -998,7 +998,7 @@ CheckErr:
     Private Sub CreateDefinitionFiles(ByRef strPath As String)
         m_oDbCopy.DataDefinitionType = DbXmlConverter.DorvolinAcXmlDataDefType.DorvolinAcXmlDtd
         m_oDbCopy.ExportDataDefinitionFile = m_strExportSetupDTD
-        m_oDbCopy.ExportSetupDataDefinition(dbSrc, strPath & "\Admin.dtd")
+        m_oDbCopy.ExportSetupDataDefinition(dbSrc, strPath & "\" & m_strExportSetupDTD)
     End Sub
 
     ''' <summary>
@@ -1143,8 +1143,8 @@ CheckErr:
     ''' </summary>
     Private Sub CheckProfilesWithoutBCs(ByVal bCheckProfiles As Boolean)
         If dbDest IsNot Nothing And bCheckProfiles Then
-            Using objResultSetProfilesWithoutBCs As New KcCommand(dbDest.GetNewCommand("procGetRSProfWithoutBCs", CommandType.DorvolinAcCmdTypeStoredProcedure))
-                Using objResults As New KcRecordset(objResultSetProfilesWithoutBCs.OpenRecordset())
+            Using objCommand As New KcCommand(dbDest.GetNewCommand("procGetRSProfWithoutBCs", CommandType.DorvolinAcCmdTypeStoredProcedure))
+                Using objResults As New KcRecordset(objCommand.OpenRecordset())
                     While objResults.EOF() = False
                         m_oAcisXml_Warning(String.Format(DorvolinResourceManager.ReplaceProductTokens(My.Resources.strCheckProfiles), objResults.FieldValueString("Name")))
                         objResults.MoveNext()
