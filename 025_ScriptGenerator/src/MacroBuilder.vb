@@ -141,7 +141,7 @@ Public Class MacroBuilder
 		' is to be overwritten.
 		If Util.FileExists(mvarPathToFile) Then
 			If Not bOverwrite Then
-				Return 2
+				Return ScriptBuilder.StatusNumbers.CustomFileAlreadyExists
 			Else
 				' The handler stays active for the rest of the function, so later runtime
 				' errors also return 5.
@@ -151,20 +151,20 @@ Public Class MacroBuilder
 		End If
 
 		'' Make sure that a default template file of the appropriate type exists.
-		If Not Util.FileExists(GenerateTemplatePath) Then Return 1
+		If Not Util.FileExists(GenerateTemplatePath) Then Return ScriptBuilder.StatusNumbers.DefaultTemplateNotFound
 
 		Dim strMacroText As String = Nothing
 
 		' Generate the contents of the new default macro.
-		If Not GenerateMacroText(strMacroText) Then Return 4
+		If Not GenerateMacroText(strMacroText) Then Return ScriptBuilder.StatusNumbers.UnableToGenerateScript
 
 		' Write out the text to a new custom macro file.
-		If Not CreateCustomMacro(strMacroText) Then Return 5
+		If Not CreateCustomMacro(strMacroText) Then Return ScriptBuilder.StatusNumbers.UnableToCreateCustomFile
 
-		Return 0
+		Return ScriptBuilder.StatusNumbers.SB_SUCCESS
 
 vbError:
-		Return 5
+		Return ScriptBuilder.StatusNumbers.UnableToCreateCustomFile
 	End Function
 
 	''' <summary>

@@ -145,7 +145,7 @@ ErrorAdd:
 
 		Cleanupobjects()
 
-		Return 0
+		Return StatusNumbers.SB_SUCCESS
 	End Function
 
 	Private Function GenerateTemplatePath() As String
@@ -220,15 +220,12 @@ AppendCleanup:
 	Private Function AddEntries(ByRef strScript As String) As Boolean
 		Dim nIndex As Integer
 		Dim oItem As ScriptGenerator.MacroBuilder
-		Dim strPathToFile As String
 		Dim strDerivedName As String
 
 		' The loop is one-based over zero-based lists.
 		For nIndex = 1 To g_cItems.Count
 			oItem = g_cItems(nIndex - 1)
 			strDerivedName = g_cDerived(nIndex - 1)
-
-			strPathToFile = oItem.PathToFile
 
 			If oItem.PathToFile <> "" Then
 				If Not AddCustomMacro(strScript, oItem, strDerivedName) Then
@@ -251,7 +248,6 @@ AppendCleanup:
 	Private Function AddCustomMacro(ByRef strScript As String, ByRef oItem As ScriptGenerator.MacroBuilder, ByRef strDerivedName As String) As Boolean
 		Dim strSnippet As String = Nothing
 
-		Dim path As String = oItem.PathToFile
 		If Not Util.GetTemplateFile(oItem.PathToFile, strSnippet) Then Return False
 
 		If strDerivedName <> "" Then

@@ -35,8 +35,7 @@ UnableToOpen:
 		Dim nIndex As Short
 		Dim strReplaceChar As String = Nothing
 		Dim strOutput As String = Nothing
-		Dim ExternalName As String = strInput
-		For nIndex = 1 To Len(ExternalName)
+		For nIndex = 1 To Len(strInput)
 			strReplaceChar = Mid(strInput, nIndex, 1)
 			If Not (strReplaceChar >= "a" And strReplaceChar <= "z") And
 			  Not (strReplaceChar >= "A" And strReplaceChar <= "Z") And
