@@ -45,7 +45,7 @@ namespace Galtarix.MacroInfo
 		{
 			// Every batch field shares the ID ID_MACRO_BATCH_FIELD, so entries of this kind are
 			// told apart by Name, not by Id.
-			m_lId = (int)Resource.ID_MACRO_BATCH_FIELD;
+			m_lId = Resource.ID_MACRO_BATCH_FIELD;
 			m_sName = sName;
 			m_lFlags = 0;
 			// The caller's integer is cast straight to the enum; a value outside
@@ -58,7 +58,7 @@ namespace Galtarix.MacroInfo
 
 		public void InitEnvField(string sName, string sValue)
 		{
-			m_lId = (int)Resource.ID_MACRO_ENV_FIELD;
+			m_lId = Resource.ID_MACRO_ENV_FIELD;
 			m_sName = sName;
 			m_lFlags = 0;
 			m_lType = MacroEntrySqlTypes.ASB_VARIABLES_SQL_VARCHAR;

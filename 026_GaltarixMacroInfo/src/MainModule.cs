@@ -44,120 +44,120 @@ namespace Galtarix.MacroInfo
 		{
 			int lId;
 
-			lId = (int)Resource.ID_MACRO_TIME;
+			lId = Resource.ID_MACRO_TIME;
 			AddMacro(ref lId, 0, (int)MacroEntrySqlTypes.ASB_VARIABLES_SQL_TIME, "Current Time");
 
-			lId = (int)Resource.ID_MACRO_DATE;
+			lId = Resource.ID_MACRO_DATE;
 			AddMacro(ref lId, 0, (int)MacroEntrySqlTypes.ASB_VARIABLES_SQL_DATE, "Current Date");
 
-			lId = (int)Resource.ID_MACRO_USER_NAME;
+			lId = Resource.ID_MACRO_USER_NAME;
 			AddMacro(ref lId, 0, (int)MacroEntrySqlTypes.ASB_VARIABLES_SQL_VARCHAR, "User Name");
 
-			lId = (int)Resource.ID_MACRO_STATION_ID;
+			lId = Resource.ID_MACRO_STATION_ID;
 			AddMacro(ref lId, 0, (int)MacroEntrySqlTypes.ASB_VARIABLES_SQL_VARCHAR, "Station ID");
 
-			lId = (int)Resource.ID_MACRO_STATION_ID_COMMON_NAME;
+			lId = Resource.ID_MACRO_STATION_ID_COMMON_NAME;
 			AddMacro(ref lId, 0, (int)MacroEntrySqlTypes.ASB_VARIABLES_SQL_VARCHAR, "StationIDCommonName");
 
-			lId = (int)Resource.ID_MACRO_SITE_ID;
+			lId = Resource.ID_MACRO_SITE_ID;
 			AddMacro(ref lId, 0, (int)MacroEntrySqlTypes.ASB_VARIABLES_SQL_BIGINT, "Site ID");
 
-			lId = (int)Resource.ID_MACRO_SEQUENCE_NUMBER;
+			lId = Resource.ID_MACRO_SEQUENCE_NUMBER;
 			AddMacro(ref lId, 0, (int)MacroEntrySqlTypes.ASB_VARIABLES_SQL_BIGINT, "Sequence Number");
 
-			lId = (int)Resource.ID_MACRO_UTC_OFFSET;
+			lId = Resource.ID_MACRO_UTC_OFFSET;
 			AddMacro(ref lId, 0, (int)MacroEntrySqlTypes.ASB_VARIABLES_SQL_VARCHAR, "UTC Offset");
 
-			lId = (int)Resource.ID_MACRO_BATCH_ID;
+			lId = Resource.ID_MACRO_BATCH_ID;
 			AddMacro(ref lId, 0, (int)MacroEntrySqlTypes.ASB_VARIABLES_SQL_VARCHAR, "Batch ID");
 
-			lId = (int)Resource.ID_MACRO_BATCH_NAME;
+			lId = Resource.ID_MACRO_BATCH_NAME;
 			AddMacro(ref lId, (short)MacroEntryFlags.AV_VARIABLES_MACRO_BATCH_AVAILABLE, (int)MacroEntrySqlTypes.ASB_VARIABLES_SQL_VARCHAR, "Batch Name");
 
-			lId = (int)Resource.ID_MACRO_BATCH_DESC;
+			lId = Resource.ID_MACRO_BATCH_DESC;
 			AddMacro(ref lId, (int)MacroEntryFlags.AV_VARIABLES_MACRO_BATCH_AVAILABLE, (int)MacroEntrySqlTypes.ASB_VARIABLES_SQL_VARCHAR, "Batch Description");
 
-			lId = (int)Resource.ID_MACRO_BATCH_REFERENCE_ID;
+			lId = Resource.ID_MACRO_BATCH_REFERENCE_ID;
 			AddMacro(ref lId, (int)MacroEntryFlags.AV_VARIABLES_MACRO_BATCH_AVAILABLE, (int)MacroEntrySqlTypes.ASB_VARIABLES_SQL_VARCHAR, "Batch Reference ID");
 
-			lId = (int)Resource.ID_MACRO_BATCH_DATE;
+			lId = Resource.ID_MACRO_BATCH_DATE;
 			AddMacro(ref lId, (int)MacroEntryFlags.AV_VARIABLES_MACRO_BATCH_AVAILABLE, (int)MacroEntrySqlTypes.ASB_VARIABLES_SQL_DATE, "Batch Creation Date");
 
-			lId = (int)Resource.ID_MACRO_BATCH_TIME;
+			lId = Resource.ID_MACRO_BATCH_TIME;
 			AddMacro(ref lId, (int)MacroEntryFlags.AV_VARIABLES_MACRO_BATCH_AVAILABLE, (int)MacroEntrySqlTypes.ASB_VARIABLES_SQL_TIME, "Batch Creation Time");
 
-			lId = (int)Resource.ID_MACRO_BATCH_GUID;
+			lId = Resource.ID_MACRO_BATCH_GUID;
 			AddMacro(ref lId, (int)MacroEntryFlags.AV_VARIABLES_MACRO_BATCH_AVAILABLE, (int)MacroEntrySqlTypes.ASB_VARIABLES_SQL_VARCHAR, "Batch GUID");
 
-			lId = (int)Resource.ID_MACRO_BATCH_CR_ID;
+			lId = Resource.ID_MACRO_BATCH_CR_ID;
 			AddMacro(ref lId, (int)MacroEntryFlags.AV_VARIABLES_MACRO_BATCH_AVAILABLE, (int)MacroEntrySqlTypes.ASB_VARIABLES_SQL_VARCHAR, "Batch Creator's Station ID");
 
-			lId = (int)Resource.ID_MACRO_BATCH_SCAN_ID;
+			lId = Resource.ID_MACRO_BATCH_SCAN_ID;
 			AddMacro(ref lId, (int)MacroEntryFlags.AV_VARIABLES_MACRO_BATCH_AVAILABLE, (int)MacroEntrySqlTypes.ASB_VARIABLES_SQL_VARCHAR, "Scan Operator's Station ID");
 
-			lId = (int)Resource.ID_MACRO_BATCH_SCAN_USER_ID;
+			lId = Resource.ID_MACRO_BATCH_SCAN_USER_ID;
 			AddMacro(ref lId, (int)MacroEntryFlags.AV_VARIABLES_MACRO_BATCH_AVAILABLE, (int)MacroEntrySqlTypes.ASB_VARIABLES_SQL_VARCHAR, "Scan Operator's User ID");
 
-			lId = (int)Resource.ID_MACRO_BATCH_INDEX_ID;
+			lId = Resource.ID_MACRO_BATCH_INDEX_ID;
 			AddMacro(ref lId, (int)MacroEntryFlags.AV_VARIABLES_MACRO_BATCH_AVAILABLE, (int)MacroEntrySqlTypes.ASB_VARIABLES_SQL_VARCHAR, "Validation Operator's Station ID");
 
-			lId = (int)Resource.ID_MACRO_BATCH_INDEX_OLD_ID;
+			lId = Resource.ID_MACRO_BATCH_INDEX_OLD_ID;
 			// The flags 5 and 8 are passed as literal numbers rather than as MacroEntryFlags
 			// members.
 			AddMacro(ref lId, 5, (int)MacroEntrySqlTypes.ASB_VARIABLES_SQL_VARCHAR, "Index Operator's Station ID");
 
-			lId = (int)Resource.ID_MACRO_DOC_COUNT;
+			lId = Resource.ID_MACRO_DOC_COUNT;
 			AddMacro(ref lId, (int)MacroEntryFlags.AV_VARIABLES_MACRO_BATCH_AVAILABLE, (int)MacroEntrySqlTypes.ASB_VARIABLES_SQL_BIGINT, "Document Count");
 
-			lId = (int)Resource.ID_MACRO_BATCH_CLASS;
+			lId = Resource.ID_MACRO_BATCH_CLASS;
 			AddMacro(ref lId, 8, (int)MacroEntrySqlTypes.ASB_VARIABLES_SQL_VARCHAR, "Batch Class Name");
 
-			lId = (int)Resource.ID_MACRO_DOC_ID;
+			lId = Resource.ID_MACRO_DOC_ID;
 			AddMacro(ref lId, (int)MacroEntryFlags.AV_VARIABLES_MACRO_BATCH_DOC_AVAILABLE, (int)MacroEntrySqlTypes.ASB_VARIABLES_SQL_BIGINT, "Document ID");
 
-			lId = (int)Resource.ID_MACRO_DOC_FORM;
+			lId = Resource.ID_MACRO_DOC_FORM;
 			AddMacro(ref lId, (int)MacroEntryFlags.AV_VARIABLES_MACRO_BATCH_DOC_AVAILABLE, (int)MacroEntrySqlTypes.ASB_VARIABLES_SQL_VARCHAR, "Document Form Name");
 
-			lId = (int)Resource.ID_MACRO_DOC_CLASS;
+			lId = Resource.ID_MACRO_DOC_CLASS;
 			AddMacro(ref lId, (int)MacroEntryFlags.AV_VARIABLES_MACRO_BATCH_DOC_AVAILABLE, (int)MacroEntrySqlTypes.ASB_VARIABLES_SQL_VARCHAR, "Document Class Name");
 
-			lId = (int)Resource.ID_MACRO_DOC_THIN_CLIENT_VALIDATION_USER;
+			lId = Resource.ID_MACRO_DOC_THIN_CLIENT_VALIDATION_USER;
 			AddMacro(ref lId, (int)MacroEntryFlags.AV_VARIABLES_MACRO_BATCH_DOC_AVAILABLE, (int)MacroEntrySqlTypes.ASB_VARIABLES_SQL_VARCHAR, "Remote Validation User ID");
 
-			lId = (int)Resource.ID_MACRO_DOC_FIRST_PAGE_ORIGINAL_FILE_NAME;
+			lId = Resource.ID_MACRO_DOC_FIRST_PAGE_ORIGINAL_FILE_NAME;
 			AddMacro(ref lId, (int)MacroEntryFlags.AV_VARIABLES_MACRO_BATCH_DOC_AVAILABLE, (int)MacroEntrySqlTypes.ASB_VARIABLES_SQL_VARCHAR, "First Page Original File Name");
 
-			lId = (int)Resource.ID_MACRO_DOC_GUID;
+			lId = Resource.ID_MACRO_DOC_GUID;
 			AddMacro(ref lId, (int)MacroEntryFlags.AV_VARIABLES_MACRO_BATCH_DOC_AVAILABLE, (int)MacroEntrySqlTypes.ASB_VARIABLES_SQL_VARCHAR, "Document GUID");
 
-			lId = (int)Resource.ID_MACRO_FIRST_ENDORSER;
+			lId = Resource.ID_MACRO_FIRST_ENDORSER;
 			AddMacro(ref lId, (int)MacroEntryFlags.AV_VARIABLES_MACRO_BATCH_DOC_AVAILABLE, (int)MacroEntrySqlTypes.ASB_VARIABLES_SQL_VARCHAR, "First Page Endorsing String");
 
-			lId = (int)Resource.ID_MACRO_FIRST_IMAGE_ADDRESS;
+			lId = Resource.ID_MACRO_FIRST_IMAGE_ADDRESS;
 			AddMacro(ref lId, (int)MacroEntryFlags.AV_VARIABLES_MACRO_BATCH_DOC_AVAILABLE, (int)MacroEntrySqlTypes.ASB_VARIABLES_SQL_BIGINT, "First Page Image Address");
 
-			lId = (int)Resource.ID_MACRO_FIRST_ROLL_NUMBER;
+			lId = Resource.ID_MACRO_FIRST_ROLL_NUMBER;
 			AddMacro(ref lId, (int)MacroEntryFlags.AV_VARIABLES_MACRO_BATCH_DOC_AVAILABLE, (int)MacroEntrySqlTypes.ASB_VARIABLES_SQL_BIGINT, "First Page Roll Number");
 
-			lId = (int)Resource.ID_MACRO_REPOSITORY_DOCUMENT_ID;
+			lId = Resource.ID_MACRO_REPOSITORY_DOCUMENT_ID;
 			AddMacro(ref lId, (int)MacroEntryFlags.AV_VARIABLES_MACRO_BATCH_DOC_AVAILABLE, (int)MacroEntrySqlTypes.ASB_VARIABLES_SQL_VARCHAR, "Repository Document ID");
 
-			lId = (int)Resource.ID_MACRO_DOC_DATE;
+			lId = Resource.ID_MACRO_DOC_DATE;
 			AddMacro(ref lId, (int)MacroEntryFlags.AV_VARIABLES_MACRO_BATCH_DOC_AVAILABLE, (int)MacroEntrySqlTypes.ASB_VARIABLES_SQL_DATE, "Document Creation Date");
 
-			lId = (int)Resource.ID_MACRO_DOC_TIME;
+			lId = Resource.ID_MACRO_DOC_TIME;
 			AddMacro(ref lId, (int)MacroEntryFlags.AV_VARIABLES_MACRO_BATCH_DOC_AVAILABLE, (int)MacroEntrySqlTypes.ASB_VARIABLES_SQL_TIME, "Document Creation Time");
 
-			lId = (int)Resource.ID_MACRO_OPERATOR_USERID;
+			lId = Resource.ID_MACRO_OPERATOR_USERID;
 			AddMacro(ref lId, 0, (int)MacroEntrySqlTypes.ASB_VARIABLES_SQL_VARCHAR, "Operator User ID");
 
-			lId = (int)Resource.ID_MACRO_OPERATOR_USERNAME;
+			lId = Resource.ID_MACRO_OPERATOR_USERNAME;
 			AddMacro(ref lId, 0, (int)MacroEntrySqlTypes.ASB_VARIABLES_SQL_VARCHAR, "Operator Name");
 
-			lId = (int)Resource.ID_MACRO_OPERATOR_USERDESCRIPTION;
+			lId = Resource.ID_MACRO_OPERATOR_USERDESCRIPTION;
 			AddMacro(ref lId, 0, (int)MacroEntrySqlTypes.ASB_VARIABLES_SQL_VARCHAR, "Operator Description");
 
-			lId = (int)Resource.ID_MACRO_QUEUE;
+			lId = Resource.ID_MACRO_QUEUE;
 			AddMacro(ref lId, 5, (int)MacroEntrySqlTypes.ASB_VARIABLES_SQL_VARCHAR, "Queue");
 		}
 
