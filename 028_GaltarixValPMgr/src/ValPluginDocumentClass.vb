@@ -78,7 +78,7 @@ Friend Class ValPluginDocumentClass
         ' Set before the call because the plugin reads caller, index field and UI support
         ' through its data object, which goes through Controller.
         m_oController = oController
-        RuntimeEvent = CType(oPlugin.RuntimeEvent(nEventType, DirectCast(oData, IValPluginRuntimeData)), DorvolinValPluginRuntimeResult)
+        RuntimeEvent = oPlugin.RuntimeEvent(nEventType, oData)
         ' The first result that is not success ends the chain, and later plugins are not called.
         If RuntimeEvent <> DorvolinValPluginRuntimeResult.DorvolinValPlugRuntimeResultSuccess Then
           Return RuntimeEvent

@@ -28,17 +28,17 @@ Imports System.ComponentModel
     m_strProcessOnlyIndexFieldName = oAbsValidationPluginAssoc.ProcessOnlyIndexFieldName
     m_strCustomStorageString = oAbsValidationPluginAssoc.CustomStorageString
     ' Create plugin instance here.
-    Dim strScriptName As String = oAbsValidationPluginAssoc.ValidationPlugIn.RuntimeProgID
+    Dim strRuntimeProgID As String = oAbsValidationPluginAssoc.ValidationPlugIn.RuntimeProgID
     Dim oPlugin As IValPluginRuntime
     ' A new instance is created for each association from the configured runtime ProgID. An
     ' unregistered ProgID, or an object without IValPluginRuntime, throws and stops loading the
     ' whole document class.
-    oPlugin = DirectCast(CreateObject(strScriptName), IValPluginRuntime)
+    oPlugin = DirectCast(CreateObject(strRuntimeProgID), IValPluginRuntime)
     m_oPlugin = oPlugin
     ' Only the first instance for each ProgID is recorded globally. This association keeps using
     ' its own instance either way.
-    If Not g_oPluginColl.ContainsKey(strScriptName) Then
-      g_oPluginColl.Add(strScriptName, oPlugin)
+    If Not g_oPluginColl.ContainsKey(strRuntimeProgID) Then
+      g_oPluginColl.Add(strRuntimeProgID, oPlugin)
     End If
 
   End Sub

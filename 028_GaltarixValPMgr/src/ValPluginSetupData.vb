@@ -83,9 +83,7 @@ Public Class ValPluginSetupData
         If m_oPlugin Is Nothing Then
             ' The plugin is created only once, from the setup ProgID. If that ProgID cannot be
             ' created, or its object does not implement IValPluginSetup, InitDB throws.
-            Dim oXPI As AbsValidationPlugIn = m_oAssociation.ValidationPlugIn
-            Dim sProgID As String = oXPI.SetupProgID
-            m_oPlugin = CType(CreateObject(sProgID), IValPluginSetup)
+            m_oPlugin = CType(CreateObject(m_oAssociation.ValidationPlugIn.SetupProgID), IValPluginSetup)
         End If
     End Sub
 
