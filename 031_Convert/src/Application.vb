@@ -313,11 +313,10 @@ Module Application
                     Try
                         lServicePackNumber = oRs.FieldValueLong("ServicePackNum")
                     Catch e As COMException
-                        '-T25599-Only catch Field not found error; otherwise let errors escape
+                        'Only catch Field not found error; otherwise let errors escape
                         If e.ErrorCode <> -2147217450 Then
                             Throw
                         End If
-                        '-End of T25599
                     End Try
                 End If
             Finally
@@ -408,7 +407,7 @@ Module Application
         m_oProfiles = New Galtarix.PFCapture.ProfileCapture
         m_oProfiles.InitProfileCapture()
 
-        'TC133609 - Adding the /i command line option to bypass logging in.
+        'The /i command line option bypasses logging in.
         If InStr(Command(), "/i") > 0 Then
             'This allows automated installations by other modules to perform
             'unattended upgrades. Cross-module login is not possible when other
@@ -469,14 +468,12 @@ Module Application
         End Using
     End Sub
 
-    'T33381
     Private Sub ExportBatchCatalogXML()
         Using oAcisDbXmlConverter As New Galtarix.DBCopy.AcisDbXmlConverter
             oAcisDbXmlConverter.SimpleExportCatalogToXml()
         End Using
     End Sub
 
-    ' 33938
     Private Function IsAcisUpgrade() As Boolean
         Dim bAcisUpgrade As Boolean
         Dim strConversion As String
@@ -541,9 +538,9 @@ Module Application
         BackupPreviousSubFolder(strOldVersionPath, strSubPath & "\Scripts")
         Dim strPath As String = Path.Combine(Path.Combine(m_strServerPath, strSubPath), "Samples")
         Dim refFileInfo As FileInfo
-        For Each strFilderName As String In Directory.GetDirectories(strPath)
+        For Each strFolderName As String In Directory.GetDirectories(strPath)
             ' FileInfo.Name on a folder path gives its last segment.
-            refFileInfo = New FileInfo(strFilderName)
+            refFileInfo = New FileInfo(strFolderName)
             BackupPreviousSubFolder(strOldVersionPath, strSubPath & "\Samples\" & refFileInfo.Name)
         Next
     End Sub

@@ -113,7 +113,7 @@ Friend Class BatchesConvert
                               Optional ByVal bCheckBatchExists As Boolean = True)
 
         Dim lExternalBatchID As Integer
-        Dim lOriginalProcessId As Integer
+        Dim lPubBatchDefID As Integer
         Dim oColBatchIDs As Collection
         Dim oRS As Galtarix.IKdoLib.KdoRecordset
         Dim oRSCustomStringStorage As Galtarix.IKdoLib.KdoRecordset = Nothing
@@ -140,7 +140,7 @@ Friend Class BatchesConvert
             While Not bCancel And Not oRS.EOF
 
                 lExternalBatchID = CType(oRS.FieldValue(cm_strExternalBatchID), Integer)
-                lOriginalProcessId = CType(oRS.FieldValue(cm_strBatchDefID), Integer)
+                lPubBatchDefID = CType(oRS.FieldValue(cm_strBatchDefID), Integer)
                 ' Batches whose new database file already exists are skipped and never added to
                 ' the cleanup list, so a rerun neither overwrites nor deletes them.
                 If bCheckBatchExists AndAlso BatchAlreadExists(lExternalBatchID) Then
@@ -156,7 +156,7 @@ Friend Class BatchesConvert
 
                 ' bCheckBatchExists doubles as the delete-on-error flag: with the check off, a
                 ' failed batch keeps its files.
-                If Not ConvertBatch(oRS, oRSCustomStringStorage, strErrMsg, lOriginalProcessId, lExternalBatchID, bCheckBatchExists) Then
+                If Not ConvertBatch(oRS, oRSCustomStringStorage, strErrMsg, lPubBatchDefID, lExternalBatchID, bCheckBatchExists) Then
                     'Log the failure
                     strMsg = String.Format(My.Resources.strConvertBatchFailure, strBatchName, strClassName, strErrMsg)
                     RaiseEvent Warning(strMsg, bCancel)
@@ -292,13 +292,13 @@ Friend Class BatchesConvert
                     Dim strMsg1 As String = ""
                     Dim bCancel1 As Boolean = False
 
-                    Dim lOld1 As Integer = CType(oRS.FieldValue(cm_strBatchDefID), Integer)
+                    Dim lPubBatchDefID As Integer = CType(oRS.FieldValue(cm_strBatchDefID), Integer)
                     Dim strName1 As String = Trim(CType(oRS.FieldValue(cm_strBatchName), String))
                     Dim strClassName1 As String = Trim(CType(oRS.FieldValue(cm_strClassName), String))
 
                     ' No custom string recordset is passed, and the error flag is False, so a
                     ' failed re-conversion never deletes the existing batch files.
-                    If Not ConvertBatch(oRS, Nothing, strErrMsg1, lOld1, lExternalBatchID, False) Then
+                    If Not ConvertBatch(oRS, Nothing, strErrMsg1, lPubBatchDefID, lExternalBatchID, False) Then
                         'Log the failure
                         strMsg1 = String.Format(My.Resources.strConvertBatchFailure, strName1, strClassName1, strErrMsg1)
                         RaiseEvent Warning(strMsg1, bCancel1)
@@ -462,12 +462,12 @@ Friend Class BatchesConvert
                 ' Runs after the commit, so a failure here leaves the converted batch committed
                 ' while the ACS system database is still rolled back in the Catch.
                 Dim strImgDirCopy As String
-                Dim strSqlUpdate As String
+                Dim strSelect As String
                 Dim oRS As Galtarix.IKdoLib.KdoRecordset
                 strImgDirCopy = ReadImgDirCopyValue(oSourceDb)
                 If strImgDirCopy <> "" Then
-                    strSqlUpdate = "SELECT * FROM BatchDef WHERE PublishedBatchDefID=" & lPubBatchDefID
-                    oRS = oACISSystemDB.OpenRecordset(strSqlUpdate)
+                    strSelect = "SELECT * FROM BatchDef WHERE PublishedBatchDefID=" & lPubBatchDefID
+                    oRS = oACISSystemDB.OpenRecordset(strSelect)
                     Try
                         ' Only the first BatchDef row with this PublishedBatchDefID is updated;
                         ' with no row, nothing changes.
