@@ -59,13 +59,13 @@ namespace Galtarix.SDK.CaptureInfo
             get
             {
                 string str;
-                CAbsLoginClass iObject = new CAbsLoginClass();
+                CAbsLoginClass oLogin = new CAbsLoginClass();
                 // ComDisposer ends the scope of the COM object even if Login or SiteInfo throws.
-                using (new ComDisposer((object) iObject))
+                using (new ComDisposer(oLogin))
                 {
-                    iObject.Login("", "");
+                    oLogin.Login("", "");
                     // SiteID is converted to text here, so callers always get a string.
-                    str = iObject.SiteInfo.SiteID.ToString();
+                    str = oLogin.SiteInfo.SiteID.ToString();
                 }
                 return str;
             }
@@ -78,11 +78,11 @@ namespace Galtarix.SDK.CaptureInfo
                 string str;
                 // Same login sequence as SiteID; reading both properties performs two separate
                 // logins.
-                CAbsLoginClass iObject = new CAbsLoginClass();
-                using (new ComDisposer((object) iObject))
+                CAbsLoginClass oLogin = new CAbsLoginClass();
+                using (new ComDisposer(oLogin))
                 {
-                    iObject.Login("", "");
-                    str = iObject.SiteInfo.SiteName;
+                    oLogin.Login("", "");
+                    str = oLogin.SiteInfo.SiteName;
                 }
                 return str;
             }

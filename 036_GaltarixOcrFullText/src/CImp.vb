@@ -345,8 +345,7 @@ Friend Class CImp
 
                 ' When running as a service, the fatal error stops the service after it is
                 ' logged.
-                Dim s As OCRFullTextService = AppStateHolder.GetService()
-                s.Stop()
+                AppStateHolder.GetService().Stop()
 
             Else
                 m_oMainForm.DisplayMsg(message, MsgBoxStyle.Critical, "", "", 0)

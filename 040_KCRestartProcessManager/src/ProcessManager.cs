@@ -1138,11 +1138,11 @@ namespace KCRestartProcessManager
         private int GetServiceStartType(ServiceController oService)
         {
             int nRetVal = 0;
-            string oRegPath = @"System\CurrentControlSet\Services\" + oService.ServiceName;
+            string strRegPath = @"System\CurrentControlSet\Services\" + oService.ServiceName;
 
             try
             {
-                RegistryKey oRootRegKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(oRegPath);
+                RegistryKey oRootRegKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(strRegPath);
                 nRetVal = (int)oRootRegKey.GetValue("Start");
             }
             catch (Exception)
@@ -1158,8 +1158,8 @@ namespace KCRestartProcessManager
                 nStartType == cm_MANUAL_START ||
                 nStartType == cm_DISABLED_START)
             {
-                string oRegPath = @"System\CurrentControlSet\Services\" + oService.ServiceName;
-                RegistryKey oRootRegKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(oRegPath, true);
+                string strRegPath = @"System\CurrentControlSet\Services\" + oService.ServiceName;
+                RegistryKey oRootRegKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(strRegPath, true);
 
                 oRootRegKey.SetValue("Start", nStartType);
             }

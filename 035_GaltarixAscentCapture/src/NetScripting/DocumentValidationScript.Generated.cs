@@ -115,13 +115,13 @@ namespace Galtarix.AscentCapture.NetScripting
         {
             // The args are built before the subscriber check so a non-null object is returned even
             // when no handler is attached; SaveAndSkip then stays false.
-            PreDocumentEventArgs oPrePostEventArgs = new PreDocumentEventArgs(oDocument, bAlreadyProcessed);
+            PreDocumentEventArgs oPreDocumentEventArgs = new PreDocumentEventArgs(oDocument, bAlreadyProcessed);
             if (DocumentPreProcessing != null)
             {
-                DocumentPreProcessing(this, oPrePostEventArgs);
+                DocumentPreProcessing(this, oPreDocumentEventArgs);
             }
             // if no event handler registered then just return the object to keep compatibility with the VB binding. 
-            return oPrePostEventArgs;
+            return oPreDocumentEventArgs;
         }
 
         /// <summary>

@@ -680,15 +680,15 @@ namespace Galtarix.AscentCapture.NetScripting
 		/// <summary>
 		/// Get number format information.
 		/// </summary>
-		/// <param name="nDicimalDigits">Scale.</param>
+		/// <param name="nDecimalDigits">Scale.</param>
 		/// <returns>Number format information.</returns>
-		private static NumberFormatInfo GetNumberFormatInfo(int nDicimalDigits)
+		private static NumberFormatInfo GetNumberFormatInfo(int nDecimalDigits)
 		{
 			// A fresh culture from the LCID is used because the current culture's NumberFormat may
 			// be read-only and setting digits on it would throw.
 			CultureInfo oCultureInfo = new CultureInfo(CultureInfo.CurrentCulture.LCID);
 			NumberFormatInfo oNumberFormatInfo = oCultureInfo.NumberFormat;
-			oNumberFormatInfo.NumberDecimalDigits = nDicimalDigits;
+			oNumberFormatInfo.NumberDecimalDigits = nDecimalDigits;
 			return oNumberFormatInfo;
 		}
 

@@ -110,12 +110,12 @@ namespace Galtarix.AscentCapture.NetScripting
         private PreFolderEventArgs RaiseFolderPreProcessingEvent(IFolder oFolder, Boolean bAlreadyProcessed)
         {
             // Created whether or not a handler is attached, so the return is never null.
-            PreFolderEventArgs oPrePostEventArgs = new PreFolderEventArgs(oFolder, bAlreadyProcessed);
+            PreFolderEventArgs oPreFolderEventArgs = new PreFolderEventArgs(oFolder, bAlreadyProcessed);
             if (FolderPreProcessing != null)
             {
-                FolderPreProcessing(this, oPrePostEventArgs);
+                FolderPreProcessing(this, oPreFolderEventArgs);
             }
-            return oPrePostEventArgs;
+            return oPreFolderEventArgs;
         }
 
         /// <summary>

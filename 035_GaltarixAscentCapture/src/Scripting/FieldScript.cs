@@ -462,12 +462,12 @@ namespace Galtarix.AscentCapture.Scripting
         /// Builds a new culture object each call so changing NumberDecimalDigits does not touch the
         /// shared CurrentCulture info.
         /// </summary>
-        private static NumberFormatInfo GetNumberFormatInfo(int nDicimalDigits)
+        private static NumberFormatInfo GetNumberFormatInfo(int nDecimalDigits)
         {
             CultureInfo oCultureInfo = new CultureInfo(CultureInfo.CurrentCulture.LCID);
             NumberFormatInfo oNumberFormatInfo = oCultureInfo.NumberFormat;
 
-            oNumberFormatInfo.NumberDecimalDigits = nDicimalDigits;
+            oNumberFormatInfo.NumberDecimalDigits = nDecimalDigits;
 
             return oNumberFormatInfo;
         }
