@@ -41,11 +41,11 @@ Public Class ContainerNotFoundException
     ''' InnerException.
     ''' </summary>
     Public Sub New(ByVal strMessage As String, ByVal innerException As Exception)
-        MyBase.New(strMessage, CType(innerException, Exception))
+        MyBase.New(strMessage, innerException)
     End Sub
 
     Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal offendingItemName As String, Optional ByVal offendingItemID As String = Nothing)
-        MyBase.New(strMessage, CType(innerException, Exception), offendingItemName, offendingItemID)
+        MyBase.New(strMessage, innerException, offendingItemName, offendingItemID)
     End Sub
 
     ''' <summary>
@@ -54,7 +54,7 @@ Public Class ContainerNotFoundException
     ''' the base restores.
     ''' </summary>
     Public Sub New(ByVal info As SerializationInfo, ByVal context As StreamingContext)
-        MyBase.New(CType(info, SerializationInfo), context)
+        MyBase.New(info, context)
     End Sub
 
 End Class
@@ -92,23 +92,23 @@ Public Class ConnectionTargetException
     End Sub
 
     Public Sub New(ByVal strMessage As String, ByVal innerException As Exception)
-        MyBase.New(strMessage, CType(innerException, Exception))
+        MyBase.New(strMessage, innerException)
     End Sub
 
     Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal offendingItemName As String, Optional ByVal offendingItemID As String = Nothing)
-        MyBase.New(strMessage, CType(innerException, Exception), offendingItemName, offendingItemID)
+        MyBase.New(strMessage, innerException, offendingItemName, offendingItemID)
     End Sub
 
     Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal offendingItemName As Uri, Optional ByVal offendingItemID As String = Nothing)
         ' Same rule as the other Uri overloads: the Uri must not be Nothing, because ToString
         ' is called while the base constructor's arguments are evaluated.
-        MyBase.New(strMessage, CType(innerException, Exception), offendingItemName.ToString, offendingItemID)
+        MyBase.New(strMessage, innerException, offendingItemName.ToString, offendingItemID)
     End Sub
 
     Public Sub New(ByVal info As SerializationInfo, ByVal context As StreamingContext)
         ' Rebuilding this exception from serialized data depends on this exact signature. It
         ' passes info straight to the base.
-        MyBase.New(CType(info, SerializationInfo), context)
+        MyBase.New(info, context)
     End Sub
 
 End Class
@@ -134,11 +134,11 @@ Public Class InvalidContentTypeException
     End Sub
 
     Public Sub New(ByVal strMessage As String, ByVal innerException As Exception)
-        MyBase.New(strMessage, CType(innerException, Exception))
+        MyBase.New(strMessage, innerException)
     End Sub
 
     Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal offendingItemName As String, ByVal offendingItemID As String)
-        MyBase.New(strMessage, CType(innerException, Exception), offendingItemName, offendingItemID)
+        MyBase.New(strMessage, innerException, offendingItemName, offendingItemID)
     End Sub
 
     ''' <summary>
@@ -146,7 +146,7 @@ Public Class InvalidContentTypeException
     ''' to the base unchanged.
     ''' </summary>
     Public Sub New(ByVal info As SerializationInfo, ByVal context As StreamingContext)
-        MyBase.New(CType(info, SerializationInfo), context)
+        MyBase.New(info, context)
     End Sub
 
 End Class
@@ -172,11 +172,11 @@ Public Class AccessDeniedException
     End Sub
 
     Public Sub New(ByVal strMessage As String, ByVal innerException As Exception)
-        MyBase.New(strMessage, CType(innerException, Exception))
+        MyBase.New(strMessage, innerException)
     End Sub
 
     Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal offendingItemName As String, Optional ByVal offendingItemID As String = Nothing)
-        MyBase.New(strMessage, CType(innerException, Exception), offendingItemName, offendingItemID)
+        MyBase.New(strMessage, innerException, offendingItemName, offendingItemID)
     End Sub
 
     ''' <summary>
@@ -184,7 +184,7 @@ Public Class AccessDeniedException
     ''' to the base unchanged.
     ''' </summary>
     Public Sub New(ByVal info As SerializationInfo, ByVal context As StreamingContext)
-        MyBase.New(CType(info, SerializationInfo), context)
+        MyBase.New(info, context)
     End Sub
 
 End Class
@@ -210,11 +210,11 @@ Public Class ConnectionLostExcepton
     End Sub
 
     Public Sub New(ByVal strMessage As String, ByVal innerException As Exception)
-        MyBase.New(strMessage, CType(innerException, Exception))
+        MyBase.New(strMessage, innerException)
     End Sub
 
     Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal offendingItemName As String, Optional ByVal offendingItemID As String = Nothing)
-        MyBase.New(strMessage, CType(innerException, Exception), offendingItemName, offendingItemID)
+        MyBase.New(strMessage, innerException, offendingItemName, offendingItemID)
     End Sub
 
     ''' <summary>
@@ -222,7 +222,7 @@ Public Class ConnectionLostExcepton
     ''' to the base unchanged.
     ''' </summary>
     Public Sub New(ByVal info As SerializationInfo, ByVal context As StreamingContext)
-        MyBase.New(CType(info, SerializationInfo), context)
+        MyBase.New(info, context)
     End Sub
 
 End Class
@@ -254,7 +254,7 @@ Public Class CreateFolderException
     End Sub
 
     Public Sub New(ByVal strMessage As String, ByVal innerException As Exception)
-        MyBase.New(strMessage, CType(innerException, Exception))
+        MyBase.New(strMessage, innerException)
     End Sub
 
     ''' <summary>
@@ -262,7 +262,7 @@ Public Class CreateFolderException
     ''' Details.
     ''' </summary>
     Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal offendingItemName As String, ByVal offendingItemID As String, ByVal resultsNode As System.Xml.XmlNode)
-        MyBase.New(strMessage, CType(innerException, Exception), offendingItemName, offendingItemID)
+        MyBase.New(strMessage, innerException, offendingItemName, offendingItemID)
         _resultsNode = resultsNode
     End Sub
 
@@ -271,7 +271,7 @@ Public Class CreateFolderException
     ''' object returns the base text alone.
     ''' </summary>
     Public Sub New(ByVal info As SerializationInfo, ByVal context As StreamingContext)
-        MyBase.New(CType(info, SerializationInfo), context)
+        MyBase.New(info, context)
     End Sub
 
     ''' <summary>
@@ -316,11 +316,11 @@ Public Class DestinationException
     End Sub
 
     Public Sub New(ByVal strMessage As String, ByVal innerException As Exception)
-        MyBase.New(strMessage, CType(innerException, Exception))
+        MyBase.New(strMessage, innerException)
     End Sub
 
     Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal offendingItemName As String, Optional ByVal offendingItemID As String = Nothing)
-        MyBase.New(strMessage, CType(innerException, Exception), offendingItemName, offendingItemID)
+        MyBase.New(strMessage, innerException, offendingItemName, offendingItemID)
     End Sub
 
     ''' <summary>
@@ -328,7 +328,7 @@ Public Class DestinationException
     ''' to the base unchanged.
     ''' </summary>
     Public Sub New(ByVal info As SerializationInfo, ByVal context As StreamingContext)
-        MyBase.New(CType(info, SerializationInfo), context)
+        MyBase.New(info, context)
     End Sub
 
 End Class
@@ -388,7 +388,7 @@ Public Class DocumentPartException
     Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal documentPartIndex As Integer)
         ' The inner exception is wrapped first, and the part index is stored after the base
         ' constructor returns.
-        MyBase.New(strMessage, CType(innerException, Exception))
+        MyBase.New(strMessage, innerException)
 
         _documentPartIndex = documentPartIndex
     End Sub
@@ -404,7 +404,7 @@ Public Class DocumentPartException
     Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal offendingItemName As String, ByVal offendingItemID As String, ByVal documentPartIndex As Integer)
         ' All four values are recorded. The base takes the message, inner exception, name and
         ' ID, and this class keeps only the part index.
-        MyBase.New(strMessage, CType(innerException, Exception), offendingItemName, offendingItemID)
+        MyBase.New(strMessage, innerException, offendingItemName, offendingItemID)
 
         _documentPartIndex = documentPartIndex
     End Sub
@@ -424,7 +424,7 @@ Public Class DocumentPartException
     Public Sub New(ByVal info As SerializationInfo, ByVal context As StreamingContext)
         ' No part index is read from info here. An object built by this constructor therefore
         ' keeps the -1 initializer and reports no known document part.
-        MyBase.New(CType(info, SerializationInfo), context)
+        MyBase.New(info, context)
     End Sub
 
     ''' <summary>
@@ -483,7 +483,7 @@ Public Class CheckinFailedException
     ''' <param name="documentPartIndex">The index of the file that causes the exception</param>
     ''' 
     Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal documentPartIndex As Integer)
-        MyBase.New(strMessage, CType(innerException, Exception), documentPartIndex)
+        MyBase.New(strMessage, innerException, documentPartIndex)
     End Sub
 
     ''' <summary>
@@ -496,7 +496,7 @@ Public Class CheckinFailedException
     ''' <param name="documentPartIndex">The index of the file that causes the exception</param>
     ''' 
     Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal offendingItemName As String, ByVal offendingItemID As String, ByVal documentPartIndex As Integer)
-        MyBase.New(strMessage, CType(innerException, Exception), offendingItemName, offendingItemID, documentPartIndex)
+        MyBase.New(strMessage, innerException, offendingItemName, offendingItemID, documentPartIndex)
     End Sub
 
     ''' <summary>
@@ -558,7 +558,7 @@ Public Class CheckoutFailedException
     ''' <param name="innerException">Exception object that is wrapped by this exception</param>
     ''' 
     Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal documentPartIndex As Integer)
-        MyBase.New(strMessage, CType(innerException, Exception), documentPartIndex)
+        MyBase.New(strMessage, innerException, documentPartIndex)
     End Sub
 
     ''' <summary>
@@ -571,7 +571,7 @@ Public Class CheckoutFailedException
     ''' <param name="documentPartIndex">The index of the file that causes the exception</param>
     ''' 
     Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal offendingItemName As String, ByVal offendingItemID As String, ByVal documentPartIndex As Integer)
-        MyBase.New(strMessage, CType(innerException, Exception), offendingItemName, offendingItemID, documentPartIndex)
+        MyBase.New(strMessage, innerException, offendingItemName, offendingItemID, documentPartIndex)
     End Sub
 
     ''' <summary>
@@ -634,7 +634,7 @@ Public Class DeleteDocumentFailedException
     ''' <param name="documentPartIndex">The index of the file that causes the exception</param>
     ''' 
     Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal documentPartIndex As Integer)
-        MyBase.New(strMessage, CType(innerException, Exception), documentPartIndex)
+        MyBase.New(strMessage, innerException, documentPartIndex)
     End Sub
 
     ''' <summary>
@@ -647,7 +647,7 @@ Public Class DeleteDocumentFailedException
     ''' <param name="documentPartIndex">The index of the file that causes the exception</param>
     ''' 
     Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal offendingItemName As String, ByVal offendingItemID As String, ByVal documentPartIndex As Integer)
-        MyBase.New(strMessage, CType(innerException, Exception), offendingItemName, offendingItemID, documentPartIndex)
+        MyBase.New(strMessage, innerException, offendingItemName, offendingItemID, documentPartIndex)
     End Sub
 
     ''' <summary>
@@ -713,7 +713,7 @@ Public Class DocumentLockedException
     ''' <param name="documentPartIndex">The index of the file that causes the exception</param>
     ''' 
     Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal documentPartIndex As Integer)
-        MyBase.New(strMessage, CType(innerException, Exception), documentPartIndex)
+        MyBase.New(strMessage, innerException, documentPartIndex)
     End Sub
 
     ''' <summary>
@@ -726,7 +726,7 @@ Public Class DocumentLockedException
     ''' <param name="documentPartIndex">The index of the file that causes the exception</param>
     ''' 
     Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal offendingItemName As String, ByVal offendingItemID As String, ByVal documentPartIndex As Integer)
-        MyBase.New(strMessage, CType(innerException, Exception), offendingItemName, offendingItemID, documentPartIndex)
+        MyBase.New(strMessage, innerException, offendingItemName, offendingItemID, documentPartIndex)
     End Sub
 
     ''' <summary>
@@ -790,7 +790,7 @@ Public Class FileBlockedException
     ''' <param name="documentPartIndex">The index of the file that causes the exception</param>
     ''' 
     Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal documentPartIndex As Integer)
-        MyBase.New(strMessage, CType(innerException, Exception), documentPartIndex)
+        MyBase.New(strMessage, innerException, documentPartIndex)
     End Sub
 
     ''' <summary>
@@ -803,7 +803,7 @@ Public Class FileBlockedException
     ''' <param name="documentPartIndex">The index of the file that causes the exception</param>
     ''' 
     Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal offendingItemName As String, ByVal offendingItemID As String, ByVal documentPartIndex As Integer)
-        MyBase.New(strMessage, CType(innerException, Exception), offendingItemName, offendingItemID, documentPartIndex)
+        MyBase.New(strMessage, innerException, offendingItemName, offendingItemID, documentPartIndex)
     End Sub
 
     ''' <summary>
@@ -865,7 +865,7 @@ Public Class FilenameTooLongException
     ''' <param name="documentPartIndex">The index of the file that causes the exception</param>
     ''' 
     Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal documentPartIndex As Integer)
-        MyBase.New(strMessage, CType(innerException, Exception), documentPartIndex)
+        MyBase.New(strMessage, innerException, documentPartIndex)
     End Sub
 
     ''' <summary>
@@ -878,7 +878,7 @@ Public Class FilenameTooLongException
     ''' <param name="documentPartIndex">The index of the file that causes the exception</param>
     ''' 
     Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal offendingItemName As String, ByVal offendingItemID As String, ByVal documentPartIndex As Integer)
-        MyBase.New(strMessage, CType(innerException, Exception), offendingItemName, offendingItemID, documentPartIndex)
+        MyBase.New(strMessage, innerException, offendingItemName, offendingItemID, documentPartIndex)
     End Sub
 
     ''' <summary>
@@ -940,7 +940,7 @@ Public Class InvalidFilenameException
     ''' <param name="documentPartIndex">The index of the file that causes the exception</param>
     ''' 
     Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal documentPartIndex As Integer)
-        MyBase.New(strMessage, CType(innerException, Exception), documentPartIndex)
+        MyBase.New(strMessage, innerException, documentPartIndex)
     End Sub
 
     ''' <summary>
@@ -953,7 +953,7 @@ Public Class InvalidFilenameException
     ''' <param name="documentPartIndex">The index of the file that causes the exception</param>
     ''' 
     Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal offendingItemName As String, ByVal offendingItemID As String, ByVal documentPartIndex As Integer)
-        MyBase.New(strMessage, CType(innerException, Exception), offendingItemName, offendingItemID, documentPartIndex)
+        MyBase.New(strMessage, innerException, offendingItemName, offendingItemID, documentPartIndex)
     End Sub
 
     ''' <summary>
@@ -1014,7 +1014,7 @@ Public Class UncheckoutFailedException
     ''' <param name="documentPartIndex">The index of the file that causes the exception</param>
     ''' 
     Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal documentPartIndex As Integer)
-        MyBase.New(strMessage, CType(innerException, Exception), documentPartIndex)
+        MyBase.New(strMessage, innerException, documentPartIndex)
     End Sub
 
     ''' <summary>
@@ -1027,7 +1027,7 @@ Public Class UncheckoutFailedException
     ''' <param name="documentPartIndex">The index of the file that causes the exception</param>
     ''' 
     Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal offendingItemName As String, ByVal offendingItemID As String, ByVal documentPartIndex As Integer)
-        MyBase.New(strMessage, CType(innerException, Exception), offendingItemName, offendingItemID, documentPartIndex)
+        MyBase.New(strMessage, innerException, offendingItemName, offendingItemID, documentPartIndex)
     End Sub
 
     ''' <summary>
@@ -1091,7 +1091,7 @@ Public Class UncheckoutNoPreviousVersionException
     ''' <param name="documentPartIndex">The index of the file that causes the exception</param>
     ''' 
     Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal documentPartIndex As Integer)
-        MyBase.New(strMessage, CType(innerException, Exception), documentPartIndex)
+        MyBase.New(strMessage, innerException, documentPartIndex)
     End Sub
 
     ''' <summary>
@@ -1104,7 +1104,7 @@ Public Class UncheckoutNoPreviousVersionException
     ''' <param name="documentPartIndex">The index of the file that causes the exception</param>
     ''' 
     Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal offendingItemName As String, ByVal offendingItemID As String, ByVal documentPartIndex As Integer)
-        MyBase.New(strMessage, CType(innerException, Exception), offendingItemName, offendingItemID, documentPartIndex)
+        MyBase.New(strMessage, innerException, offendingItemName, offendingItemID, documentPartIndex)
     End Sub
 
     ''' <summary>
@@ -1147,11 +1147,11 @@ Public Class FieldTypeNotSupportedException
     End Sub
 
     Public Sub New(ByVal strMessage As String, ByVal innerException As Exception)
-        MyBase.New(strMessage, CType(innerException, Exception))
+        MyBase.New(strMessage, innerException)
     End Sub
 
     Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal offendingItemName As String, Optional ByVal offendingItemID As String = Nothing)
-        MyBase.New(strMessage, CType(innerException, Exception), offendingItemName, offendingItemID)
+        MyBase.New(strMessage, innerException, offendingItemName, offendingItemID)
     End Sub
 
     ''' <summary>
@@ -1159,7 +1159,7 @@ Public Class FieldTypeNotSupportedException
     ''' to the base unchanged.
     ''' </summary>
     Public Sub New(ByVal info As SerializationInfo, ByVal context As StreamingContext)
-        MyBase.New(CType(info, SerializationInfo), context)
+        MyBase.New(info, context)
     End Sub
 
 End Class
@@ -1203,11 +1203,11 @@ Public Class FolderNameEmptyException
     End Sub
 
     Public Sub New(ByVal strMessage As String, ByVal innerException As Exception)
-        MyBase.New(strMessage, CType(innerException, Exception))
+        MyBase.New(strMessage, innerException)
     End Sub
 
     Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal offendingItemName As String, Optional ByVal offendingItemID As String = Nothing)
-        MyBase.New(strMessage, CType(innerException, Exception), offendingItemName, offendingItemID)
+        MyBase.New(strMessage, innerException, offendingItemName, offendingItemID)
     End Sub
 
     ''' <summary>
@@ -1215,7 +1215,7 @@ Public Class FolderNameEmptyException
     ''' to the base unchanged.
     ''' </summary>
     Public Sub New(ByVal info As SerializationInfo, ByVal context As StreamingContext)
-        MyBase.New(CType(info, SerializationInfo), context)
+        MyBase.New(info, context)
     End Sub
 
 End Class
@@ -1241,11 +1241,11 @@ Public Class FolderNameOrPathTooLongException
     End Sub
 
     Public Sub New(ByVal strMessage As String, ByVal innerException As Exception)
-        MyBase.New(strMessage, CType(innerException, Exception))
+        MyBase.New(strMessage, innerException)
     End Sub
 
     Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal offendingItemName As String, Optional ByVal offendingItemID As String = Nothing)
-        MyBase.New(strMessage, CType(innerException, Exception), offendingItemName, offendingItemID)
+        MyBase.New(strMessage, innerException, offendingItemName, offendingItemID)
     End Sub
 
     ''' <summary>
@@ -1253,7 +1253,7 @@ Public Class FolderNameOrPathTooLongException
     ''' to the base unchanged.
     ''' </summary>
     Public Sub New(ByVal info As SerializationInfo, ByVal context As StreamingContext)
-        MyBase.New(CType(info, SerializationInfo), context)
+        MyBase.New(info, context)
     End Sub
 
 End Class
@@ -1279,11 +1279,11 @@ Public Class InvalidFolderNameException
     End Sub
 
     Public Sub New(ByVal strMessage As String, ByVal innerException As Exception)
-        MyBase.New(strMessage, CType(innerException, Exception))
+        MyBase.New(strMessage, innerException)
     End Sub
 
     Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal offendingItemName As String, Optional ByVal offendingItemID As String = Nothing)
-        MyBase.New(strMessage, CType(innerException, Exception), offendingItemName, offendingItemID)
+        MyBase.New(strMessage, innerException, offendingItemName, offendingItemID)
     End Sub
 
     ''' <summary>
@@ -1291,7 +1291,7 @@ Public Class InvalidFolderNameException
     ''' to the base unchanged.
     ''' </summary>
     Public Sub New(ByVal info As SerializationInfo, ByVal context As StreamingContext)
-        MyBase.New(CType(info, SerializationInfo), context)
+        MyBase.New(info, context)
     End Sub
 
 End Class
@@ -1330,7 +1330,7 @@ Public Class MetadataFormatException
     End Sub
 
     Public Sub New(ByVal strMessage As String, ByVal innerException As Exception)
-        MyBase.New(strMessage, CType(innerException, Exception))
+        MyBase.New(strMessage, innerException)
     End Sub
 
     ''' <summary>
@@ -1338,7 +1338,7 @@ Public Class MetadataFormatException
     ''' extra values are stored after the base is built, because MyBase.New must come first.
     ''' </summary>
     Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal offendingItemName As String, ByVal offendingItemID As String, ByVal invalidData As String, ByVal type As ConnectorInterface.IBackendField.TypeEnum)
-        MyBase.New(strMessage, CType(innerException, Exception), offendingItemName, offendingItemID)
+        MyBase.New(strMessage, innerException, offendingItemName, offendingItemID)
         _invalidData = invalidData
         _type = type
     End Sub
@@ -1348,7 +1348,7 @@ Public Class MetadataFormatException
     ''' Details on a rebuilt object depends on the enum's zero value.
     ''' </summary>
     Public Sub New(ByVal info As SerializationInfo, ByVal context As StreamingContext)
-        MyBase.New(CType(info, SerializationInfo), context)
+        MyBase.New(info, context)
     End Sub
 
     Public Overrides ReadOnly Property Details() As String
@@ -1403,11 +1403,11 @@ Public Class RequiredMetadataMissingException
     End Sub
 
     Public Sub New(ByVal strMessage As String, ByVal innerException As Exception)
-        MyBase.New(strMessage, CType(innerException, Exception))
+        MyBase.New(strMessage, innerException)
     End Sub
 
     Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal offendingItemName As String, Optional ByVal offendingItemID As String = Nothing)
-        MyBase.New(strMessage, CType(innerException, Exception), offendingItemName, offendingItemID)
+        MyBase.New(strMessage, innerException, offendingItemName, offendingItemID)
     End Sub
 
     ''' <summary>
@@ -1415,7 +1415,7 @@ Public Class RequiredMetadataMissingException
     ''' to the base unchanged.
     ''' </summary>
     Public Sub New(ByVal info As SerializationInfo, ByVal context As StreamingContext)
-        MyBase.New(CType(info, SerializationInfo), context)
+        MyBase.New(info, context)
     End Sub
 
 End Class
@@ -1447,14 +1447,14 @@ Public Class UploadException
     End Sub
 
     Public Sub New(ByVal strMessage As String, ByVal innerException As Exception)
-        MyBase.New(strMessage, CType(innerException, Exception))
+        MyBase.New(strMessage, innerException)
     End Sub
 
     ''' <summary>
     ''' The node is kept by reference, so later changes to it show up in Details.
     ''' </summary>
     Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal offendingItemName As String, ByVal offendingItemID As String, ByVal resultsNode As System.Xml.XmlNode)
-        MyBase.New(strMessage, CType(innerException, Exception), offendingItemName, offendingItemID)
+        MyBase.New(strMessage, innerException, offendingItemName, offendingItemID)
         _resultsNode = resultsNode
     End Sub
 
@@ -1463,7 +1463,7 @@ Public Class UploadException
     ''' object returns the base text alone.
     ''' </summary>
     Public Sub New(ByVal info As SerializationInfo, ByVal context As StreamingContext)
-        MyBase.New(CType(info, SerializationInfo), context)
+        MyBase.New(info, context)
     End Sub
 
     ''' <summary>
@@ -1510,11 +1510,11 @@ Public Class UploadTimeoutException
     End Sub
 
     Public Sub New(ByVal strMessage As String, ByVal innerException As Exception)
-        MyBase.New(strMessage, CType(innerException, Exception))
+        MyBase.New(strMessage, innerException)
     End Sub
 
     Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal offendingItemName As String, Optional ByVal offendingItemID As String = Nothing)
-        MyBase.New(strMessage, CType(innerException, Exception), offendingItemName, offendingItemID)
+        MyBase.New(strMessage, innerException, offendingItemName, offendingItemID)
     End Sub
 
     ''' <summary>
@@ -1522,7 +1522,7 @@ Public Class UploadTimeoutException
     ''' to the base unchanged.
     ''' </summary>
     Public Sub New(ByVal info As SerializationInfo, ByVal context As StreamingContext)
-        MyBase.New(CType(info, SerializationInfo), context)
+        MyBase.New(info, context)
     End Sub
 
 End Class
@@ -1548,11 +1548,11 @@ Public Class UnauthorizedException
     End Sub
 
     Public Sub New(ByVal strMessage As String, ByVal innerException As Exception)
-        MyBase.New(strMessage, CType(innerException, Exception))
+        MyBase.New(strMessage, innerException)
     End Sub
 
     Public Sub New(ByVal strMessage As String, ByVal innerException As Exception, ByVal offendingItemName As String, Optional ByVal offendingItemID As String = Nothing)
-        MyBase.New(strMessage, CType(innerException, Exception), offendingItemName, offendingItemID)
+        MyBase.New(strMessage, innerException, offendingItemName, offendingItemID)
     End Sub
 
     ''' <summary>
@@ -1560,7 +1560,7 @@ Public Class UnauthorizedException
     ''' to the base unchanged.
     ''' </summary>
     Public Sub New(ByVal info As SerializationInfo, ByVal context As StreamingContext)
-        MyBase.New(CType(info, SerializationInfo), context)
+        MyBase.New(info, context)
     End Sub
 
 End Class

@@ -18,11 +18,11 @@ Public Class MetadataValidator
     ''' Each call builds a new control and loads the term set from the server at once.
     ''' </summary>
     Public Function CreateBrowseControl() As BrowseControl Implements IBrowsable.CreateBrowseControl
-        Dim bCntrl As New MetadataBrowser
-        bCntrl.Connector = Me.SpConnector
-        bCntrl.Field = CType(Me.ExtField.BackendField, TaxonomyBackendField)
-        bCntrl.LoadData()
-        Return bCntrl
+        Dim browser As New MetadataBrowser
+        browser.Connector = Me.SpConnector
+        browser.Field = CType(Me.ExtField.BackendField, TaxonomyBackendField)
+        browser.LoadData()
+        Return browser
     End Function
 
     ''' <summary>

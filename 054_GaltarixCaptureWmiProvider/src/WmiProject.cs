@@ -130,8 +130,8 @@ namespace Galtarix.Capture.WmiProvider
             string server;
             if (s_bUseFQDN == true)
             {
-                //Get the Fully Quailfied Domain Name of the machine
-                server = getFullyQuailfiedDomainName(System.Environment.MachineName);
+                //Get the Fully Qualified Domain Name of the machine
+                server = getFullyQualifiedDomainName(System.Environment.MachineName);
             }
             else
             {
@@ -161,26 +161,26 @@ namespace Galtarix.Capture.WmiProvider
         /// A name other than this machine's name is returned unchanged; a failed DNS lookup also
         /// falls back to the bare machine name.
         /// </summary>
-        private string getFullyQuailfiedDomainName(string machineName)
+        private string getFullyQualifiedDomainName(string machineName)
         {
-            string fullyQuailfiedDomainName; 
+            string fullyQualifiedDomainName; 
             if (machineName.Equals(System.Environment.MachineName, System.StringComparison.OrdinalIgnoreCase))
             {
                 try
                 {                    
-                    IPHostEntry tryGetHostName = Dns.GetHostEntry(machineName);
-                    fullyQuailfiedDomainName = tryGetHostName.HostName;
+                    IPHostEntry hostEntry = Dns.GetHostEntry(machineName);
+                    fullyQualifiedDomainName = hostEntry.HostName;
                  }
                 catch (Exception)
                 {
-                    fullyQuailfiedDomainName = machineName;
+                    fullyQualifiedDomainName = machineName;
                 }
             }
             else
             {
                 return machineName;
             }
-            return fullyQuailfiedDomainName;
+            return fullyQualifiedDomainName;
         }
 
         /// <summary> 
@@ -285,7 +285,7 @@ namespace Galtarix.Capture.WmiProvider
 
         private void GetAndCacheVersion()
         {
-            KChmHlp repository = new KChmHlpClass();
+            KChmHlp helpViewer = new KChmHlpClass();
             try
             {
                 FileVersionInfo versionInfo = FileVersionInfo.GetVersionInfo(Assembly.GetEntryAssembly().Location);
@@ -295,12 +295,12 @@ namespace Galtarix.Capture.WmiProvider
                 this.versionString = String.Format("{0}.{1}.{2} {3}",
                     versionInfo.FileMajorPart, versionInfo.FileMinorPart.ToString().PadLeft(2, '0'),
                     versionInfo.FileBuildPart.ToString().PadLeft(3, '0'),
-                    repository.ServicePack.Length > 0 ? String.Format("({0} {1})", WmiProviderResources.ServicePack, repository.ServicePack) : "");
+                    helpViewer.ServicePack.Length > 0 ? String.Format("({0} {1})", WmiProviderResources.ServicePack, helpViewer.ServicePack) : "");
             }
             finally
             {
                 // The COM object is released even if reading the version fails.
-                if (Marshal.IsComObject(repository)) Marshal.ReleaseComObject(repository);
+                if (Marshal.IsComObject(helpViewer)) Marshal.ReleaseComObject(helpViewer);
             }
         }
 

@@ -31,8 +31,7 @@ namespace Galtarix.ObroVia.Dbms.MsSql
         {
             get
             {
-                string strConnectionString = this.GetConnectionString(m_oConfig.SqlDatabase, m_oConfig.SqlPassword);
-                return (strConnectionString);
+                return this.GetConnectionString(m_oConfig.SqlDatabase, m_oConfig.SqlPassword);
             }
         }
 
@@ -42,15 +41,13 @@ namespace Galtarix.ObroVia.Dbms.MsSql
             {
                 // Uses the configured credentials against the master database, regardless of the
                 // configured SqlDatabase.
-                string strConnectionString = GetAlternateDbSqlConnectionString("master");
-                return (strConnectionString);
+                return GetAlternateDbSqlConnectionString("master");
             }
         }
 
         internal string GetAlternateDbSqlConnectionString(string strDatabase)
         {
-            string strConnectionString = this.GetConnectionString(strDatabase, m_oConfig.SqlPassword);
-            return strConnectionString;
+            return this.GetConnectionString(strDatabase, m_oConfig.SqlPassword);
         }
 
         protected string GetConnectionString(string strDatabase, string strPassword)

@@ -70,9 +70,9 @@ namespace Galtarix.ObroVia.Dbms.MsSql
 
         protected virtual void AddProcedureToCache(string strProcedure, IDorvolinParameterList oParameterList)
         {
-            string strProp = ((Connection)this.Connection).FormatEmbeddedStoredProcedure(strProcedure, oParameterList);
+            string strFormattedProcedure = ((Connection)this.Connection).FormatEmbeddedStoredProcedure(strProcedure, oParameterList);
 
-            AddStatementToCache(strProp, oParameterList);
+            AddStatementToCache(strFormattedProcedure, oParameterList);
         }
 
         private void AddStatementToCache(string strStatement, IDorvolinParameterList oParameterList)
