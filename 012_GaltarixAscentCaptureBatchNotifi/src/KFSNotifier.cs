@@ -61,7 +61,7 @@ namespace Galtarix.AscentCapture.BatchNotification {
         /// seconds at most.
         /// </summary>
         private const int DefaultRetryCount = 3;
-        private const int DefaultRetryCeasefireSeconds = 300;
+        private const int DefaultRetryBackoffSeconds = 300;
         private const int DefaultConfigUpdateSeconds = 60;
         /// <summary>
         /// The static lock guards the queue and the singleton. _eventNotificationReady wakes the
@@ -88,7 +88,7 @@ namespace Galtarix.AscentCapture.BatchNotification {
         private int _servicePort;
         private string _servicePath;
         private int _retryCount;
-        private int _retryCeasefireSeconds;
+        private int _retryBackoffSeconds;
         private int _configUpdateSeconds;
         /// <summary>
         /// UTC ticks of the last configuration read or unchanged check. DoWork compares the elapsed
@@ -114,7 +114,7 @@ namespace Galtarix.AscentCapture.BatchNotification {
         private KFSNotifier() {
             _enabled = true;
             _retryCount = DefaultRetryCount;
-            _retryCeasefireSeconds = DefaultRetryCeasefireSeconds;
+            _retryBackoffSeconds = DefaultRetryBackoffSeconds;
             _configUpdateSeconds = DefaultConfigUpdateSeconds;
             // ACConfig must be initialized before GetDefaultConfiguration reads from it. Both run
             // before the worker starts, so the first pass already sees the configured settings.
@@ -192,9 +192,9 @@ namespace Galtarix.AscentCapture.BatchNotification {
                                 }
                                 break;
                             case "RetryBackoffSeconds":
-                                int.TryParse(xnNotificationItem.InnerText, out _retryCeasefireSeconds);
-                                if (_retryCeasefireSeconds < 0) {
-                                    _retryCeasefireSeconds = 0;
+                                int.TryParse(xnNotificationItem.InnerText, out _retryBackoffSeconds);
+                                if (_retryBackoffSeconds < 0) {
+                                    _retryBackoffSeconds = 0;
                                 }
                                 break;
                             case "ConfigurationUpdateSeconds":
@@ -371,7 +371,7 @@ namespace Galtarix.AscentCapture.BatchNotification {
                         // one 120 seconds ago pause sending. If the last one was 400 seconds ago,
                         // the file is deleted and counting restarts.
                         if (totalRetryCount >= _retryCount && Int64.TryParse(fileTimeStamps, out previousTicks)) {
-                            TimeSpan failurePeriod = new System.TimeSpan(0, 0, _retryCeasefireSeconds);
+                            TimeSpan failurePeriod = new System.TimeSpan(0, 0, _retryBackoffSeconds);
                             isBackoffPeriod = failurePeriod > TimeSpan.FromTicks(DateTime.UtcNow.Ticks - previousTicks);
                             success = !isBackoffPeriod;
                         }

@@ -123,14 +123,14 @@ Friend Class ServerConnect
         Dim bUseInterval As Boolean
         Dim bRetry As Boolean
         Dim dtInterval As TimeSpan
-        Dim dtFirstConnectFail As Date
+        Dim dtStart As Date
         Dim dtRetrynterval As TimeSpan
         Dim dtRetryTimeout As TimeSpan
         Dim dtNextInterval As Date
         Dim dtNextRetry As Date
 
-        GetConnectParams(dtFirstConnectFail, bUseInterval, dtInterval, bRetry, dtRetrynterval, dtRetryTimeout)
-        dtNextInterval = GetNextInterval(dtFirstConnectFail, bUseInterval, dtInterval, dtNow)
+        GetConnectParams(dtStart, bUseInterval, dtInterval, bRetry, dtRetrynterval, dtRetryTimeout)
+        dtNextInterval = GetNextInterval(dtStart, bUseInterval, dtInterval, dtNow)
         If m_nLastConnectStatus = dorvolinLastConnectStatus.dorvolinLastConnectFail And bRetry Then
             LogMessage("Failed to connect last time and they want to retry")
             ' m_dtFinalRetry is recomputed on every call from the current retry timeout.
@@ -757,8 +757,8 @@ Friend Class ServerConnect
     ''' </summary>
     Private Function RandomDate(ByVal oStartDate As DateTime, ByVal oEndDate As DateTime) As DateTime
         Dim lRange As Integer = CInt(DateDiff(DateInterval.Minute, oStartDate, oEndDate))
-        Dim nSeed As New Random(Now.Millisecond)
-        Dim lRandomNumber As Integer = nSeed.Next(0, lRange)
+        Dim oRandom As New Random(Now.Millisecond)
+        Dim lRandomNumber As Integer = oRandom.Next(0, lRange)
         oStartDate = DateAdd(DateInterval.Minute, lRandomNumber, oStartDate)
         Return oStartDate
     End Function

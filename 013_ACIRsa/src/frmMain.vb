@@ -244,7 +244,6 @@ Friend Class frmMain
         m_serverConnect = New ServerConnect
         SetStatus(m_serverConnect.GetLastAttemptStatus())
 
-        Dim affiliate As Process = Process.GetCurrentProcess
         ' The executable path must be set here, before Init runs below, because Init passes it to
         ' InitMasterTask.
         m_sAciFileName = System.Reflection.Assembly.GetExecutingAssembly().Location

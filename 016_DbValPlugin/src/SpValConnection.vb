@@ -99,8 +99,8 @@ Friend Class SpValConnection
         If String.IsNullOrEmpty(data) Then Return Nothing
 
         ' Must list the same known types as SerializeList or stored data no longer reads back.
-        Dim serializer As Type() = {GetType(BackendField), GetType(BackendContainer)}
-        Dim xmlSer = New DataContractSerializer(GetType(BackendLibrary), serializer)
+        Dim knownTypes As Type() = {GetType(BackendField), GetType(BackendContainer)}
+        Dim xmlSer = New DataContractSerializer(GetType(BackendLibrary), knownTypes)
 
         Dim xmlStream = New System.IO.MemoryStream(System.Text.Encoding.UTF8.GetBytes(data))
         Dim xmlReader = XmlDictionaryReader.CreateTextReader(xmlStream, New XmlDictionaryReaderQuotas)
@@ -110,8 +110,8 @@ Friend Class SpValConnection
     Private Function SerializeList(list As BackendLibrary) As String
         If list Is Nothing Then Return Nothing
 
-        Dim serializer As Type() = {GetType(BackendField), GetType(BackendContainer)}
-        Dim xmlSer = New DataContractSerializer(GetType(BackendLibrary), serializer)
+        Dim knownTypes As Type() = {GetType(BackendField), GetType(BackendContainer)}
+        Dim xmlSer = New DataContractSerializer(GetType(BackendLibrary), knownTypes)
 
         Using xmlStream = New IO.MemoryStream
             Dim xmlWriter As XmlDictionaryWriter = XmlDictionaryWriter.CreateTextWriter(xmlStream, System.Text.Encoding.UTF8)
