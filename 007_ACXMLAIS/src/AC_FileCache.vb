@@ -193,6 +193,7 @@ Class clsFileCache
 			'restore the previous state just in case the
 			'batch object is still valid
 			oBatch.AutomaticSeparationAndFormID = bSavedAutoSep
+			oBatch.SingleDocProcessing = bSavedSingleDocProcessing
 			Throw
 		End Try
 
