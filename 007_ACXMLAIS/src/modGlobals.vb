@@ -159,7 +159,7 @@ Module modMain
 
 		' Return the full base directory.
 
-		Return Left(DirName, FinalBackslashPos)
+		Return Left(DirName, FinalBackslashPos - 1)
 
 	End Function
 End Module
