@@ -85,7 +85,7 @@ Partial Public Class ACITaskMgr
         Dim msgData As COPYDATASTRUCT
         msgData = DirectCast(lParam, COPYDATASTRUCT)
         Dim myEncoder As New System.Text.UTF8Encoding
-        Dim val(msgData.cbData) As [Byte]
+        Dim val(msgData.cbData - 1) As [Byte]
         System.Runtime.InteropServices.Marshal.Copy(msgData.lpData, val, 0, msgData.cbData)
         Dim str As String = myEncoder.GetString(val)
         Return str
