@@ -148,6 +148,7 @@ Partial Class MyApplication
                         ' continue with startup
                     Else
                         MessageBox.Show(RSAResources.Resources.HideRSADialogMessage, RSAResources.Resources.HideRSADialogTitle, MessageBoxButtons.OK, MessageBoxIcon.Information)
+                        MyApplication_Shutdown(Me, EventArgs.Empty)
                         Return False
                     End If
                     frmMain.BatchId = nBatchId
@@ -168,10 +169,12 @@ Partial Class MyApplication
         Catch ex As KU.CouldNotStartException
             ' The service is stopped without a message. Other exceptions are reported first.
             StopThisService()
+            MyApplication_Shutdown(Me, EventArgs.Empty)
             Return False
         Catch ex As Exception
             ProcessUnhandledException(ex)
             StopThisService()
+            MyApplication_Shutdown(Me, EventArgs.Empty)
             Return False
         End Try
     End Function
