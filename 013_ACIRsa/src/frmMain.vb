@@ -785,7 +785,9 @@ Friend Class frmMain
             End If
 
         Catch exec As Exception
-
+            If m_serverConnect IsNot Nothing Then
+                LogUnexpectedError(exec)
+            End If
         End Try
     End Sub
 
