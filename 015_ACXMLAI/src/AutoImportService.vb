@@ -3,7 +3,7 @@ Imports System.Threading
 
 Module clsAscentMsg
 
-    Private Declare Unicode Sub PostMessage Lib "user32" Alias "PostMessage" (ByVal hwnd As Int32, ByVal msg As Int32, ByVal wp As Int32, ByVal lp As Int32)
+    Private Declare Unicode Sub PostMessage Lib "user32" Alias "PostMessageW" (ByVal hwnd As Int32, ByVal msg As Int32, ByVal wp As Int32, ByVal lp As Int32)
 
     ''' <summary>
     ''' Reads "/w" or "/w:" followed by digits as a window handle and "/m" or "/m:" followed by
@@ -52,6 +52,8 @@ Friend Class AutoImportService
         If (m_oAscView IsNot Nothing) Then
             m_oAscView.Dispose()
         End If
+        If disposing AndAlso components IsNot Nothing Then components.Dispose()
+        MyBase.Dispose(disposing)
     End Sub
 
     ''' <summary>
