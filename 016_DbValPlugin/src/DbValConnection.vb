@@ -10,7 +10,7 @@ Imports System.Xml
 Friend Class DbValConnection
     Implements IDbValConnection
 
-    Private Shared csm_strConnectionString As String
+    Private csm_strConnectionString As String
     Private dbConnection As DbConnection
     Private config As DbValConnectionConfig
 
