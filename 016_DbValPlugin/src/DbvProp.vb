@@ -664,7 +664,7 @@ Friend Class DbvProp
         End With
         m_oValidation.AutoFill = Me.chkAutoFill.Checked
         '//clean up old auto fill
-        If Not Me.chkAutoFill.Checked Then
+        If Not Me.chkAutoFill.Checked AndAlso m_oValidation.LookupTable IsNot Nothing Then
             For Each dbvColumn In m_oValidation.LookupTable.Columns.Values
                 Call dbvColumn.RemoveMapping()
             Next
