@@ -144,7 +144,7 @@ Friend Class SpValConnection
         form.Text = _connector.GetSite(_connector.SiteURL).Name
 
         AddHandler form.HelpButtonClicked, AddressOf DisplayHelp
-        r = form.ShowDialog()
+        r = form.ShowDialog(owner)
 
         If r = DialogResult.OK Then
             location = form.sharePointTreeView.Selected
@@ -155,6 +155,7 @@ Friend Class SpValConnection
             End If
         End If
 
+        form.Dispose()
         Return r
     End Function
 
