@@ -158,6 +158,7 @@ Public Class ACWorkflowSites
                 Using m_oACWorkflowSites
                 End Using
             End If
+            m_bDisposed = True
         End If
     End Sub
 
