@@ -14,6 +14,7 @@ Imports System.Runtime.InteropServices
     Private m_oACWorkflowStates As SDK.Workflow.IACWorkflowStates
     Private m_oComVisibleCollection As ArrayList
     Private m_bDisposed As Boolean = False
+    Private m_bDisposeACWorkflowStates As Boolean = False
 #End Region
 
 #Region "Constructors"
@@ -27,6 +28,7 @@ Imports System.Runtime.InteropServices
             typeName = Me.GetType().AssemblyQualifiedName.Replace("ACWFLibCom", "ACWFLib")
             componentType = Type.GetType(typeName)
             m_oACWorkflowStates = Activator.CreateInstance(componentType)
+            m_bDisposeACWorkflowStates = True
         End Sub
 
     Protected Friend Sub New(ByRef oACWorkflowStates As SDK.Workflow.IACWorkflowStates)
@@ -78,9 +80,12 @@ Imports System.Runtime.InteropServices
                 m_oComVisibleCollection.Clear()
             End If
             m_oComVisibleCollection = Nothing
-            ' Using disposes the SDK collection unless it is Nothing. Later calls do nothing.
-            Using m_oACWorkflowStates
-            End Using
+            ' Using disposes the SDK collection, when this wrapper created it, unless it is Nothing.
+            ' Later calls do nothing.
+            If m_bDisposeACWorkflowStates Then
+                Using m_oACWorkflowStates
+                End Using
+            End If
         End If
             m_bDisposed = True
     End Sub
