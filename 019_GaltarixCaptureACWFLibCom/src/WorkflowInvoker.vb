@@ -87,7 +87,7 @@ Imports System.Runtime.InteropServices
         ''' Disposes the controller at most once; later calls do nothing.
         ''' </summary>
         Public Sub Dispose() Implements IDisposable.Dispose
-            If Not m_bDisposed Then
+            If Not m_bDisposed AndAlso m_oACWorkflowController IsNot Nothing Then
                 m_oACWorkflowController.Dispose()
             End If
             m_bDisposed = True
