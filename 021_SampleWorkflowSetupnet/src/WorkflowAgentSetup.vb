@@ -83,6 +83,17 @@ Friend Class WorkflowAgentSetup
     ''' </summary>
     Protected Overrides Sub OnLoad(ByVal e As System.EventArgs)
         MyBase.OnLoad(e)
+        LoadSettings()
+    End Sub
+
+    Protected Overrides Sub OnVisibleChanged(ByVal e As System.EventArgs)
+        MyBase.OnVisibleChanged(e)
+        If Me.Visible Then
+            LoadSettings()
+        End If
+    End Sub
+
+    Private Sub LoadSettings()
         Try
             lblConfidence.Text = lDEFAULT_CONFIDENCE & "%"
             SliderConfidence.Value = lDEFAULT_CONFIDENCE
@@ -104,7 +115,7 @@ Friend Class WorkflowAgentSetup
                 ' The absolute value restores the threshold even in manual mode; only a
                 ' non-negative value selects skipping.
                 SliderConfidence.Value = Math.Abs(lConfdence)
-                If lConfdence >= 0 Then
+                If Not strConfidence.Trim().StartsWith("-") Then
                     lblConfidence.Enabled = True
                     SliderConfidence.Enabled = True
                     OptSkipManual.Checked = True

@@ -60,5 +60,16 @@ Public Class SampleWorkflowSetupTests
                                       Find(Of Button)(dlg, "cmdCancel").PerformClick()
                                   End Sub)
         Assert.Equal("-80", app.ActiveBatchClass.CustomStorageString(Threshold))
+
+        ' Manual validation at 0 is stored as "-0" and shown as manual again.
+        ChooseMenu(ctrl, menu.ID, Sub(dlg)
+                                      Find(Of TrackBar)(dlg, "SliderConfidence").Value = 0
+                                      Find(Of Button)(dlg, "cmdOK").PerformClick()
+                                  End Sub)
+        ChooseMenu(ctrl, menu.ID, Sub(dlg)
+                                      shown = Find(Of RadioButton)(dlg, "OptManuallyValidate").Checked.ToString()
+                                      Find(Of Button)(dlg, "cmdCancel").PerformClick()
+                                  End Sub)
+        Assert.Equal("True -0", shown & " " & app.ActiveBatchClass.CustomStorageString(Threshold))
     End Sub
 End Class
