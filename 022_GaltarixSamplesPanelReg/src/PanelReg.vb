@@ -277,7 +277,7 @@ Friend Class PanelReg
 
            DeleteKeys = True
            Try
-               strRegistryBranch = "Software\Galtarix Image Products\Ascent Capture\3.0\" & strKey & "\"
+               strRegistryBranch = "Software\Galtarix Image Products\Ascent Capture\3.0\" & strKey & "\User Panels\" & txtPanelName.Text
                Registry.LocalMachine.DeleteSubKeyTree(strRegistryBranch)
            Catch excep
                MsgBox("Error deleting " & strKey & ". " & excep.Message)
@@ -359,8 +359,12 @@ Friend Class PanelReg
                ' "...\Menus\Batch\OnSplit". A row with only one of the two boxes filled writes
                ' nothing.
                regKey = Registry.LocalMachine.CreateSubKey(strMenuRegistry)
-               ' Set the string values
-               regKey.SetValue("Text", txtMenuText.Text)
+               Try
+                   ' Set the string values
+                   regKey.SetValue("Text", txtMenuText.Text)
+               Finally
+                   regKey.Close()
+               End Try
            End If
        End Sub
 

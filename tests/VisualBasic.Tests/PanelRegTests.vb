@@ -67,8 +67,11 @@ Public Class PanelRegTests
             End Using
             Assert.Null(Registry.LocalMachine.OpenSubKey(TestSite.ProductKey & "\Ascent Capture - Validation"))
 
+            ' Remove deletes this panel only: the module's other panels stay.
+            Registry.LocalMachine.CreateSubKey(ScanPanels & "\Notes").Close()
             Click(form, "cmdRemove")
-            Assert.Null(Registry.LocalMachine.OpenSubKey(ScanPanels))
+            Assert.Null(Registry.LocalMachine.OpenSubKey(ScanPanels & "\Totals"))
+            Assert.NotNull(Registry.LocalMachine.OpenSubKey(ScanPanels & "\Notes"))
         Finally
             form.Close()
         End Try
