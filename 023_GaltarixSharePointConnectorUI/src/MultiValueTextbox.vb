@@ -218,7 +218,7 @@ Public Class MultiValueTextBox
 
     ' Opens above the box when opening below would pass the bottom of the primary screen. Focus
     ' is taken back so typing continues in the box.
-    If ((PointToScreen(Me.Location).Y + Me.Height + _dropDown.Size.Height) > Screen.PrimaryScreen.Bounds.Bottom) Then
+    If ((PointToScreen(Point.Empty).Y + Me.Height + _dropDown.Size.Height) > Screen.PrimaryScreen.Bounds.Bottom) Then
       _dropDown.Show(Me, New Point(0, 0), ToolStripDropDownDirection.AboveRight)
       formerPositionAbove = True
       Me.Focus()
@@ -420,7 +420,7 @@ Public Class MultiValueTextBox
 
     Me.Select(startposition, endPosition - startposition)
     ' Clears the warning colour from the value being edited, then restores the cursor.
-    Me.SelectionColor = DefaultForeColor
+    Me.SelectionColor = Me.ForeColor
     Me.Select(currentCursor, 0)
 
   End Sub
@@ -571,8 +571,10 @@ Public Class MultiValueTextBox
           Dim clipboardText As Object
           ' Writing the text back as "Text" leaves only that format on the clipboard, so the
           ' paste inserts no formatting.
-          clipboardText = Clipboard.GetData("Text")
-          Clipboard.SetData("Text", clipboardText)
+          If (Clipboard.ContainsText()) Then
+            clipboardText = Clipboard.GetData("Text")
+            Clipboard.SetData("Text", clipboardText)
+          End If
           ChangeColorToDefault()
         End If
     End Select
@@ -634,6 +636,7 @@ Public Class MultiValueTextBox
 
     If (Text() = "") Then
       _items.Clear()
+      MyBase.OnTextChanged(e)
       Exit Sub
     End If
 
