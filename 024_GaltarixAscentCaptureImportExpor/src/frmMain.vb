@@ -78,6 +78,9 @@ Public Class frmMain
         Try
             ' Cleared on each run so an earlier cancel does not stop this one.
             m_work.DoCancel = False
+            iErrNum = 0
+            sErrDesc = Nothing
+            sErrSource = Nothing
             Work_Message(My.Resources.strTransferStarted)
             m_work.Transfer()
             ' Packing happens only when a pack file path was given.
@@ -151,6 +154,9 @@ Public Class frmMain
 
         Try
             m_work.DoCancel = False
+            iErrNum = 0
+            sErrDesc = Nothing
+            sErrSource = Nothing
             m_work.UnPack(packFile)
             Work_Message(My.Resources.strCompleted)
         Catch ex As Exception
