@@ -108,7 +108,7 @@ CreateError:
 					strCopySource = Mid(strSource, nStart, nCopyLen)
 					strReturnString &= strCopySource
 					nStart = nCopyEnd + 2
-					nCopyStart = nCopyEnd + 2
+					nCopyStart = nCopyEnd + 1
 				End If
 			End If
 		Loop Until (nCopyStart = 0 Or nCopyEnd = 0)

@@ -7,7 +7,7 @@ Public Class ScriptGeneratorTests
     Private Shared Function MakeTemplates() As String
         Dim dir As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
         Directory.CreateDirectory(dir)
-        File.WriteAllText(Path.Combine(dir, "tmplInte.sbl"), "Sub ||NAME||(||FLDNAME|| As String)||DIM_RESULT||" & vbLf & "  x = ||RESULT||" & vbLf & "End Sub")
+        File.WriteAllText(Path.Combine(dir, "tmplInte.sbl"), "Sub ||NAME||(||FLDNAME|| As String)||DIM_RESULT||||DIM_LOCALS||" & vbLf & "  x = ||RESULT||" & vbLf & "End Sub")
         File.WriteAllText(Path.Combine(dir, "tmplINIT.sbl"), "' Script ||NAME||")
         Return dir.Replace("/", "\")
     End Function
