@@ -133,7 +133,8 @@ Friend Class ValPluginDocumentClass
       strProcessOnlyIndexFieldName = oData.ProcessOnlyIndexFieldName
       ' A plugin limited to one index field catches the event only while that field is current.
       ' An empty limit means any field.
-      If (String.IsNullOrEmpty(strProcessOnlyIndexFieldName) Or _
+      If ((lRuntimeEventType And oData.RuntimeEventsCaught) <> 0) AndAlso _
+          (String.IsNullOrEmpty(strProcessOnlyIndexFieldName) Or _
           (strProcessOnlyIndexFieldName = oController.IndexField)) Then
         Return True
       End If
