@@ -585,10 +585,12 @@ Module Application
                 ' For example, with server path "S:\Srv\" and hex name "A1" this gives
                 ' S:\Srv\PubTypes\A1.pub\A1.xml.
                 Dim strFileName As String = Path.Combine(String.Format("{0}PubTypes\{1}.pub", m_strServerPath, strOriginalBatchDefID), String.Format("{0}.xml", strOriginalBatchDefID))
-                ' SetAttributes throws if the file does not exist, so each published class must
-                ' already have its XML on disk. Clearing the attributes lets the export overwrite
+                ' SetAttributes throws if the file does not exist, so it is called only for an XML
+                ' already on disk. Clearing the attributes lets the export overwrite
                 ' a read-only file.
-                File.SetAttributes(strFileName, FileAttributes.Normal)
+                If File.Exists(strFileName) Then
+                    File.SetAttributes(strFileName, FileAttributes.Normal)
+                End If
                 Dim strStartMsg As String = String.Format(My.Resources.strExportPubTypeXml, strFileName)
                 AddMessage(strStartMsg)
                 DbXmlConverter.ExportSetupToXml(oDatabase, strFileName, nPublishedBatchDefID, Galtarix.DBCopy.DbXmlConverter.DorvolinAcExportXmlType.DORVOLIN_AC_EXPORT_XML_THIS_PUBLISHED)
