@@ -247,17 +247,18 @@ Friend Class BatchesConvert
         strNewBatchDB = GetBatchDBPath(m_strACServerPath, lExternalBatchID)
 
         strBatchDB = Path.Combine(strOldBatchDB, Path.GetFileName(strNewBatchDB))
+
+        ' Nothing to re-convert when the batch has no new database file.
+        If Not BatchAlreadExists(lExternalBatchID) Then
+            Return True
+        End If
+
         oDorvolinRobustFilesystem = New DorvolinRobustFilesystemClass()
 
         strBackupDB = strBatchDB + ".bak"
         Try
             'Set the ACS database object
             m_oKdoDbACSystem = oKdoDbACSystem
-
-            ' Nothing to re-convert when the batch has no new database file.
-            If Not BatchAlreadExists(lExternalBatchID) Then
-                Return True
-            End If
 
             If Not oDorvolinRobustFilesystem.DirectoryExists(strOldBatchDB) Then
                 oDorvolinRobustFilesystem.CreateDirectory(strOldBatchDB)
