@@ -34,9 +34,9 @@ Friend Class BackendFolder
     End Function
 
     Private Shared Function GetContentType(ByVal e As XElement) As IBackendContainer.TypeEnum
-        Dim baseType = GetValueFromIdValue(e.Attribute("ows_UniqueId").Value)
+        Dim baseType = GetValueFromIdValue(e.AttributeOrDefault("ows_ContentTypeId", ""))
 
-        ' A folder counts as a document set if its id starts with the document-set prefix or
+        ' A folder counts as a document set if its content type id starts with the document-set prefix or
         ' its file type attribute says so. Otherwise it is a plain folder.
         If baseType.StartsWith(ContentTypeDocumentSet00) Then
             Return IBackendContainer.TypeEnum.DocumentSet
