@@ -36,10 +36,11 @@ Public Class KCUtils
         ' Returns Nothing if the key is missing, the value is missing, or the value is not a
         ' string.
         If AscentServerPath Is Nothing Then 'try the registry
-            Dim KCRegKey As RegistryKey = Registry.LocalMachine.OpenSubKey(AscentRegKey)
-            If KCRegKey IsNot Nothing Then
-                AscentServerPath = TryCast(KCRegKey.GetValue(ServerPathValName), String)
-            End If
+            Using KCRegKey As RegistryKey = Registry.LocalMachine.OpenSubKey(AscentRegKey)
+                If KCRegKey IsNot Nothing Then
+                    AscentServerPath = TryCast(KCRegKey.GetValue(ServerPathValName), String)
+                End If
+            End Using
         End If
 
         Return AscentServerPath
