@@ -122,7 +122,7 @@ Public Class SharePointLocation
                 Exit Property
             End If
             _folderSeparator = value
-            RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("Separator"))
+            RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("FolderSeparator"))
         End Set
     End Property
 
