@@ -16,6 +16,7 @@ Public Class FieldProperties
         If _spExtField.SupportsDropdown Then
             ' NumericUpDown throws when Value lies outside Minimum..Maximum; maxSuggestions stops
             ' at 1000.
+            maxDropdown.Maximum = Math.Max(maxDropdown.Maximum, _spExtField.DropdownLimit)
             maxDropdown.Value = _spExtField.DropdownLimit
         Else
             ' Fields without dropdown support get 0 here, and OK then stores that 0 as
