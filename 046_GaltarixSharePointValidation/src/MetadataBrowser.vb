@@ -89,6 +89,7 @@ Public Class MetadataBrowser
             Catch ex As Exception
                 MessageBox.Show("Error creating new term: " + ex.Message, My.Resources.MessageTitle, MessageBoxButtons.OK, MessageBoxIcon.Error)
                 e.CancelEdit = True
+                e.Node.Remove()
             End Try
         Else
             e.CancelEdit = True
