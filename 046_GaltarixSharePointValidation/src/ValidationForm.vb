@@ -106,9 +106,8 @@ Public Class ValidationForm
 
         ' init with not expanded panel
         browsePanel.Hide()
-        ' The designer layout includes the browse panel, so its height is removed while the panel
-        ' starts hidden.
-        Height -= browsePanel.Height
+        ' The panel starts hidden, so the form starts at the fixed collapsed height.
+        Height = _collapsedSize.Height
     End Sub
 
     Private Sub UpdateItemFromResult(ByVal res As Interfaces.ValidationResult, ByVal item As MultiValueTextBox.Item)
@@ -270,6 +269,7 @@ Public Class ValidationForm
         ' added.
         If Not _spExtField.MultiValue Then
             txtSuggestions.Items.Clear()
+            _multiValueErr = False
         End If
         txtSuggestions.Items.Add(item)
         txtSuggestions.UpdateText()
