@@ -10,7 +10,7 @@ Imports System.Xml
 Friend Class DbValConnection
     Implements IDbValConnection
 
-    Private csm_strConnectionString As String
+    Private m_strConnectionString As String
     Private dbConnection As DbConnection
     Private config As DbValConnectionConfig
 
@@ -40,42 +40,42 @@ Friend Class DbValConnection
                 ' else. bAccDB also picks the password keyword below.
                 If config.Name.ToLower.EndsWith(".accdb") Then
                     bAccDB = True
-                    csm_strConnectionString = String.Format("Provider=Microsoft.ACE.OLEDB.12.0;Data Source={0};Mode=Read;User ID={1}", config.Name, config.UserName)
+                    m_strConnectionString = String.Format("Provider=Microsoft.ACE.OLEDB.12.0;Data Source={0};Mode=Read;User ID={1}", config.Name, config.UserName)
                 Else
-                    csm_strConnectionString = String.Format("Provider=Microsoft.Jet.OLEDB.4.0;Data Source={0};Mode=Read;User ID={1}", config.Name, config.UserName)
+                    m_strConnectionString = String.Format("Provider=Microsoft.Jet.OLEDB.4.0;Data Source={0};Mode=Read;User ID={1}", config.Name, config.UserName)
                 End If
 
                 If Not String.IsNullOrEmpty(config.WorkgroupFilename) Then
-                    csm_strConnectionString &= ";Jet OLEDB:System Database=" + config.WorkgroupFilename
+                    m_strConnectionString &= ";Jet OLEDB:System Database=" + config.WorkgroupFilename
                 End If
 
                 ' For .accdb files the password is sent as the database password; otherwise it
                 ' is the Jet user password.
                 If Not String.IsNullOrEmpty(config.Password) Then
                     If bAccDB Then
-                        csm_strConnectionString &= ";Jet OLEDB:Database Password=" + config.Password
+                        m_strConnectionString &= ";Jet OLEDB:Database Password=" + config.Password
                     Else
-                        csm_strConnectionString &= ";Password=" + config.Password
+                        m_strConnectionString &= ";Password=" + config.Password
                     End If
                 End If
             Case Else
                 factory = OdbcCatalog.OdbcCatalogFactory.Instance ' System.Data.Odbc with the schema collections Mono lacks
                 ' For Name "Sales", UserName "u1" and no password this gives
                 ' "DSN=Sales;uid=u1".
-                csm_strConnectionString = "DSN=" & config.Name
+                m_strConnectionString = "DSN=" & config.Name
 
                 If Not String.IsNullOrEmpty(config.UserName) Then
-                    csm_strConnectionString &= ";uid=" & config.UserName
+                    m_strConnectionString &= ";uid=" & config.UserName
                 End If
 
                 If Not String.IsNullOrEmpty(config.Password) Then
-                    csm_strConnectionString &= ";pwd=" & config.Password
+                    m_strConnectionString &= ";pwd=" & config.Password
                 End If
         End Select
 
         ' The connection is only created here; each load opens and closes it.
         Me.dbConnection = factory.CreateConnection()
-        Me.dbConnection.ConnectionString = csm_strConnectionString
+        Me.dbConnection.ConnectionString = m_strConnectionString
     End Sub
 
     ''' <summary>
@@ -452,7 +452,7 @@ Friend Class DbValConnection
 
         Try
 
-            conn.ConnectionString = csm_strConnectionString
+            conn.ConnectionString = m_strConnectionString
             conn.Open()
             ConnectionOpened = True
 

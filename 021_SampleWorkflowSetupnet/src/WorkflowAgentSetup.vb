@@ -78,9 +78,6 @@ Friend Class WorkflowAgentSetup
         lblConfidence.Text = SliderConfidence.Value & "%"
     End Sub
 
-    ''' <summary>
-    ''' Defaults are set first, then any stored value overrides them in Finally.
-    ''' </summary>
     Protected Overrides Sub OnLoad(ByVal e As System.EventArgs)
         MyBase.OnLoad(e)
         LoadSettings()
@@ -93,6 +90,9 @@ Friend Class WorkflowAgentSetup
         End If
     End Sub
 
+    ''' <summary>
+    ''' Defaults are set first, then any stored value overrides them in Finally.
+    ''' </summary>
     Private Sub LoadSettings()
         Try
             lblConfidence.Text = lDEFAULT_CONFIDENCE & "%"
@@ -110,11 +110,11 @@ Friend Class WorkflowAgentSetup
             End Try
 
             If Not strConfidence = "" Then
-                Dim lConfdence As Long = strConfidence
-                lblConfidence.Text = CStr(Math.Abs(lConfdence)) & "%"
-                ' The absolute value restores the threshold even in manual mode; only a
-                ' non-negative value selects skipping.
-                SliderConfidence.Value = Math.Abs(lConfdence)
+                Dim lConfidence As Long = strConfidence
+                lblConfidence.Text = CStr(Math.Abs(lConfidence)) & "%"
+                ' The absolute value restores the threshold even in manual mode; only a value
+                ' without a minus sign selects skipping, so "-0" stays manual.
+                SliderConfidence.Value = Math.Abs(lConfidence)
                 If Not strConfidence.Trim().StartsWith("-") Then
                     lblConfidence.Enabled = True
                     SliderConfidence.Enabled = True
