@@ -784,9 +784,9 @@ Friend Class frmMain
                 UpdateUIEventHandling(args)
             End If
 
-        Catch exec As Exception
+        Catch ex As Exception
             If m_serverConnect IsNot Nothing Then
-                LogUnexpectedError(exec)
+                LogUnexpectedError(ex)
             End If
         End Try
     End Sub
