@@ -78,11 +78,10 @@ Friend Class WorkflowAgentSetup
         lblConfidence.Text = SliderConfidence.Value & "%"
     End Sub
 
-    Protected Overrides Sub OnLoad(ByVal e As System.EventArgs)
-        MyBase.OnLoad(e)
-        LoadSettings()
-    End Sub
-
+    ''' <summary>
+    ''' The hidden instance is shown again for each opening, so the stored value is read on every
+    ''' showing, the first included.
+    ''' </summary>
     Protected Overrides Sub OnVisibleChanged(ByVal e As System.EventArgs)
         MyBase.OnVisibleChanged(e)
         If Me.Visible Then
