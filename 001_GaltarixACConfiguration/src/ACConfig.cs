@@ -336,11 +336,11 @@ namespace Galtarix.ACConfiguration
 
 		private void WriteXmlFile(string strData)
 		{// Format and write it raw data to the server Xml file
+			var document = new XmlDocument();
+			document.XmlResolver = null;
+			document.LoadXml(strData);
 			using (var writer = new XmlTextWriter(new FileStream(m_strServerXmlFile, FileMode.Truncate, FileAccess.ReadWrite, FileShare.Read), Encoding.UTF8))
 			{
-				var document = new XmlDocument();
-				document.XmlResolver = null;
-				document.LoadXml(strData);
 				writer.Formatting = Formatting.Indented;
 				document.Save(writer);
 				writer.Flush();

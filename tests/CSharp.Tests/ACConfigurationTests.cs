@@ -22,6 +22,8 @@ public class ACConfigurationTests
         root.SetXmlString(config.Read());
         Assert.False(config.IsChanged());
         Assert.Equal("42", root.FindSingleChildElementByName("ACIServer/Cache").GetStringAttribute("Timeout"));
+        Assert.ThrowsAny<Exception>(() => config.Write("<ACConfig>"));
+        Assert.Contains("Timeout=\"42\"", File.ReadAllText(file));
 
         File.WriteAllText(file, "<ACConfig><ACIServer><Cache Timeout=\"7\"/></ACIServer></ACConfig>");
         File.SetLastWriteTime(file, DateTime.Now.AddMinutes(1));
