@@ -516,6 +516,8 @@ namespace Galtarix.AscentCapture.AdminDataSubstitution
         /// </summary>
         private void SubstituteExternalFields(IKdoDatabase oKdoDatabase, Int32 nBatchDefId)
         {
+            // The parsed fields are those of one batch class at a time.
+            m_oExternalFieldCol.Clear();
             HashSet<Int32> oExternalFieldIDCol = new HashSet<Int32>();
             // Load ExternalFile.Data and ExternalFile.Assembly
             KdoCommand oKdoCommand = oKdoDatabase.GetNewCommand("#", CommandType.kdoCmdSQLText);
@@ -727,6 +729,7 @@ namespace Galtarix.AscentCapture.AdminDataSubstitution
             catch (Exception)
             {
                 //Error while loading UI
+                throw;
             }
         }
 

@@ -150,6 +150,8 @@ public class AdminDataSubstitutionTests
         Assert.Equal(100, error.Error);
         Assert.StartsWith("The substituted path is not valid: ", error.Message);
         Assert.Equal(@"\\OLDSRV\Images\Invoices", Value(db, "SELECT ImageDir FROM BatchDef WHERE BatchDefID = @id", 1));
+        // The same failure when the administration module substitutes its batch classes.
+        Assert.Throws<DorvolinException>(() => substitutions.DoSubstitutionsEx(db, new[] { 1 }, 1, false));
         db.Close();
     }
 

@@ -119,7 +119,7 @@ Public Class SharePointValidationTests
     Public Sub AdminDataSubstitutionRunsThroughThePlugIn()
         Dim config = IO.Path.Combine(_site, "Config", "ACConfig.xml")
         Dim doc = XDocument.Load(config)
-        doc.Root.Element("AdminDataSubstitution").Add(New XElement("Replace", New XAttribute("Old", _url), New XAttribute("New", _url & "hr/"), New XAttribute("UseRegex", "0")))
+        doc.Root.Element("AdminDataSubstitution").Add(New XElement("Replace", New XAttribute("Old", "^" & Text.RegularExpressions.Regex.Escape(_url)), New XAttribute("New", _url & "hr/"), New XAttribute("UseRegex", "1")))
         doc.Save(config)
         Dim plugIn As String
         Using key = Registry.LocalMachine.OpenSubKey("Software\Galtarix Image Products\Validation Plugins\SharePoint")
@@ -134,7 +134,8 @@ Public Class SharePointValidationTests
             command.AddParameter("id", row.Substring(row.IndexOf("|"c) + 1), 0)
             command.Execute(False)
         Next
-        Call New Galtarix.AscentCapture.AdminDataSubstitution.PathSubstitutions().DoSubstitutions(db, 1)
+        ' As the administration module runs it: the field of class 1 is substituted once, not again with class 2.
+        Call New Galtarix.AscentCapture.AdminDataSubstitution.PathSubstitutions().DoSubstitutionsEx(db, {1, 2}, 2, False)
         Dim read As KdoCommand = db.GetNewCommand("SELECT Value FROM FieldDefCustomStringStorage WHERE Name = 'Galtarix.ExternalField.Data'", CommandType.kdoCmdSQLText)
         Dim stored = _factory.FromXml(read.OpenRecordset().FieldValueString(0))
         db.Close()
