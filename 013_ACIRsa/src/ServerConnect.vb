@@ -48,7 +48,7 @@ Friend Class ServerConnect
         With frmMain.g_oMainForm
             'Always show authorization dialog on send batch
             m_bShowAuthDialogOnAuthError = True
-            lRetryInterval = ACIClientGetPollingSettings().InteractivePollingInterval
+            m_lInteractiveInterval = ACIClientGetPollingSettings().InteractivePollingInterval
             Try
                 bResult = ACIClientSendBatch(lBatchID, bDialogsVisible)
                 ' The countdown runs from InteractivePollingInterval down to 0, one second per
@@ -56,6 +56,7 @@ Friend Class ServerConnect
                 ' or when g_bCheckNow or g_bCheckLater is set. Check Now is reset here; Check
                 ' Later stays set and ends the loop with a True result.
                 Do Until bResult
+                    lRetryInterval = m_lInteractiveInterval
                     .Invoke(.m_oUpdateDelegate, 1, 0)
                     While lRetryInterval >= 0 And Not (.m_oSendSingleBatchThread.WaitOne(0, False))
                         .Invoke(.m_oUpdateDelegate, 2, String.Format(My.Resources.StatCheckInSeconds, lRetryInterval))
@@ -494,6 +495,9 @@ Friend Class ServerConnect
         Catch ioex As InvalidOperationException
             If GetAuthenticationAfterError() Then
                 Return m_oACIClient.SendBatches(False)
+            Else
+                ' Without credentials the upload counts as done, as the download does.
+                Return True
             End If
         End Try
     End Function
@@ -641,9 +645,11 @@ Friend Class ServerConnect
                 SynchronizeStart()
             End Try
         Loop Until bDownloadDone
-        Me.ACIClientChangePrimaryIfNeeded()
-
-        m_bIsTransferring = False
+        Try
+            Me.ACIClientChangePrimaryIfNeeded()
+        Finally
+            m_bIsTransferring = False
+        End Try
         m_dtLastConnect = Now
         m_nLastConnectStatus = If(bReDownloadAttempted, _
                                   dorvolinLastConnectStatus.dorvolinLastConnectWarning, _
@@ -679,9 +685,11 @@ Friend Class ServerConnect
                 SynchronizeStart()
             End Try
         Loop Until bSendDone
-        Me.ACIClientChangePrimaryIfNeeded()
-
-        m_bIsTransferring = False
+        Try
+            Me.ACIClientChangePrimaryIfNeeded()
+        Finally
+            m_bIsTransferring = False
+        End Try
         m_dtLastConnect = Now
         m_nLastConnectStatus = If(bResendAttempted, _
                                   dorvolinLastConnectStatus.dorvolinLastConnectWarning, _
@@ -733,9 +741,11 @@ Friend Class ServerConnect
         Loop Until bGetClassesDone
 
         SyncBatchClass = lRet
-        Me.ACIClientChangePrimaryIfNeeded()
-
-        m_bIsTransferring = False
+        Try
+            Me.ACIClientChangePrimaryIfNeeded()
+        Finally
+            m_bIsTransferring = False
+        End Try
         m_dtLastConnect = Now
         m_nLastConnectStatus = If(bResendAttempted, _
                                   dorvolinLastConnectStatus.dorvolinLastConnectWarning, _

@@ -173,11 +173,34 @@ Public Class ACIRsaTests
         TestSite.Create()
         Using oCentral As CentralSiteServer = StartCentralSite()
             Remote("INSERT INTO Batch (BatchID, Name, BatchClassID, BatchType, Recalled, CreationSiteID, SiteID) VALUES (77, 'Urgent', 1, 0, 0, 1, 1)")
+            ' The central site reports the batch as not yet in twice: each later status check waits the interactive interval.
+            Remote("INSERT INTO AcisRProperty (Name, Value) VALUES ('InteractivePollingInterval', '1')")
+            Dim adtChecks As New List(Of Date)
+            Dim oStatus As Func(Of HttpListenerContext, String) = oCentral.Operations("status")
+            oCentral.Operations("status") = Function(oContext)
+                                                adtChecks.Add(Date.Now)
+                                                Return If(adtChecks.Count < 3, "1", oStatus(oContext))
+                                            End Function
             Using oAgent As Process = Start("/b:77")
                 Assert.True(oAgent.WaitForExit(60000))
             End Using
             Dim strGuid As String = CStr(Remote("SELECT Value FROM BatchCustomStorage WHERE BatchID = 77 AND Name = 'AcisBatchGUID'"))
             Assert.Equal("Urgent", oCentral.Scalar("SELECT Name FROM CBatch WHERE BatchGUID = @g", "g", strGuid))
+            Assert.Equal(3, adtChecks.Count)
+            Assert.True((adtChecks(2) - adtChecks(1)).TotalSeconds >= 1)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AnUploadWithoutCredentialsEndsAndFreesTheNextTransfer()
+        TestSite.Create()
+        Using oCentral As CentralSiteServer = StartCentralSite("rsa", "secret")
+            Remote("INSERT INTO Batch (BatchID, Name, BatchClassID, BatchType, Recalled, CreationSiteID, SiteID) VALUES (78, 'Refused', 1, 0, 0, 1, 1)")
+            Using oConnect As New ACIRsa.ServerConnect()
+                ' The upload worker asks for no credentials: the refused upload counts as done.
+                Assert.True(Threading.Tasks.Task.Run(AddressOf oConnect.UploadBatch).Wait(60000))
+                Assert.False(oConnect.IsTranferring)
+            End Using
         End Using
     End Sub
 
