@@ -453,15 +453,15 @@ Public Class DbValPluginRuntime
                                dblNumber) Then
 
               objdrow.Item(strColName) = dblNumber.ToString(
-                System.Globalization.CultureInfo.CurrentUICulture.NumberFormat)
+                System.Globalization.CultureInfo.CurrentCulture.NumberFormat)
               objColume.ElementText = dblNumber.ToString(
-                System.Globalization.CultureInfo.CurrentUICulture.NumberFormat)
+                System.Globalization.CultureInfo.CurrentCulture.NumberFormat)
 
             ElseIf Double.TryParse(objColume.ElementText, dblNumber) Then
               objdrow.Item(strColName) = dblNumber.ToString(
-                System.Globalization.CultureInfo.CurrentUICulture.NumberFormat)
+                System.Globalization.CultureInfo.CurrentCulture.NumberFormat)
               objColume.ElementText = dblNumber.ToString(
-                System.Globalization.CultureInfo.CurrentUICulture.NumberFormat)
+                System.Globalization.CultureInfo.CurrentCulture.NumberFormat)
 
             Else
               objdrow.Item(strColName) = objColume.ElementText

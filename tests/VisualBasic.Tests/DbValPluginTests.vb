@@ -207,6 +207,20 @@ Public Class DbValPluginTests
         Assert.True(errorShown)
         Assert.Throws(Of ApplicationException)(Function() host.RuntimeScriptEvent("Other", ""))
         Unload(host)
+        ' A number is written in the workstation's regional format, whatever the language of its interface.
+        _assoc.CustomStorageString = Settings("DbvLookup", "Customers", "CustNo", "CustomerNo", 3, 1, "CustNo=", "Balance=City")
+        Dim cultures = {Threading.Thread.CurrentThread.CurrentCulture, Threading.Thread.CurrentThread.CurrentUICulture}
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Threading.Thread.CurrentThread.CurrentUICulture = New Globalization.CultureInfo("en-US")
+        Try
+            host = Prepare("CustomerNo=1001")
+            Leave(host, "CustomerNo")
+            Assert.Equal("1234,5", host.IndexFieldValue("City"))
+            Unload(host)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = cultures(0)
+            Threading.Thread.CurrentThread.CurrentUICulture = cultures(1)
+        End Try
         ' A plug-in limited to one index field catches events only while that field is current.
         _assoc.ProcessOnlyIndexFieldName = "City"
         host = CType(CreateObject("ValPMgr.ValPluginRuntimeController"), ValPluginRuntimeController)
