@@ -29,8 +29,8 @@ namespace Galtarix.AscentCapture.CaptureDataObjectsCom
 	public class KdoRecordsetArray : IKdoRecordsetArray	
 	{
 		/// <summary>
-		/// Holds runtime callable wrappers; Dispose releases one reference for each entry, so an
-		/// item added twice is released twice.
+		/// Holds runtime callable wrappers; the first Dispose releases one reference for each entry,
+		/// so an item added twice is released twice.
 		/// </summary>
 		private List<IKdoRecordset> _list = new List<IKdoRecordset>();
 		private bool m_bIsDisposed = false;
@@ -64,9 +64,10 @@ namespace Galtarix.AscentCapture.CaptureDataObjectsCom
 		/// </summary>
 		public void Dispose()
 		{
-			foreach (IKdoRecordset item in _list)
-				if (Marshal.IsComObject(item))
-					Marshal.ReleaseComObject(item);
+			if (!m_bIsDisposed)
+				foreach (IKdoRecordset item in _list)
+					if (item != null && Marshal.IsComObject(item))
+						Marshal.ReleaseComObject(item);
 			m_bIsDisposed = true;
 		}
 
