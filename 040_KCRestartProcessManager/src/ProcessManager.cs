@@ -273,6 +273,7 @@ namespace KCRestartProcessManager
                             nRetVal = 1;
                             m_oLogger.WriteLine(Properties.Resources.IDS_RollbackStarting);
 
+                            m_bDoRestartServices = true;
                             RestartServices();
                         }
                     }
@@ -675,7 +676,9 @@ namespace KCRestartProcessManager
                     {
                         if (oProceInfo.IsService && oProceInfo.GetService() != null)
                         {
-                            StopProcessInfoService(oProceInfo);
+                            //the capture service is stopped last, by StopProcesses
+                            if (string.Compare(cm_strKCServiceName, oProceInfo.GetService().ServiceName, StringComparison.OrdinalIgnoreCase) != 0)
+                                StopProcessInfoService(oProceInfo);
                         }
                         else if (m_bDoStopInteractiveApps)
                         {

@@ -26,37 +26,55 @@ public class KCRestartProcessManagerTests
             File.Delete(Path.Combine(s_strSaveFolder, strFile));
     }
 
-    // 040a, 040b: the capture service (a stand-in service running a product program) is found by
-    // its program, stopped and set to manual, and the list saved; /Restart starts it and restores
-    // its automatic start.
+    // 040a, 040b: the capture service (a stand-in service running the capture service's program) and
+    // another service are found by their programs, stopped, the capture service last, and set to manual,
+    // and the list saved; /Restart starts them and restores their automatic start.
     [Fact]
     public void StopsCaptureServiceThenRestartsIt()
     {
         TestSite.Create();
         Clean();
-        const string strName = "Ascent Capture Service";
-        ServiceRegistry.Install(strName, strName, null, "\"" + s_strHost + "\" launch sleep 8", ServiceStartMode.Automatic, null);
+        const string strName = "Ascent Capture Service", strOther = "Scan Service";
+        string strCaptureProgram = Path.Combine(Path.GetDirectoryName(s_strHost), "ACSvc.exe");
+        File.Copy(s_strHost, strCaptureProgram, true);
+        File.Copy(s_strHost + ".config", strCaptureProgram + ".config", true);
+        ServiceRegistry.Install(strName, strName, null, "\"" + strCaptureProgram + "\" launch sleep 8", ServiceStartMode.Automatic, null);
+        ServiceRegistry.Install(strOther, strOther, null, "\"" + s_strHost + "\" launch sleep 8", ServiceStartMode.Automatic, null);
+        string strLog = Path.Combine(s_strSaveFolder, "KCRestart_" + DateTime.Now.ToString("MMyyyy") + ".log");
         try
         {
             new ServiceController(strName).Start();
+            new ServiceController(strOther).Start();
             Thread.Sleep(1000);
 
-            Assert.Equal(0, Run("/MarkManualAndStopServices", "/Target:" + s_strHost));
-            var oService = new ServiceController(strName);
-            Assert.Equal(ServiceControllerStatus.Stopped, oService.Status);
-            Assert.Equal(ServiceStartMode.Manual, oService.StartType);
+            long nLogStart = File.Exists(strLog) ? new FileInfo(strLog).Length : 0;
+            Assert.Equal(0, Run("/MarkManualAndStopServices", "/Target:" + strCaptureProgram, "/Target:" + s_strHost));
+            foreach (string strService in new[] { strName, strOther })
+            {
+                var oService = new ServiceController(strService);
+                Assert.Equal(ServiceControllerStatus.Stopped, oService.Status);
+                Assert.Equal(ServiceStartMode.Manual, oService.StartType);
+            }
+            string strRun = File.ReadAllText(strLog).Substring((int)nLogStart).ToLowerInvariant();
+            Assert.True(strRun.IndexOf(("Stopped service " + strOther).ToLowerInvariant()) < strRun.IndexOf(("Stopped service " + strName).ToLowerInvariant()), strRun);
             string strSaved = File.ReadAllText(Path.Combine(s_strSaveFolder, "KCRestart.xml"));
             Assert.Contains("<ServiceStopped>true</ServiceStopped>", strSaved);
 
             Assert.Equal(0, Run("/Restart"));
-            oService.Refresh();
-            Assert.Equal(ServiceControllerStatus.Running, oService.Status);
-            Assert.Equal(ServiceStartMode.Automatic, oService.StartType);
+            foreach (string strService in new[] { strName, strOther })
+            {
+                var oService = new ServiceController(strService);
+                Assert.Equal(ServiceControllerStatus.Running, oService.Status);
+                Assert.Equal(ServiceStartMode.Automatic, oService.StartType);
+            }
             Assert.False(File.Exists(Path.Combine(s_strSaveFolder, "KCRestart.xml")));
         }
         finally
         {
             ServiceRegistry.Uninstall(strName);
+            ServiceRegistry.Uninstall(strOther);
+            File.Delete(strCaptureProgram);
+            File.Delete(strCaptureProgram + ".config");
             Clean();
         }
     }
