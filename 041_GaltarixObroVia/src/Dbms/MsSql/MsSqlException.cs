@@ -73,8 +73,6 @@ namespace Galtarix.ObroVia.Dbms.MsSql
                         break;
 
                     case 547:
-                    case 10055:
-                    case 10065:
                     case 11011:
                     case 11040:
                         eFinalError = ObroViaErrorEnum.OBROVIA_E_FOREIGN_ERROR;
@@ -126,6 +124,8 @@ namespace Galtarix.ObroVia.Dbms.MsSql
                     case 6005:
                     case 8645:
                     case 10054:         // An existing connection was forcibly closed by the remote host.
+                    case 10055:         // No buffer space is available.
+                    case 10065:         // No route to the host.
                         eFinalError = ObroViaErrorEnum.DORVOLIN_E_NETWORK_IO;
                         break;
                 }
