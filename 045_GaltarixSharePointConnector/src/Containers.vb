@@ -806,16 +806,16 @@ Partial Friend Class Containers
         Dim contentTypes As List(Of ContentType) = Nothing
         contentTypes = New List(Of ContentType)
         ' A VB Static local in an instance method lives as long as this Containers instance.
-        ' Results are cached by content type id alone, so a later call with another list but
-        ' the same id returns the first list's result. The cached List object itself is
+        ' Results are cached by list and content type id. The cached List object itself is
         ' returned, not a copy.
         Static _contentTypesDict As Dictionary(Of String, List(Of ContentType))
         If _contentTypesDict Is Nothing Then
             _contentTypesDict = New Dictionary(Of String, List(Of ContentType))
         End If
 
-        If _contentTypesDict.ContainsKey(contentTypeId) Then
-            contentTypes = _contentTypesDict(contentTypeId)
+        Dim key As String = list.Id.ToString() & contentTypeId
+        If _contentTypesDict.ContainsKey(key) Then
+            contentTypes = _contentTypesDict(key)
             Return contentTypes
         End If
 
@@ -839,7 +839,7 @@ Partial Friend Class Containers
                 End Try
             Next
         End If
-        _contentTypesDict.Add(contentTypeId, contentTypes)
+        _contentTypesDict.Add(key, contentTypes)
         Return contentTypes
     End Function
 
