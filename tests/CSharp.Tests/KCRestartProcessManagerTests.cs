@@ -55,8 +55,9 @@ public class KCRestartProcessManagerTests
                 Assert.Equal(ServiceControllerStatus.Stopped, oService.Status);
                 Assert.Equal(ServiceStartMode.Manual, oService.StartType);
             }
-            string strRun = File.ReadAllText(strLog).Substring((int)nLogStart).ToLowerInvariant();
-            Assert.True(strRun.IndexOf(("Stopped service " + strOther).ToLowerInvariant()) < strRun.IndexOf(("Stopped service " + strName).ToLowerInvariant()), strRun);
+            string strRun = File.ReadAllText(strLog).Substring((int)nLogStart);
+            int nOtherStopped = strRun.IndexOf("Stopped service " + strOther, StringComparison.OrdinalIgnoreCase);
+            Assert.True(0 <= nOtherStopped && nOtherStopped < strRun.IndexOf("Stopped service " + strName, StringComparison.OrdinalIgnoreCase), strRun);
             string strSaved = File.ReadAllText(Path.Combine(s_strSaveFolder, "KCRestart.xml"));
             Assert.Contains("<ServiceStopped>true</ServiceStopped>", strSaved);
 
